@@ -1,0 +1,53 @@
+Partial Class OptionsForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents btnArchiveLocalPathDisabled As System.Windows.Forms.RadioButton
+    Friend WithEvents Label62 As System.Windows.Forms.Label
+    Friend WithEvents PictureBox15 As System.Windows.Forms.PictureBox
+    Friend WithEvents ddArchiveMaxSizeBytes As System.Windows.Forms.ComboBox
+    Friend WithEvents Label65 As System.Windows.Forms.Label
+    Friend WithEvents TabPageKeypad As System.Windows.Forms.TabPage
+    Friend WithEvents ddKeypadRecordStartResumeButton1 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbKeypadRecordOverlayToneOnPause As CheckBox
+    Friend WithEvents Label66 As Label
+    Friend WithEvents Label64 As Label
+    Friend WithEvents cbKeypadRecordDefaultEnabled As CheckBox
+    Friend WithEvents PictureBox10 As System.Windows.Forms.PictureBox
+    Friend WithEvents Label42 As Label
+    Friend WithEvents Label43 As Label
+    Friend WithEvents ddKeypadRecordPauseButton1 As System.Windows.Forms.ComboBox
+    Friend WithEvents ddKeypadRecordStartResumeButton2 As System.Windows.Forms.ComboBox
+    Friend WithEvents ddKeypadRecordPauseButton2 As System.Windows.Forms.ComboBox
+    Friend WithEvents TabPageNumbers As System.Windows.Forms.TabPage
+    Friend WithEvents txtNumberReplaceRegExReplace4 As TextBox
+    Friend WithEvents txtNumberReplaceRegExMatch4 As TextBox
+    Friend WithEvents txtNumberReplaceRegExReplace3 As TextBox
+    Friend WithEvents txtNumberReplaceRegExMatch3 As TextBox
+    Friend WithEvents txtNumberReplaceRegExReplace2 As TextBox
+    Friend WithEvents txtNumberReplaceRegExMatch2 As TextBox
+    Friend WithEvents Label78 As System.Windows.Forms.Label
+    Friend WithEvents Label77 As Label
+    Friend WithEvents LinkLabel1 As LinkLabel
+    Friend WithEvents txtNumberReplaceRegExReplace1 As TextBox
+    Friend WithEvents txtNumberReplaceRegExMatch1 As TextBox
+    Friend WithEvents Label75 As Label
+    Friend WithEvents PictureBox17 As System.Windows.Forms.PictureBox
+    Friend WithEvents Label76 As System.Windows.Forms.Label
+    Friend WithEvents TabPageSIPEndpoint As System.Windows.Forms.TabPage
+    Friend WithEvents Label9 As Label
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As Label
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents txtSIPRECUDPPort As System.Windows.Forms.TextBox
+    Friend WithEvents rbSIPRECUDPPortYes As System.Windows.Forms.RadioButton
+    Friend WithEvents rbSIPRECUDPPortNo As System.Windows.Forms.RadioButton
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents txtSIPRECTCPPort As System.Windows.Forms.TextBox
+    Friend WithEvents rbSIPRECTCPPortYes As System.Windows.Forms.RadioButton
+    Friend WithEvents rbSIPRECTCPPortNo As System.Windows.Forms.RadioButton
+    Friend WithEvents Label37 As System.Windows.Forms.Label
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents TabPageRemoteCapture As Windows.Forms.TabPage
+    Friend WithEvents Label6 As Label
+End Class
