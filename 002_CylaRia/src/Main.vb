@@ -1,0 +1,53 @@
+''' <summary>
+''' The service's globals and its entry point.
+''' </summary>
+Public Module Main
+    Public hLog As ArchiveQueueUpload.PelvoLio.Library.Log.LogFile = Nothing
+    Public hUploadLog As ArchiveQueueUpload.PelvoLio.Library.Log.LogFile = Nothing
+    Public hPostProcessLog As ArchiveQueueUpload.PelvoLio.Library.Log.LogFile = Nothing
+    Public hArchiveLog As ArchiveQueueUpload.PelvoLio.Library.Log.LogFile = Nothing
+    Public hRequestLog As ArchiveQueueUpload.PelvoLio.Library.Log.LogFile = Nothing
+
+    Public gAlarms As AlarmsClass = Nothing
+    ''' <summary>Folder of the executable, ending with a separator.</summary>
+    Public gApplicationPath As String = String.Empty
+    Public gEnabledHandset As New Concurrent.ConcurrentBag(Of String)
+    Public gRecordingDisabled As Boolean = False
+    Public gVersion As String = String.Empty
+    Public gMachineName As String = String.Empty
+    Public gMachineSid As String = String.Empty
+    Public gClientSoftwareVersion As String = String.Empty
+    Public gCPUCoreCount As Integer = 1
+
+    Public oMachineMonitor As MachineMonitorClass = Nothing
+    Public oRegistrations As RegistrationsClass = Nothing
+    Public oReconfigureMonitor As ReconfigureMonitorClass = Nothing
+    Public oRequestProcessMonitor As RequestProcessMonitorClass = Nothing
+    ' Declared here as their classes come into the build (README, "Left out of the build"):
+    '   issue 6:  Public oEthernetMonitor As EthernetMonitor = Nothing
+    '   issue 9:  Public oUploadMonitor As UploadMonitorClass = Nothing
+    '             Public oRequestUploadMonitor As ServerRequestUploadMonitorClass = Nothing
+    '   issue 10: Public oTAPIListner As TAPIListnerClass = Nothing
+
+    ''' <summary>The running service, for ReConfigureFunction.</summary>
+    Friend oService As Main_Service = Nothing
+
+    Public Sub Main()
+        System.ServiceProcess.ServiceBase.Run(New Main_Service)
+    End Sub
+
+    ''' <summary>
+    ''' TLS policy of the service's own HTTP requests: a certificate is accepted only when the policy reports no errors.
+    ''' </summary>
+    Public Function ValidateCertificate(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+        Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+    End Function
+
+    ''' <summary>
+    ''' Restarts the capture side after a settings change. With bNeedsRemoveMitelIni the Mitel tunnel's
+    ''' configuration file is deleted first, so that the tunnel writes it again from the settings.
+    ''' </summary>
+    Public Sub ReConfigureFunction(bNeedsRemoveMitelIni As Boolean)
+        If oService IsNot Nothing Then oService.RestartCapture(bNeedsRemoveMitelIni)
+    End Sub
+End Module
