@@ -7,8 +7,6 @@ Public Class Main_Service
     Inherits System.ServiceProcess.ServiceBase
 
     Private oHardDriveMonitor As HardDriveMonitorClass = Nothing
-    Private oHandsetMonitor As HandsetMonitorClass = Nothing
-    Private oMiSslTunnelWorker As MiSslTunnelWorkerClass = Nothing
 
     Public Sub New()
         ServiceName = "CylaRia"
@@ -75,19 +73,13 @@ Public Class Main_Service
     Private Sub StartCapture()
         ' issue 7: SIPRECManager when SIPRECUDPPort, SIPRECTLSPort or SIPRECTCPPort is set.
         ' issue 10: NetSapiensListnerClass (it checks NetsapiensEndpointListenURL itself) and oTAPIListner.
-        If My.Settings.ICPAddress.Length > 0 Then
-            oHandsetMonitor = New HandsetMonitorClass : oHandsetMonitor.Start()
-        End If
-        If My.Settings.MitelTunnelIPAddress.Length > 0 Then
-            oMiSslTunnelWorker = New MiSslTunnelWorkerClass : oMiSslTunnelWorker.Start()
-        End If
-        ' issue 10: MiSRCWorkerClass when the OIG settings (ICPAddress, OIGAddress) are set.
+        ' issue 9: HandsetMonitorClass (it fills gEnabledHandset for the Mitel worker).
+        ' issue 10: MiSslTunnelWorkerClass when MitelTunnelIPAddress is set, then MiSRCWorkerClass when the
+        '           OIG settings (ICPAddress, OIGAddress) are set.
     End Sub
 
     Private Sub StopCapture()
-        ' issue 10: MiSRCWorkerClass stops here.
-        If oMiSslTunnelWorker IsNot Nothing Then oMiSslTunnelWorker.Stop() : oMiSslTunnelWorker = Nothing
-        If oHandsetMonitor IsNot Nothing Then oHandsetMonitor.Stop() : oHandsetMonitor = Nothing
+        ' issue 10: MiSRCWorkerClass and MiSslTunnelWorkerClass stop here; issue 9: HandsetMonitorClass.
         ' issue 10: oTAPIListner and NetSapiensListnerClass stop here; issue 7: SIPRECManager.
     End Sub
 
