@@ -46,6 +46,8 @@ Public Class MachineMonitorTests
         Assert.True(WaitFor(Function() oMachineMonitor.LocalMachineIPAddress.Length > 0))
         Assert.Equal(UtilitiesModule.GetLocalMachineIPAddress(), oMachineMonitor.LocalMachineIPAddress)
         Assert.True(WaitFor(Function() oMachineMonitor.SIPRECEndpointIPAddress = oMachineMonitor.LocalMachineIPAddress))
+        ' The thread's first pass reads the setting at once; after it, the next read is five minutes away.
+        Threading.Thread.Sleep(1000)
 
         Settings.SIPRECEndpointIPAddress = "10.20.30.40"
         Threading.Thread.Sleep(1500)
