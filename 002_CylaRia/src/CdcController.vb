@@ -20,12 +20,12 @@ Public Class CdcController
         ' Calls live in an adapter's call list, so exactly one monitor adapter must exist.
         ' With none, or with several (where the target list would be ambiguous), the request
         ' gets 503 and nothing changes.
-        If Main.oEthernetMonitor.cS.Count <> 1 Then
+        If Main.oEthernetMonitor.Adapters.Count <> 1 Then
             Main.hLog.LogNormal(StringTable.CachedString617())
             Return New HttpResponseMessage With {.StatusCode = HttpStatusCode.ServiceUnavailable, .ReasonPhrase = StringTable.CachedString618()}
         End If
 
-        Dim oAdapter As EthernetMonitorAdapter = Main.oEthernetMonitor.cS.Item(0)
+        Dim oAdapter As EthernetMonitorAdapter = Main.oEthernetMonitor.Adapters.Item(0)
 
         If TypeOf oRequest.Item Is CdcAnswer Then
 

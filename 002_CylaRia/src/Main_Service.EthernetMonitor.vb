@@ -32,7 +32,7 @@ Public Class EthernetMonitor
         Dim lDeviceDescriptions As New List(Of String)
         If oCaptureDeviceList IsNot Nothing Then
           For Each oICaptureDevice As ICaptureDevice In oCaptureDeviceList
-            If TypeOf oICaptureDevice Is WinPcap.WinPcapDevice Then
+            If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice Then
               lDeviceDescriptions.Add(oICaptureDevice.Description)
             End If
           Next oICaptureDevice
@@ -87,7 +87,7 @@ Public Class EthernetMonitor
         If sPcapVersion.Contains("(WpdPack)") Then sPcapVersion = sPcapVersion.Split(CChar("("))(0).Trim
 
         hLog.LogNormal("Info: VOIP: EthernetMonitor: Start(): WinPcap/Npcap library version: " & sPcapVersion & ".")
-        hLog.LogNormal("Info: VOIP: EthernetMonitor: Start(): SharpPcap library version: " & SharpPcap.Version.VersionString & ".")
+        hLog.LogNormal("Info: VOIP: EthernetMonitor: Start(): SharpPcap library version: " & Pcap.SharpPcapVersion.ToString & ".")
 
 
         Dim Assembly_PacketDotNet As System.Reflection.Assembly
@@ -110,6 +110,8 @@ Public Class EthernetMonitor
           End If
         End Try
 
+        ' Only Windows captures through the NPF service; elsewhere libpcap needs none.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
         Try
           ' When no service named NPF exists, creating the controller or reading Status throws.
           ' The catch treats that as not installed.
@@ -131,6 +133,7 @@ Public Class EthernetMonitor
           hLog.LogDebug("VOIP: Found " & AdapterCount.ToString & " usable Network Cards.")
           Exit Sub
         End Try
+        End If
 
         If oCaptureDeviceList Is Nothing OrElse oCaptureDeviceList.Count = 0 Then
           hLog.LogNormal("Info: VOIP: EthernetMonitor: Start(): No monitoring is possible as no Network Adapters can be found.  Waiting for Network Card to be installed.")
@@ -141,11 +144,11 @@ Public Class EthernetMonitor
 
           Dim iCardCount As Integer = 0
           For Each oICaptureDevice As ICaptureDevice In oCaptureDeviceList
-            If TypeOf oICaptureDevice Is WinPcap.WinPcapDevice Then
+            If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice Then
               ' WAN miniport adapters are counted but never monitored, so the total still matches
               ' what AdapterCountChangedSinceStartup compares against.
-              If Extensions.Caption(CType(oICaptureDevice, WinPcap.WinPcapDevice)).ToLower.Contains("wan miniport") Then
-                Dim sFriendlyDescription As String = Extensions.FriendlyDescription(CType(oICaptureDevice, WinPcap.WinPcapDevice))
+              If Extensions.Caption(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice)).ToLower.Contains("wan miniport") Then
+                Dim sFriendlyDescription As String = Extensions.FriendlyDescription(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice))
                 hLog.LogNormal("Info: VOIP: Ignoring '" & sFriendlyDescription & "' because it's probably not relevant.")
                 iCardCount += 1
               Else
@@ -153,16 +156,17 @@ Public Class EthernetMonitor
                 ' are names without the "\Device\NPF_" prefix, the same form AvailableDeviceNames
                 ' returns as keys.
                 If My.Settings.AdaptersSelected Is Nothing OrElse (My.Settings.AdaptersSelected IsNot Nothing AndAlso My.Settings.AdaptersSelected.Contains(oICaptureDevice.Name.Replace("\Device\NPF_", ""))) Then
-                  Dim oEthernetMonitorAdapter As New EthernetMonitorAdapter(CType(oICaptureDevice, WinPcap.WinPcapDevice))
-                  hLog.LogNormal("Info: VOIP: Monitoring " & oEthernetMonitorAdapter.FullDeviceDescription & ".")
                   Try
+                    Dim oEthernetMonitorAdapter As New EthernetMonitorAdapter(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice))
+                    hLog.LogNormal("Info: VOIP: Monitoring " & oEthernetMonitorAdapter.FullDeviceDescription & ".")
                     Adapters.Add(oEthernetMonitorAdapter)
                     iCardCount += 1
                   Catch ex As Exception
-                    ' The device could have been disconnected
+                    ' The device could have been disconnected, or capture is not allowed
+                    hLog.LogNormal("Info: VOIP: Unable to monitor " & oICaptureDevice.Name & ": " & ex.Message & ".")
                   End Try
                 Else
-                  Dim sFriendlyDescription As String = Extensions.FriendlyDescription(CType(oICaptureDevice, WinPcap.WinPcapDevice))
+                  Dim sFriendlyDescription As String = Extensions.FriendlyDescription(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice))
                   hLog.LogNormal("Info: VOIP: Ignoring '" & sFriendlyDescription & "' because it's configured as not active.")
                   iCardCount += 1
 
@@ -194,6 +198,10 @@ Public Class EthernetMonitor
       ' AdapterCount is 0 after any failure, which lets a later device count report a change.
       AdapterCount = 0
       hLog.LogDebug("VOIP: Found " & AdapterCount.ToString & " usable Network Cards.")
+    Finally
+      ' The SIPREC, CDC and Mitel listeners keep their calls in the one adapter, so without a card
+      ' that can be monitored an adapter without capture holds them.
+      If Adapters.Count = 0 Then Adapters.Add(New EthernetMonitorAdapter(Nothing))
     End Try
   End Sub
   Public Sub [Stop]()
@@ -252,9 +260,9 @@ Public Class EthernetMonitor
         ' WAN miniport.
         gAlarms.Clear("NoNICs")
         For Each oICaptureDevice As ICaptureDevice In oCaptureDeviceList.ToArray
-          If TypeOf oICaptureDevice Is WinPcap.WinPcapDevice Then
-            Dim sDeviceDescription As String = Extensions.FriendlyDescription(CType(oICaptureDevice, WinPcap.WinPcapDevice))
-            If Not Extensions.Caption(CType(oICaptureDevice, WinPcap.WinPcapDevice)).ToLower.Contains("wan miniport") Then
+          If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice Then
+            Dim sDeviceDescription As String = Extensions.FriendlyDescription(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice))
+            If Not Extensions.Caption(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice)).ToLower.Contains("wan miniport") Then
               Devices.Add(New KeyValuePair(Of String, String)(oICaptureDevice.Name.Replace("\Device\NPF_", ""), sDeviceDescription))
             End If
           End If

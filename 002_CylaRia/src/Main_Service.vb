@@ -29,7 +29,7 @@ Public Class Main_Service
 
             oMachineMonitor = New MachineMonitorClass : oMachineMonitor.Start()
             oRegistrations = New RegistrationsClass : oRegistrations.Start()
-            ' issue 6: oEthernetMonitor = New EthernetMonitor : oEthernetMonitor.Start()
+            oEthernetMonitor = New EthernetMonitor : oEthernetMonitor.Start()
             ' issue 5 (after sti-ready): register SystemTrayServerClass on the IPC channel here.
 
             ' issue 9: PostProcessClass, oUploadMonitor, ArchiveMonitorClass, oRequestUploadMonitor,
@@ -57,7 +57,7 @@ Public Class Main_Service
         If oRequestProcessMonitor IsNot Nothing Then oRequestProcessMonitor.Stop()
         ' issue 9: the queue workers stop here, in reverse order of their start.
         ' issue 5 (after sti-ready): unregister the IPC channel here.
-        ' issue 6: oEthernetMonitor.Stop()
+        If oEthernetMonitor IsNot Nothing Then oEthernetMonitor.Stop()
         If oRegistrations IsNot Nothing Then oRegistrations.Stop()
         If oMachineMonitor IsNot Nothing Then oMachineMonitor.Stop()
         hLog.LogNormal("Service stopped.")
@@ -86,12 +86,12 @@ Public Class Main_Service
     Friend Sub RestartCapture(bNeedsRemoveMitelIni As Boolean)
         hLog.LogNormal("Reconfiguring: restarting capture.")
         StopCapture()
-        ' issue 6: oEthernetMonitor.Stop()
+        oEthernetMonitor.Stop()
         If bNeedsRemoveMitelIni Then
             Dim sIniFile As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().GetModules()(0).FullyQualifiedName) + "\\cfg\misslConfig.ini"
             If IO.File.Exists(sIniFile) Then IO.File.Delete(sIniFile)
         End If
-        ' issue 6: oEthernetMonitor.Start()
+        oEthernetMonitor.Start()
         StartCapture()
     End Sub
 

@@ -18,11 +18,11 @@ Public Class SIPRECListner
         Try
 
             If oDecodedMessage Is Nothing Then Exit Sub
-            If oEthernetMonitor.caAdapters.Count <> 1 Then
+            If oEthernetMonitor.Adapters.Count <> 1 Then
                 hLog.LogNormal(StringTable.CachedString324())
                 Exit Sub
             End If
-            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.caAdapters.Item(0)
+            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.Adapters.Item(0)
 
             If TypeOf oDecodedMessage Is SipINVITEMessageClass Then
                 Dim oSipINVITEMessage As SipINVITEMessageClass = DirectCast(oDecodedMessage, SipINVITEMessageClass)
@@ -343,12 +343,12 @@ Public Class SIPRECListner
                 Exit Sub
             End If
 
-            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.caAdapters.Count = 0 Then
+            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.Adapters.Count = 0 Then
                 hLog.LogNormal("SIPRECListner.ProcessIncomingMessage """ & oSipINVITEMessage.CallID & StringTable.CachedString184())
                 Exit Sub
             End If
 
-            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.caAdapters.Item(0)
+            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.Adapters.Item(0)
 
             oCall = oEthernetMonitorAdapter.oPacketProcessor.oCalls.GetCallByID(oSipINVITEMessage.CallID)
             If oCall Is Nothing Then
@@ -667,11 +667,11 @@ Public Class SIPRECListner
 
             If oSipINVITEMessage Is Nothing Then Exit Sub
 
-            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.caAdapters.Count = 0 Then
+            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.Adapters.Count = 0 Then
                 hLog.LogNormal("SIPRECListner.ProcessIncomingMessage """ & oSipINVITEMessage.CallID & StringTable.CachedString184())
                 Exit Sub
             End If
-            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.caAdapters.Item(0)
+            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.Adapters.Item(0)
 
             oCall = oEthernetMonitorAdapter.oPacketProcessor.oCalls.GetCallByID(oSipINVITEMessage.CallID)
             If oCall Is Nothing Then
@@ -886,12 +886,12 @@ Public Class SIPRECListner
                 Exit Sub
             End If
 
-            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.caAdapters.Count = 0 Then
+            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.Adapters.Count = 0 Then
                 hLog.LogNormal("SIPRECListner.ProcessIncomingMessage """ & oSipINVITEMessage.CallID & StringTable.CachedString184())
                 Exit Sub
             End If
 
-            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.caAdapters.Item(0)
+            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.Adapters.Item(0)
             Dim sCiscoRefCi As String = String.Empty
             If oSipINVITEMessage.Headers.Contains("From") AndAlso oSipINVITEMessage.Headers.Item("From").ContainsElement("elementCiscoRemoteRef_ci") Then
                 sCiscoRefCi = oSipINVITEMessage.Headers.Item("From").GetElementValue("elementCiscoRemoteRef_ci")
@@ -1307,12 +1307,12 @@ Public Class SIPRECListner
                 Exit Sub
             End If
 
-            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.caAdapters.Count = 0 Then
+            If oEthernetMonitor Is Nothing OrElse oEthernetMonitor.Adapters.Count = 0 Then
                 hLog.LogNormal("SIPRECListner.ProcessIncomingMessage """ & oSipINVITEMessage.CallID & StringTable.CachedString184())
                 Exit Sub
             End If
 
-            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.caAdapters.Item(0)
+            Dim oEthernetMonitorAdapter As EthernetMonitorAdapter = oEthernetMonitor.Adapters.Item(0)
 
             Dim oCall As CallClass
             oCall = oEthernetMonitorAdapter.oPacketProcessor.oCalls.GetCallByID(oSipINVITEMessage.CallID)
