@@ -239,7 +239,7 @@ Public Class MGCPNotificationRequestMessageClass
             ' This check runs after the cursor check in the same pass. Any text element before
             ' the matching cursor element is ignored.
             If element.StartsWith(StringTable.GetString3604()) AndAlso bCursorPositionMatched = True Then
-                Return ExtractString(element, StringTable.CachedString89(), StringTable.CachedString89())
+                Return FindString(element, StringTable.CachedString89(), StringTable.CachedString89())
             End If
         Next
         Return String.Empty
@@ -270,9 +270,9 @@ Public Class MGCPNotificationRequestMessageClass
                     ' The element must have at least six comma-separated fields here. With
                     ' fewer, indexing throws, and this method has no handler.
                     If StringNumber = 1 Then
-                        Return ExtractString(doSubElements(4), StringTable.CachedString89(), StringTable.CachedString89()).Trim()
+                        Return FindString(doSubElements(4), StringTable.CachedString89(), StringTable.CachedString89()).Trim()
                     ElseIf StringNumber = 2 Then
-                        Return ExtractString(doSubElements(5), StringTable.CachedString89(), StringTable.CachedString89()).Trim()
+                        Return FindString(doSubElements(5), StringTable.CachedString89(), StringTable.CachedString89()).Trim()
                     End If
                 End If
             End If
@@ -295,7 +295,7 @@ Public Class MGCPNotificationRequestMessageClass
         For Each element In doElements
 
             If element.StartsWith(StringTable.GetString3606() & x1 & StringTable.CachedString97() & y1 & StringTable.CachedString97() & x2 & StringTable.CachedString97() & y2) Then
-                Return ExtractString(element, StringTable.CachedString89(), StringTable.CachedString89())
+                Return FindString(element, StringTable.CachedString89(), StringTable.CachedString89())
             End If
 
         Next
@@ -488,9 +488,9 @@ Public Class MGCPNotificationRequestMessageClass
 
         For Each element In doElements
 
-            ' Only elements with the text prefix are read. ExtractString is given the same
+            ' Only elements with the text prefix are read. FindString is given the same
             ' delimiter for its start and end.
-            If element.StartsWith(StringTable.GetString3604()) AndAlso ExtractString(element, StringTable.CachedString89(), StringTable.CachedString89()) = sText Then
+            If element.StartsWith(StringTable.GetString3604()) AndAlso FindString(element, StringTable.CachedString89(), StringTable.CachedString89()) = sText Then
                 Return True
             End If
 

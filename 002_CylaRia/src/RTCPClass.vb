@@ -386,7 +386,7 @@ Public Module RTCPModule
         Try
             '     Create string
             '     Insert into ethernet packet
-            Dim oPacket As New PacketDotNet.EthernetPacket(mNetworkDevice.MacAddress, mNetworkDevice.MacAddress, PacketDotNet.EthernetPacketType.IPv4)
+            Dim oPacket As New PacketDotNet.EthernetPacket(mNetworkDevice.MacAddress, mNetworkDevice.MacAddress, PacketDotNet.EthernetType.IPv4)
             Dim oIPPacket As New PacketDotNet.IPv4Packet(System.Net.IPAddress.Parse(Main.oMachineMonitor.SIPRECEndpointIPAddress), System.Net.IPAddress.Parse(Main.oMachineMonitor.SIPRECEndpointIPAddress))
             Dim oUDPPacket As New PacketDotNet.UdpPacket(1000, 1000)
 
