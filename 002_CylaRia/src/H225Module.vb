@@ -65,7 +65,7 @@ Public Module H225Module
             Return iValue
         End Function
         Public Sub Align()
-            mBit = (mBit + 7) \ 8 * 8
+            mBit = ((mBit + 7) \ 8) * 8
         End Sub
         ''' <summary>
         ''' An aligned length determinant (one byte, or two with the top bit set) and that many
