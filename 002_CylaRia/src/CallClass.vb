@@ -18,7 +18,7 @@ Imports App.Text
     ''' <summary>
     ''' This recorder's own identifier of the call (the SIP To-tag of its answers and the record's id).
     ''' </summary>
-    Public Property UniqueID As String = Guid.NewGuid.ToString("N")
+    Public Property UniqueID As String = System.Guid.NewGuid.ToString("N")
     Public Property StartDateTimeUTC As Date = Date.UtcNow
     Public Property ConnectedDateTimeUTC As Date = Date.MinValue
     Public Property UsingRFC2833 As Boolean = False

@@ -95,8 +95,8 @@ Public Class EthernetMonitor
         hLog.LogNormal("Info: VOIP: EthernetMonitor: Start(): PacketDotNet library version: " & Assembly_PacketDotNet.GetName.Version.ToString & ".")
 
         ' The WMI monitor must run before Extensions.Caption and FriendlyDescription are called
-        ' below, or they throw.
-        oWMIMonitor.Start()
+        ' below, or they throw. There is WMI only on Windows; elsewhere they need none.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then oWMIMonitor.Start()
 
         Dim oCaptureDeviceList As CaptureDeviceList = Nothing
         Try
