@@ -364,7 +364,7 @@ namespace MitelOIGEngine
 
                 System.Uri baseAddr = new System.Uri(eventAddress);
 
-                ServiceHost selfServiceHost = new ServiceHost(advEventHandler.GetType(), baseAddr);
+                ServiceHost selfServiceHost = new ServiceHost(IsAdvancedHandler ? advEventHandler.GetType() : typeof(BasicEventHandler), baseAddr);
 
                 if (IsAdvancedHandler == true)
                 {
@@ -376,7 +376,6 @@ namespace MitelOIGEngine
                 }
 
                 var smb = new System.ServiceModel.Description.ServiceMetadataBehavior();
-                smb.MetadataExporter.PolicyVersion = System.ServiceModel.Description.PolicyVersion.Policy15;
 
                 var sdb = selfServiceHost.Description.Behaviors.Find<System.ServiceModel.Description.ServiceDebugBehavior>();
                 if (null == sdb) selfServiceHost.Description.Behaviors.Add(new System.ServiceModel.Description.ServiceDebugBehavior() { IncludeExceptionDetailInFaults = true });
