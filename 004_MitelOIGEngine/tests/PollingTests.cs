@@ -24,7 +24,7 @@ namespace MitelOIGEngine.Tests
             Assert.False(controller.stopMonitorPhone(objectId));
             oig.Call("4001", "4002");
             oig.Call("4003", "4004");
-            Oig.From("4003", 3);
+            Assert.Equal(3, Oig.From("4003", 3).Length);
             Assert.Equal(3, Oig.From("4001", 3).Length);
         }
 

@@ -194,7 +194,7 @@ namespace MitelOIG
                 {
                     stream.AuthenticateAsServer(certificate, false, SslProtocols.Tls12, false);
                     var head = new StringBuilder();
-                    while (!head.ToString().EndsWith("\r\n\r\n")) head.Append((char)stream.ReadByte());
+                    for (int b; !head.ToString().EndsWith("\r\n\r\n") && (b = stream.ReadByte()) >= 0;) head.Append((char)b);
                     var lines = head.ToString().Split(new[] { "\r\n" }, StringSplitOptions.None);
                     string path = lines[0].Split(' ')[1];
                     var length = lines.Where(l => l.StartsWith("Content-Length:", StringComparison.OrdinalIgnoreCase)).Select(l => int.Parse(l.Substring(15))).FirstOrDefault();
