@@ -389,6 +389,72 @@ Public NotInheritable Class CallRecordDocumentClass
 
     End Sub
 
+    ''' <summary>
+    ''' Reads a record that Save wrote. Filename becomes the record's own file, beside which its audio
+    ''' files lie.
+    ''' </summary>
+    Public Sub Load(ByVal sFilename As String)
+
+        Try
+
+            Me.Filename = sFilename
+
+            Dim oDocument As New XmlDocument()
+            oDocument.Load(sFilename)
+            Dim oCall As XmlNode = oDocument.SelectSingleNode("call")
+            If oCall Is Nothing Then
+                Throw New Exception("call not found")
+            End If
+
+            If oCall.Attributes("id") IsNot Nothing Then Me.CallID = oCall.Attributes("id").Value
+            If oCall.Attributes("voipcallid") IsNot Nothing Then Me.VoIPCallID = oCall.Attributes("voipcallid").Value
+            Me.StartDateTimeUTC = Date.ParseExact(oCall.Attributes("startdatetimeutc").Value, "yyyy-MM-dd, H:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AssumeUniversal Or System.Globalization.DateTimeStyles.AdjustToUniversal)
+            Me.DurationSec = CInt(oCall.Attributes("durationsec").Value)
+
+            Me.Caller.Load(oCall.SelectSingleNode("caller"))
+            Me.Destination.Load(oCall.SelectSingleNode("destination"))
+            Me.Diversion.Load(oCall.SelectSingleNode("diversion"))
+
+            If oCall.SelectSingleNode("processed") IsNot Nothing Then
+                Me.ProcessedAudioFilename = oCall.SelectSingleNode("processed").Attributes("filename").Value
+            End If
+
+        Catch ex As Exception
+            hLog.LogNormal("CallRecordDocumentClass::Load(). Exception, " & ex.Message & ". " & ex.StackTrace & ".")
+            Throw
+
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the record's file and the audio files it names beside it, those that exist.
+    ''' </summary>
+    Public Sub Delete()
+
+        Try
+
+            If Me.Filename.Length = 0 Then Return
+
+            Dim sFolder As String = System.IO.Path.GetDirectoryName(Me.Filename)
+            Dim lFiles As New List(Of String) From {Me.Filename}
+            If Me.ProcessedAudioFilename.Length > 0 Then lFiles.Add(System.IO.Path.Combine(sFolder, Me.ProcessedAudioFilename))
+            For Each sAudioFilename As String In Me.Caller.AudioFilenames.Concat(Me.Destination.AudioFilenames)
+                lFiles.Add(System.IO.Path.Combine(sFolder, sAudioFilename))
+            Next
+
+            For Each sFile As String In lFiles
+                If System.IO.File.Exists(sFile) Then System.IO.File.Delete(sFile)
+            Next
+
+        Catch ex As Exception
+            hLog.LogNormal("CallRecordDocumentClass::Delete(). Exception, " & ex.Message & ". " & ex.StackTrace & ".")
+            Throw
+
+        End Try
+
+    End Sub
+
     <Serializable> _
     Public NotInheritable Class PartyClass
 

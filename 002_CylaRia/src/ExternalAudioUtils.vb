@@ -150,7 +150,7 @@ Module ExternalAudioUtils
                     sFFMpegFileName = gApplicationPath & "\Audio Processors\ffmpeg\bin\ffmpeg.exe"
                     sCommand = " -f s16le -ar 8000 -ac 1  -i """ & InputAudioFilename & """ """ & OutputAudioFilename & """ "
 
-                Case ".mulaw" ' *****************************  mulaw
+                Case ".mulaw", ".ulaw" ' *****************************  mulaw
                     ConvertMulawAudioFileTo8K16BitLinearPCMWavOptimized(InputAudioFilename, OutputAudioFilename)
                     Return
 
@@ -424,15 +424,15 @@ Module ExternalAudioUtils
                     ' --cbr with -b 128 or -b 96 gives a constant bitrate in kbps, chosen by the
                     ' AudioBitrateHigh setting. --resample 16 outputs 16 kHz, and --lowpass 6.5
                     ' cuts above 6.5 kHz.
-                    sCommand = " --mp3input --cbr -b 128 --resample 16 --lowpass 6.5 "
+                    sCommand = " --cbr -b 128 --resample 16 --lowpass 6.5 "
                 Else
-                    sCommand = " --mp3input --cbr -b 96 --resample 16 --lowpass 6.5 "
+                    sCommand = " --cbr -b 96 --resample 16 --lowpass 6.5 "
                 End If
             ElseIf (WavFile.Channels = 2) Then
                 If (Global.Aliasing.SettingsAccess.Settings.AudioBitrateHigh = True) Then
-                    sCommand = " --mp3input --cbr -b 128 --resample 16 --lowpass 6.5 -m m "  '' -m m forces to a mono audio file
+                    sCommand = " --cbr -b 128 --resample 16 --lowpass 6.5 -m m "  '' -m m forces to a mono audio file
                 Else
-                    sCommand = " --mp3input --cbr -b 96 --resample 16 --lowpass 6.5 -m m "   '' -m m forces to a mono audio file
+                    sCommand = " --cbr -b 96 --resample 16 --lowpass 6.5 -m m "   '' -m m forces to a mono audio file
                 End If
             Else
                 Throw New Exception("Unsupported number of audio channels: " & WavFile.Channels.ToString)
@@ -869,7 +869,7 @@ Module ExternalAudioUtils
                 Throw New Exception("Invalid Input Audio filename.")
             End If
 
-            If (Path.GetExtension(InputAudioFilename).ToLower.Equals(".mulaw") = False) Then
+            If (Path.GetExtension(InputAudioFilename).ToLower.Equals(".mulaw") = False AndAlso Path.GetExtension(InputAudioFilename).ToLower.Equals(".ulaw") = False) Then
                 Throw New Exception("Audio File should be of Mulaw type.")
             End If
 

@@ -1,0 +1,52 @@
+''' <summary>
+''' Helpers shared by the service's workers.
+''' </summary>
+Public Module UtilitiesModule
+
+    ' Monthly local archives (ArchiveMonitorClass): a zip, its HTML index and its log beside it.
+    Public Const ARCHIVE_FILE_EXTENSION As String = ".zip"
+    Public Const ARCHIVE_METADATA_FILE_EXTENSION As String = ".html"
+    Public Const ARCHIVE_LOG_FILE_EXTENSION As String = ".log"
+    Public Const ARCHIVE_TEMPORARY_FILE_EXTENSION As String = ".tmp"
+    Public Const ARCHIVE_TEMPORARY_METADATA_FILE_EXTENSION As String = "-missed.html"
+    Public Const ARCHIVE_TEMPORARY_LOG_FILE_EXTENSION As String = "-missed.log"
+    Public Const ARCHIVE_MISSED_RENAME_EXTENSION As String = "-missed.zip"
+    Public Const ARCHIVE_DIRECTORY_SLASH As String = "/"
+
+    ' Message of the exception that WebHelper throws when it gives up a request because the service stops.
+    Public Const EXCEPTION_UPLOAD_IN_PROGRESS_ABORT As String = "Upload aborted, the request upload monitor is stopping."
+
+    ''' <summary>
+    ''' Clock of the first processor in GHz: Linux tells it in /proc/cpuinfo, Windows in the registry.
+    ''' </summary>
+    Public Function GetCPUSpeedGhz() As Decimal
+        If IO.File.Exists("/proc/cpuinfo") Then
+            For Each sLine As String In IO.File.ReadAllLines("/proc/cpuinfo")
+                If sLine.StartsWith("cpu MHz") Then Return Decimal.Parse(sLine.Split(":"c)(1).Trim(), Globalization.CultureInfo.InvariantCulture) / 1000D
+            Next
+        End If
+        Return CDec(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\HARDWARE\DESCRIPTION\System\CentralProcessor\0", "~MHz", 0)) / 1000D
+    End Function
+
+    ''' <summary>
+    ''' True while another writer still holds the file open, so that it cannot be opened exclusively.
+    ''' </summary>
+    Public Function FileInUse(ByVal sFilename As String) As Boolean
+        Try
+            Using oStream As New IO.FileStream(sFilename, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+            End Using
+            Return False
+        Catch ex As IO.IOException
+            Return True
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The text with its first letter in upper case, e.g. "december 2026" gives "December 2026".
+    ''' </summary>
+    Public Function FirstLetterCapital(ByVal sText As String) As String
+        If String.IsNullOrEmpty(sText) Then Return sText
+        Return Char.ToUpper(sText(0)) & sText.Substring(1)
+    End Function
+
+End Module
