@@ -7,6 +7,11 @@ Public Class Main_Service
     Inherits System.ServiceProcess.ServiceBase
 
     Private oHardDriveMonitor As HardDriveMonitorClass = Nothing
+    Private oPostProcess As PostProcessClass = Nothing
+    Private oArchiveMonitor As ArchiveMonitorClass = Nothing
+    Private oRecordingNodeSettingsMonitor As RecordingNodeSettingsMonitorClass = Nothing
+    Private oFirewallMonitor As FirewallMonitorClass = Nothing
+    Private oHandsetMonitor As HandsetMonitorClass = Nothing
 
     Public Sub New()
         ServiceName = "CylaRia"
@@ -32,12 +37,17 @@ Public Class Main_Service
             ' issue 6: oEthernetMonitor = New EthernetMonitor : oEthernetMonitor.Start()
             ' issue 5 (after sti-ready): register SystemTrayServerClass on the IPC channel here.
 
-            ' issue 9: PostProcessClass, oUploadMonitor, ArchiveMonitorClass, oRequestUploadMonitor,
-            '          ServerRequestDownloadMonitorClass and RecordingNodeSettingsMonitorClass start here.
+            ' The request upload monitor comes first: uploads give up once it is gone or stopping.
+            oRequestUploadMonitor = New ServerRequestUploadMonitorClass : oRequestUploadMonitor.Start()
+            oPostProcess = New PostProcessClass : oPostProcess.Start()
+            oUploadMonitor = New UploadMonitorClass : oUploadMonitor.Start()
+            oArchiveMonitor = New ArchiveMonitorClass : oArchiveMonitor.Start()
+            ' ServerRequestDownloadMonitorClass starts here once Aliasing/MiscFunctionsClasses.vb compiles.
+            oRecordingNodeSettingsMonitor = New RecordingNodeSettingsMonitorClass : oRecordingNodeSettingsMonitor.Start()
             oRequestProcessMonitor = New RequestProcessMonitorClass : oRequestProcessMonitor.Start()
 
             oHardDriveMonitor = New HardDriveMonitorClass : oHardDriveMonitor.Start()
-            ' issue 9: FirewallMonitorClass (DecoderSupportModule.vb) starts here.
+            oFirewallMonitor = New FirewallMonitorClass : oFirewallMonitor.Start()
             ' issue 7/9: WiresharkMonitorClass (Aliasing/MiscFunctionsClasses.vb) starts here.
             oReconfigureMonitor = New ReconfigureMonitorClass : oReconfigureMonitor.Start()
 
@@ -53,9 +63,15 @@ Public Class Main_Service
         hLog.LogNormal("Service stopping.")
         StopCapture()
         If oReconfigureMonitor IsNot Nothing Then oReconfigureMonitor.Stop()
+        If oFirewallMonitor IsNot Nothing Then oFirewallMonitor.Stop()
         If oHardDriveMonitor IsNot Nothing Then oHardDriveMonitor.Stop()
         If oRequestProcessMonitor IsNot Nothing Then oRequestProcessMonitor.Stop()
-        ' issue 9: the queue workers stop here, in reverse order of their start.
+        ' The request upload monitor stops first, so that uploads in progress give up.
+        If oRequestUploadMonitor IsNot Nothing Then oRequestUploadMonitor.Stop()
+        If oRecordingNodeSettingsMonitor IsNot Nothing Then oRecordingNodeSettingsMonitor.Stop()
+        If oArchiveMonitor IsNot Nothing Then oArchiveMonitor.Stop()
+        If oUploadMonitor IsNot Nothing Then oUploadMonitor.Stop()
+        If oPostProcess IsNot Nothing Then oPostProcess.Stop()
         ' issue 5 (after sti-ready): unregister the IPC channel here.
         ' issue 6: oEthernetMonitor.Stop()
         If oRegistrations IsNot Nothing Then oRegistrations.Stop()
@@ -73,13 +89,14 @@ Public Class Main_Service
     Private Sub StartCapture()
         ' issue 7: SIPRECManager when SIPRECUDPPort, SIPRECTLSPort or SIPRECTCPPort is set.
         ' issue 10: NetSapiensListnerClass (it checks NetsapiensEndpointListenURL itself) and oTAPIListner.
-        ' issue 9: HandsetMonitorClass (it fills gEnabledHandset for the Mitel worker).
+        oHandsetMonitor = New HandsetMonitorClass : oHandsetMonitor.Start()
         ' issue 10: MiSslTunnelWorkerClass when MitelTunnelIPAddress is set, then MiSRCWorkerClass when the
         '           OIG settings (ICPAddress, OIGAddress) are set.
     End Sub
 
     Private Sub StopCapture()
-        ' issue 10: MiSRCWorkerClass and MiSslTunnelWorkerClass stop here; issue 9: HandsetMonitorClass.
+        ' issue 10: MiSRCWorkerClass and MiSslTunnelWorkerClass stop here.
+        If oHandsetMonitor IsNot Nothing Then oHandsetMonitor.Stop()
         ' issue 10: oTAPIListner and NetSapiensListnerClass stop here; issue 7: SIPRECManager.
     End Sub
 

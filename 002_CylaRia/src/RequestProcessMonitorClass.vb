@@ -46,7 +46,6 @@ Public Class RequestProcessMonitorClass
     End Sub
 
     Private Sub ProcessRequests()
-        ' issue 9: run each task that PelvoLioConnection.RecordingNodeTasksRetrieve stored and write its
-        ' RecordingNodeTaskResultClass file into "Requests\Request Results\".
+        RecordingNodeTaskResultClass.ProcessPendingRequests()
     End Sub
 End Class

@@ -47,7 +47,6 @@ Public Module UtilitiesModule
         Return sSign & sText
     End Function
 
-
     ' Monthly local archives (ArchiveMonitorClass): a zip, its HTML index and its log beside it.
     Public Const ARCHIVE_FILE_EXTENSION As String = ".zip"
     Public Const ARCHIVE_METADATA_FILE_EXTENSION As String = ".html"
