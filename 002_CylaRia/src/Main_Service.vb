@@ -37,6 +37,10 @@ Public Class Main_Service
             ' issue 6: oEthernetMonitor = New EthernetMonitor : oEthernetMonitor.Start()
             ' issue 5 (after sti-ready): register SystemTrayServerClass on the IPC channel here.
 
+            ' The queues: post-processing, upload, and the local archive queue that the upload monitor counts.
+            For Each sQueue As String In {App.Text.StringTable.LocalizedString2525(), App.Text.StringTable.LocalizedString2330(), App.Text.StringTable.CachedString64()}
+                IO.Directory.CreateDirectory(gApplicationPath & sQueue)
+            Next
             ' The request upload monitor comes first: uploads give up once it is gone or stopping.
             oRequestUploadMonitor = New ServerRequestUploadMonitorClass : oRequestUploadMonitor.Start()
             oPostProcess = New PostProcessClass : oPostProcess.Start()

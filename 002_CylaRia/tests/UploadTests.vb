@@ -1,0 +1,237 @@
+Imports System.IO
+Imports App.Text
+Imports Newtonsoft.Json.Linq
+Imports Xunit
+
+''' <summary>
+''' The service against the vendor API's stand-in (stubs/PelvoLioApi) on loopback, with the
+''' upload account set: calls written into the post-process queue as a call model writes them.
+''' </summary>
+Public MustInherit Class ApiTestBase
+    Inherits ServiceTestBase
+
+    Protected Const Domain As String = "example.test", Username As String = "recorder", Password As String = "secret"
+    Protected Shared ReadOnly ApiData As String = Path.Combine(Path.GetTempPath(), "CylaRiaApiTests-" & Guid.NewGuid.ToString("N"))
+    Private Shared oApi As PelvoLioApi.ApiServer = Nothing
+    Protected Shared ReadOnly AppFolder As String = Path.GetDirectoryName(GetType(Main_Service).Assembly.Location) & Path.DirectorySeparatorChar
+    Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests")
+
+    Protected Sub New()
+        If oApi Is Nothing Then
+            oApi = New PelvoLioApi.ApiServer(ApiData)
+            oApi.AddAccount(Username & "@" & Domain, Password)
+            oApi.Start()
+        End If
+        Settings.UploadDomainName = Domain
+        Settings.UploadUsername = Username
+        Settings.UploadPassword = Password
+        Settings.ArchiveLocalPath = ArchiveFolder
+        For Each sFolder In {PostProcessQueue, UploadQueue, AppFolder & "Archives", ArchiveFolder, ResultsFolder, AppFolder & StringTable.LazyString1525()}
+            If Directory.Exists(sFolder) Then Directory.Delete(sFolder, True)
+        Next
+        Directory.CreateDirectory(ArchiveFolder)
+        Chilkat.Zip.AcceptUnlockForTests(False)
+        File.Delete(AppFolder & "enabled.handsets")
+        ' The service reads the archive path through a 5 s cache.
+        WaitFor(Function() GetArchiveLocalPath() = ArchiveFolder, 6)
+    End Sub
+
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
+        File.Delete(AppFolder & "enabled.handsets")
+    End Sub
+
+    Protected Shared ReadOnly Property PostProcessQueue As String = AppFolder & StringTable.LocalizedString2525()
+    Protected Shared ReadOnly Property UploadQueue As String = AppFolder & StringTable.LocalizedString2330()
+    Protected Shared ReadOnly Property ResultsFolder As String = AppFolder & "Requests\Request Results\"
+
+    ''' <summary>What the stand-in keeps for the account: a call's record, or a stored document.</summary>
+    Protected Shared Function StoredCall(sCallID As String) As String
+        Return Path.Combine(ApiData, Username & "@" & Domain, "calls", sCallID & ".json")
+    End Function
+
+    Protected Shared Function StoredDocument(sPath As String) As String
+        Return Path.Combine(ApiData, Username & "@" & Domain, "documents", sPath.Replace("/", "_"))
+    End Function
+
+    ''' <summary>Gives the stand-in a document, as the vendor's own side would.</summary>
+    Protected Shared Sub GiveApi(sMethod As String, sPath As String, sJson As String)
+        Dim oClient As New Net.WebClient
+        oClient.Credentials = Nothing
+        oClient.Headers("Authorization") = "Basic " & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Username & "@" & Domain & ":" & Password))
+        oClient.UploadString(PelvoLioConnection.API_BASE_URI & sPath, sMethod, sJson)
+    End Sub
+
+    ''' <summary>A processed call as the post-processor leaves it in the upload queue: the record and its encrypted audio.</summary>
+    Protected Shared Function WriteProcessedCall(sCallID As String) As Byte()
+        Directory.CreateDirectory(UploadQueue)
+        Dim bAudio As Byte() = Text.Encoding.ASCII.GetBytes("ID3 audio of " & sCallID)
+        File.WriteAllBytes(Path.Combine(UploadQueue, sCallID & ".plain"), bAudio)
+        EncryptionUtilitiesModule.EncryptFile(Path.Combine(UploadQueue, sCallID & ".plain"), Path.Combine(UploadQueue, sCallID & ".mp3"))
+        File.Delete(Path.Combine(UploadQueue, sCallID & ".plain"))
+        Dim oRecord As New CallRecordDocumentClass With {.CallID = sCallID, .StartDateTimeUTC = New Date(2026, 12, 15, 9, 30, 0, DateTimeKind.Utc), .DurationSec = 2, .ProcessedAudioFilename = sCallID & ".mp3"}
+        oRecord.Caller.PhoneNumber = "201" : oRecord.Caller.Name = "Alice"
+        oRecord.Destination.PhoneNumber = "5550100"
+        oRecord.Caller.Keypresses.Add(New CallRecordDocumentClass.KeypressClass(1500, "5"))
+        oRecord.Save(Path.Combine(UploadQueue, StringTable.CachedString67()))
+        Return bAudio
+    End Function
+End Class
+
+Public Class UploadTests
+    Inherits ApiTestBase
+
+    <Fact>
+    Public Sub ProcessedCallIsUploadedThenQueuedForTheLocalArchive()
+        Service.StartService()
+        Dim bAudio As Byte() = WriteProcessedCall("call-1")
+        oUploadMonitor.NewRecords = True
+
+        Assert.True(WaitFor(Function() Directory.Exists(AppFolder & "Archives") AndAlso Directory.GetFiles(AppFolder & "Archives", "CallRecord*.xml").Length = 1, 15), "the uploaded record goes to the archive queue")
+        Dim oStored As JObject = JObject.Parse(File.ReadAllText(StoredCall("call-1")))
+        Assert.Equal("201", CStr(oStored("caller")("PhoneNumber")))
+        Assert.Equal("5", CStr(oStored("caller")("Keypresses")(0)("Key")))
+        Assert.Equal(bAudio, File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(StoredCall("call-1")), "call-1-call-1.mp3")))
+        Assert.Empty(Directory.GetFiles(UploadQueue))
+
+        Dim oArchived As New CallRecordDocumentClass
+        oArchived.Load(Directory.GetFiles(AppFolder & "Archives", "CallRecord*.xml")(0))
+        Assert.Equal(bAudio, EncryptionUtilitiesModule.DecryptFile(Path.Combine(AppFolder & "Archives", oArchived.ProcessedAudioFilename)))
+    End Sub
+
+    <Fact>
+    Public Sub CallTheServerAlreadyHoldsIsDeleted()
+        Service.StartService()
+        WriteProcessedCall("call-2")
+        oUploadMonitor.NewRecords = True
+        Assert.True(WaitFor(Function() Directory.Exists(AppFolder & "Archives") AndAlso Directory.GetFiles(AppFolder & "Archives", "CallRecord*.xml").Length = 1, 15))
+
+        WriteProcessedCall("call-2")
+        oUploadMonitor.mForceupload = True
+        Assert.True(WaitFor(Function() Directory.GetFiles(UploadQueue).Length = 0, 15), "not stored in the account: deleted")
+        Assert.Single(Directory.GetFiles(AppFolder & "Archives", "CallRecord*.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub OutsideTheUploadWindowTheCallWaitsAndCountsAsPending()
+        Settings.UploadTimeStart = Date.Now.AddHours(2).ToString("HH:mm:ss")
+        Settings.UploadTimeStop = Date.Now.AddHours(3).ToString("HH:mm:ss")
+        Service.StartService()
+        WriteProcessedCall("call-3")
+        oUploadMonitor.NewRecords = True
+
+        Assert.True(WaitFor(Function() oUploadMonitor.UploadsPending = 1, 15), "the processed call counts as pending")
+        Threading.Thread.Sleep(1000)
+        Assert.False(File.Exists(StoredCall("call-3")))
+        Assert.Single(Directory.GetFiles(UploadQueue, StringTable.CachedString67()))
+    End Sub
+
+    <Fact>
+    Public Sub WrongCredentialsRaiseTheUploadAlarmAndKeepTheCall()
+        Settings.UploadPassword = "wrong"
+        Service.StartService()
+        WriteProcessedCall("call-4")
+        oUploadMonitor.NewRecords = True
+
+        Assert.True(WaitFor(Function() gAlarms.GetHighestPriorityActive() IsNot Nothing AndAlso gAlarms.GetHighestPriorityActive().Name = StringTable.UploadAlarmKey(), 15))
+        Assert.Contains("401", gAlarms.GetHighestPriorityActive().Description)
+        Assert.Single(Directory.GetFiles(UploadQueue, StringTable.CachedString67()))
+        Assert.False(File.Exists(StoredCall("call-4")))
+    End Sub
+End Class
+
+Public Class ServerTests
+    Inherits ApiTestBase
+
+    <Fact>
+    Public Sub HandsetListFromTheServerFillsEnabledHandsetsAndItsFile()
+        GiveApi("PUT", "/handsets", "[{""m_enabledhandset"":[""201"",""202""]},{""m_enabledhandset"":[""203""]}]")
+        Service.StartService()
+
+        Assert.True(WaitFor(Function() gEnabledHandset.Count = 3, 15))
+        Assert.Equal({"201", "202", "203"}, File.ReadAllText(AppFolder & "enabled.handsets").Split(","c).OrderBy(Function(s) s).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TaskFromTheServerRunsAndItsFilesAreUploaded()
+        Service.StartService()
+        Dim sNode As String = "/recordingnodes/" & gMachineSid
+        GiveApi("POST", sNode & "/tasks", "{""type"":""logs""}")
+
+        ' As ServerRequestDownloadMonitorClass does: its Start makes the requests folder, its thread fetches.
+        Directory.CreateDirectory(AppFolder & StringTable.LazyString1525())
+        PelvoLioConnection.RecordingNodeTasksRetrieve(TimeSpan.FromSeconds(5))
+        oRequestProcessMonitor.RequestForceCheck = True
+
+        Dim sTaskFolder As String = Path.Combine(ApiData, Username & "@" & Domain, "documents")
+        Assert.True(WaitFor(Function() Directory.Exists(sTaskFolder) AndAlso Directory.GetFiles(sTaskFolder, "recordingnodes_*_tasks_*_files_*Service.txt").Length = 1, 20), "the service log is uploaded for the task")
+        Assert.True(WaitFor(Function() Directory.GetFiles(ResultsFolder).Length = 0), "the result and its copies are removed once uploaded")
+    End Sub
+End Class
+
+Public Class ArchiveTests
+    Inherits ApiTestBase
+
+    ''' <summary>An uploaded call as the upload monitor leaves it in the archive queue: record and audio.</summary>
+    Private Sub QueueUploadedCall()
+        Directory.CreateDirectory(AppFolder & "Archives")
+        Dim oRecord As New CallRecordDocumentClass With {.CallID = "call-5", .StartDateTimeUTC = New Date(2026, 12, 15, 12, 0, 0, DateTimeKind.Utc), .DurationSec = 42, .ProcessedAudioFilename = "call-5.mp3"}
+        oRecord.Caller.PhoneNumber = "201"
+        File.WriteAllBytes(Path.Combine(AppFolder & "Archives", "call-5.mp3"), New Byte(999) {})
+        oRecord.Save(Path.Combine(AppFolder & "Archives", "CallRecord5.xml"))
+        Service.StartService()
+    End Sub
+
+    <Fact>
+    Public Sub UploadedCallGoesIntoTheMonthArchiveWithIndexAndLog()
+        Chilkat.Zip.AcceptUnlockForTests(True)
+        QueueUploadedCall()
+
+        Dim sMonth As String = Path.Combine(ArchiveFolder, Date.Now.Year.ToString("0000") & "-" & FirstLetterCapital(Date.Now.ToString("Y").ToLower))
+        Assert.True(WaitFor(Function() Directory.GetFiles(AppFolder & "Archives").Length = 0, 15), "the archive monitor takes the record")
+        Using oZip = IO.Compression.ZipFile.OpenRead(sMonth & ".zip")
+            Assert.Single(oZip.Entries, Function(e) e.FullName = "2026/12/15/call-5.mp3")
+        End Using
+        Assert.Contains("201", File.ReadAllText(sMonth & ".html"))
+        Assert.Contains("2026-12-15", File.ReadAllText(sMonth & ".log"))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutUnlockTheArchiveMonitorLogsTheRefusalAndKeepsTheRecord()
+        QueueUploadedCall()
+        Assert.True(WaitFor(Function() LogText("*Archive.txt").Contains("Invalid zip component serial number"), 15))
+        Assert.Single(Directory.GetFiles(AppFolder & "Archives", "CallRecord*.xml"))
+    End Sub
+
+    Private Function LogText(sPattern As String) As String
+        Dim sText As String = String.Empty
+        For Each sFile In Directory.GetFiles(LogFolder, sPattern, SearchOption.AllDirectories)
+            Using oReader As New StreamReader(New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                sText &= oReader.ReadToEnd
+            End Using
+        Next
+        Return sText
+    End Function
+End Class
+
+Public Class PostProcessTests
+    Inherits ServiceTestBase
+
+    ''' <summary>
+    ''' The in-process G.711 step of the post-processor. The WAV header's chunk tags are entries of
+    ''' the hidden-string table, so the file starts with their tokens; the samples follow it.
+    ''' </summary>
+    <Fact>
+    Public Sub ALawAudioIsDecodedToLinearSamplesBehindTheTableHeader()
+        Service.StartService()
+        Dim sAudio As String = Path.Combine(LogFolder, "party.alaw")
+        File.WriteAllBytes(sAudio, {&HD5, &H55, &HAA, &H2A})
+
+        ConvertAudioFileTo8K16BitLinearPCMWav(sAudio, Path.Combine(LogFolder, "party.wav"))
+
+        Dim bWav As Byte() = File.ReadAllBytes(Path.Combine(LogFolder, "party.wav"))
+        Assert.StartsWith(StringTable.GetString2569(), Text.Encoding.ASCII.GetString(bWav))
+        Dim oSamples = Enumerable.Range(0, 4).Select(Function(i) BitConverter.ToInt16(bWav, bWav.Length - 8 + 2 * i))
+        Assert.Equal(New Short() {8, -8, 32256, -32256}, oSamples.ToArray())
+    End Sub
+End Class
