@@ -13,19 +13,23 @@ Public Class EthernetMonitorAdapter
     Public ReadOnly Property NetworkDeviceDescription As String = String.Empty
     Public ReadOnly Property FullDeviceDescription As String = "no network card"
 
-    ''' <summary>
-    ''' Opens the device (promiscuous, with the LANPacketFilter setting on a network card) and starts
-    ''' capturing; throws when the device cannot be opened.
-    ''' </summary>
     Public Sub New(oDevice As ICaptureDevice)
         mDevice = oDevice
         If oDevice Is Nothing Then Exit Sub
         NetworkDeviceDescription = oDevice.Description
         FullDeviceDescription = oDevice.Name & If(String.IsNullOrEmpty(oDevice.Description), "", " (" & oDevice.Description & ")")
-        AddHandler oDevice.OnPacketArrival, PacketArrivalHandler(Me)
-        oDevice.Open(DeviceModes.Promiscuous, 1000)
-        If TypeOf oDevice Is LibPcap.LibPcapLiveDevice AndAlso My.Settings.LANPacketFilter.Length > 0 Then oDevice.Filter = My.Settings.LANPacketFilter
-        oDevice.StartCapture()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the device (promiscuous, with the LANPacketFilter setting on a network card) and starts
+    ''' capturing; throws when the device cannot be opened.
+    ''' </summary>
+    Public Sub Start()
+        If mDevice Is Nothing Then Exit Sub
+        AddHandler mDevice.OnPacketArrival, PacketArrivalHandler(Me)
+        mDevice.Open(DeviceModes.Promiscuous, 1000)
+        If TypeOf mDevice Is LibPcap.LibPcapLiveDevice AndAlso My.Settings.LANPacketFilter.Length > 0 Then mDevice.Filter = My.Settings.LANPacketFilter
+        mDevice.StartCapture()
     End Sub
 
     ''' <summary>

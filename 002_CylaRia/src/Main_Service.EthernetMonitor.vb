@@ -32,7 +32,7 @@ Public Class EthernetMonitor
         Dim lDeviceDescriptions As New List(Of String)
         If oCaptureDeviceList IsNot Nothing Then
           For Each oICaptureDevice As ICaptureDevice In oCaptureDeviceList
-            If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice Then
+            If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice AndAlso IsNetworkCard(oICaptureDevice) Then
               lDeviceDescriptions.Add(oICaptureDevice.Description)
             End If
           Next oICaptureDevice
@@ -144,7 +144,7 @@ Public Class EthernetMonitor
 
           Dim iCardCount As Integer = 0
           For Each oICaptureDevice As ICaptureDevice In oCaptureDeviceList
-            If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice Then
+            If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice AndAlso IsNetworkCard(oICaptureDevice) Then
               ' WAN miniport adapters are counted but never monitored, so the total still matches
               ' what AdapterCountChangedSinceStartup compares against.
               If Extensions.Caption(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice)).ToLower.Contains("wan miniport") Then
@@ -158,6 +158,7 @@ Public Class EthernetMonitor
                 If My.Settings.AdaptersSelected Is Nothing OrElse (My.Settings.AdaptersSelected IsNot Nothing AndAlso My.Settings.AdaptersSelected.Contains(oICaptureDevice.Name.Replace("\Device\NPF_", ""))) Then
                   Try
                     Dim oEthernetMonitorAdapter As New EthernetMonitorAdapter(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice))
+                    oEthernetMonitorAdapter.Start()
                     hLog.LogNormal("Info: VOIP: Monitoring " & oEthernetMonitorAdapter.FullDeviceDescription & ".")
                     Adapters.Add(oEthernetMonitorAdapter)
                     iCardCount += 1
@@ -233,6 +234,12 @@ Public Class EthernetMonitor
   ''' <summary>
   ''' DeviceNames may be blank
   ''' </summary>
+  ''' <summary>
+  ''' A card of this machine has an address; libpcap's pseudo devices (any, nflog, D-Bus, ...) have none.
+  ''' </summary>
+  Private Shared Function IsNetworkCard(oICaptureDevice As ICaptureDevice) As Boolean
+    Return CType(oICaptureDevice, LibPcap.LibPcapLiveDevice).Addresses.Count > 0
+  End Function
   Public Shared Function AvailableDeviceNames() As KeyValuePair(Of String, String)()
     Dim oCaptureDeviceList As CaptureDeviceList = Nothing
     Dim Devices As New List(Of KeyValuePair(Of String, String))
@@ -260,7 +267,7 @@ Public Class EthernetMonitor
         ' WAN miniport.
         gAlarms.Clear("NoNICs")
         For Each oICaptureDevice As ICaptureDevice In oCaptureDeviceList.ToArray
-          If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice Then
+          If TypeOf oICaptureDevice Is LibPcap.LibPcapLiveDevice AndAlso IsNetworkCard(oICaptureDevice) Then
             Dim sDeviceDescription As String = Extensions.FriendlyDescription(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice))
             If Not Extensions.Caption(CType(oICaptureDevice, LibPcap.LibPcapLiveDevice)).ToLower.Contains("wan miniport") Then
               Devices.Add(New KeyValuePair(Of String, String)(oICaptureDevice.Name.Replace("\Device\NPF_", ""), sDeviceDescription))
