@@ -11,7 +11,7 @@ Public MustInherit Class ServiceTestBase
     Implements IDisposable
 
     Protected ReadOnly Service As New ServiceUnderTest
-    Protected ReadOnly LogFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "CylaRiaTests-" & Guid.NewGuid.ToString("N"))
+    Protected ReadOnly LogFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "CylaRiaTests-" & System.Guid.NewGuid.ToString("N"))
 
     ''' <summary>The registrations file beside CylaRia.exe (gApplicationPath once started).</summary>
     Protected ReadOnly RegistrationsFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Main_Service).Assembly.Location), App.Text.StringTable.LazyString1715())
