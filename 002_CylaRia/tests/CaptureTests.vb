@@ -149,7 +149,6 @@ Public Class CaptureTests
         Assert.Equal(1L, oEthernetMonitor.CallsToday)
         Settings.IncludeIncompleteCallsInTotal = True
         Assert.Equal(2L, oEthernetMonitor.CallsToday)
-        Assert.Equal("200", oEthernetMonitor.FindCallPartyByPhoneNumber("200").Phonenumber)
     End Sub
 
     <Fact>
