@@ -52,6 +52,8 @@ Public Class CaptureTests
 
     Private Function EndCall(oAdapter As EthernetMonitorAdapter, oCall As CallClass) As XmlDocument
         oAdapter.oPacketProcessor.oCalls.RemoveByCallID(oCall.CallID)
+        oAdapter.StopBegin()
+        oAdapter.Stop()
         Dim oRecord As New XmlDocument
         oRecord.Load(IO.Path.Combine(QueueFolder, "CallRecord" & oCall.UniqueID & ".xml"))
         Return oRecord
