@@ -19,7 +19,7 @@ Public Module CallRecordDocumentModule
     Public Sub ProcessAudioAndMoveToOutgoing(ByVal cd As CallRecordDocumentClass)
         Dim sFolder As String = Path.GetDirectoryName(cd.Filename)
         Dim sOutgoingFolder As String = Main.gApplicationPath & StringTable.LocalizedString2330()
-        Dim sName As String = Guid.NewGuid().ToString("N")
+        Dim sName As String = System.Guid.NewGuid().ToString("N")
         Dim lWork As New List(Of String)
 
         Try
@@ -80,7 +80,7 @@ Public Module CallRecordDocumentModule
     Public Sub MoveToLocalArchiveQueue(ByVal cd As CallRecordDocumentClass)
         Dim sArchiveQueue As String = Main.gApplicationPath & "Archives"
         Directory.CreateDirectory(sArchiveQueue)
-        Dim sName As String = Guid.NewGuid().ToString("N")
+        Dim sName As String = System.Guid.NewGuid().ToString("N")
         Dim sAudio As String = sName & Path.GetExtension(cd.ProcessedAudioFilename)
         File.Move(Path.Combine(Path.GetDirectoryName(cd.Filename), cd.ProcessedAudioFilename), Path.Combine(sArchiveQueue, sAudio))
         Dim sRecord As String = cd.Filename

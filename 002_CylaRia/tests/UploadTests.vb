@@ -11,7 +11,7 @@ Public MustInherit Class ApiTestBase
     Inherits ServiceTestBase
 
     Protected Const Domain As String = "example.test", Username As String = "recorder", Password As String = "secret"
-    Protected Shared ReadOnly ApiData As String = Path.Combine(Path.GetTempPath(), "CylaRiaApiTests-" & Guid.NewGuid.ToString("N"))
+    Protected Shared ReadOnly ApiData As String = Path.Combine(Path.GetTempPath(), "CylaRiaApiTests-" & System.Guid.NewGuid.ToString("N"))
     Private Shared oApi As PelvoLioApi.ApiServer = Nothing
     Protected Shared ReadOnly AppFolder As String = Path.GetDirectoryName(GetType(Main_Service).Assembly.Location) & Path.DirectorySeparatorChar
     Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests")
