@@ -12,6 +12,8 @@ Public Class Main_Service
     Private oRecordingNodeSettingsMonitor As RecordingNodeSettingsMonitorClass = Nothing
     Private oFirewallMonitor As FirewallMonitorClass = Nothing
     Private oHandsetMonitor As HandsetMonitorClass = Nothing
+    Private oRequestDownloadMonitor As ServerRequestDownloadMonitorClass = Nothing
+    Private oWiresharkMonitor As WiresharkMonitorClass = Nothing
 
     Public Sub New()
         ServiceName = "CylaRia"
@@ -46,14 +48,14 @@ Public Class Main_Service
             oPostProcess = New PostProcessClass : oPostProcess.Start()
             oUploadMonitor = New UploadMonitorClass : oUploadMonitor.Start()
             oArchiveMonitor = New ArchiveMonitorClass : oArchiveMonitor.Start()
-            ' ServerRequestDownloadMonitorClass starts here once Aliasing/MiscFunctionsClasses.vb compiles.
+            oRequestDownloadMonitor = New ServerRequestDownloadMonitorClass : oRequestDownloadMonitor.Start()
             oRecordingNodeSettingsMonitor = New RecordingNodeSettingsMonitorClass : oRecordingNodeSettingsMonitor.Start()
             oRequestProcessMonitor = New RequestProcessMonitorClass : oRequestProcessMonitor.Start()
 
             oHardDriveMonitor = New HardDriveMonitorClass : oHardDriveMonitor.Start()
             oFirewallMonitor = New FirewallMonitorClass : oFirewallMonitor.Start()
-            ' issue 7/9: WiresharkMonitorClass (Aliasing/MiscFunctionsClasses.vb) starts here.
             oReconfigureMonitor = New ReconfigureMonitorClass : oReconfigureMonitor.Start()
+            oWiresharkMonitor = New WiresharkMonitorClass : oWiresharkMonitor.Start()
 
             StartCapture()
             hLog.LogNormal("Service started.")
@@ -66,12 +68,14 @@ Public Class Main_Service
     Protected Overrides Sub OnStop()
         hLog.LogNormal("Service stopping.")
         StopCapture()
+        If oWiresharkMonitor IsNot Nothing Then oWiresharkMonitor.Stop()
         If oReconfigureMonitor IsNot Nothing Then oReconfigureMonitor.Stop()
         If oFirewallMonitor IsNot Nothing Then oFirewallMonitor.Stop()
         If oHardDriveMonitor IsNot Nothing Then oHardDriveMonitor.Stop()
         If oRequestProcessMonitor IsNot Nothing Then oRequestProcessMonitor.Stop()
         ' The request upload monitor stops first, so that uploads in progress give up.
         If oRequestUploadMonitor IsNot Nothing Then oRequestUploadMonitor.Stop()
+        If oRequestDownloadMonitor IsNot Nothing Then oRequestDownloadMonitor.Stop()
         If oRecordingNodeSettingsMonitor IsNot Nothing Then oRecordingNodeSettingsMonitor.Stop()
         If oArchiveMonitor IsNot Nothing Then oArchiveMonitor.Stop()
         If oUploadMonitor IsNot Nothing Then oUploadMonitor.Stop()

@@ -17,6 +17,9 @@ Public MustInherit Class ApiTestBase
     Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests")
 
     Protected Sub New()
+        ' The connection limit that WebHelper sets for the API host, also for the tests' own requests to it,
+        ' which may be the first to open that host's connections.
+        Net.ServicePointManager.DefaultConnectionLimit = Environment.ProcessorCount * 16
         If oApi Is Nothing Then
             oApi = New PelvoLioApi.ApiServer(ApiData)
             oApi.AddAccount(Username & "@" & Domain, Password)
@@ -157,11 +160,6 @@ Public Class ServerTests
         Service.StartService()
         Dim sNode As String = "/recordingnodes/" & gMachineSid
         GiveApi("POST", sNode & "/tasks", "{""type"":""logs""}")
-
-        ' As ServerRequestDownloadMonitorClass does: its Start makes the requests folder, its thread fetches.
-        Directory.CreateDirectory(AppFolder & StringTable.LazyString1525())
-        PelvoLioConnection.RecordingNodeTasksRetrieve(TimeSpan.FromSeconds(5))
-        oRequestProcessMonitor.RequestForceCheck = True
 
         Dim sTaskFolder As String = Path.Combine(ApiData, Username & "@" & Domain, "documents")
         Assert.True(WaitFor(Function() Directory.Exists(sTaskFolder) AndAlso Directory.GetFiles(sTaskFolder, "recordingnodes_*_tasks_*_files_*Service.txt").Length = 1, 20), "the service log is uploaded for the task")
