@@ -65,6 +65,49 @@ Public MustInherit Class ApiTestBase
         oClient.UploadString(PelvoLioConnection.API_BASE_URI & sPath, sMethod, sJson)
     End Sub
 
+    ''' <summary>
+    ''' A finished two-party call as a call model leaves it in the post-process queue: the record and one
+    ''' audio file per party, here 8 kHz 16-bit WAVs that the converter hands to ffmpeg as they are
+    ''' (its ".srtnosectnr" input; G.711 input stops at the hidden WAV tags, README). The caller
+    ''' presses the given digits in band.
+    ''' </summary>
+    Protected Shared Sub WriteFinishedCall(sCallID As String, sCallerDigits As String)
+        Directory.CreateDirectory(PostProcessQueue)
+        Dim oRecord As New CallRecordDocumentClass With {.CallID = sCallID, .StartDateTimeUTC = New Date(2026, 12, 15, 9, 30, 0, DateTimeKind.Utc), .DurationSec = 2}
+        oRecord.Caller.PhoneNumber = "201" : oRecord.Caller.AudioFilenames.Add(sCallID & ".caller.srtnosectnr")
+        oRecord.Destination.PhoneNumber = "5550100" : oRecord.Destination.AudioFilenames.Add(sCallID & ".destination.srtnosectnr")
+        File.WriteAllBytes(Path.Combine(PostProcessQueue, sCallID & ".caller.srtnosectnr"), Wav(Tones(sCallerDigits, 440)))
+        File.WriteAllBytes(Path.Combine(PostProcessQueue, sCallID & ".destination.srtnosectnr"), Wav(Tones("", 660)))
+        oRecord.Save(Path.Combine(PostProcessQueue, StringTable.CachedString67()))
+    End Sub
+
+    ''' <summary>2 s at 8 kHz: a quiet tone, with a 100 ms DTMF tone per digit from 0.5 s on, 200 ms apart.</summary>
+    Private Shared Function Tones(sDigits As String, dFrequency As Double) As Short()
+        Dim oSamples(15999) As Short
+        For i As Integer = 0 To oSamples.Length - 1
+            oSamples(i) = CShort(2000 * Math.Sin(2 * Math.PI * dFrequency * i / 8000))
+        Next
+        For d As Integer = 0 To sDigits.Length - 1
+            Dim iKey As Integer = "123456789*0#".IndexOf(sDigits(d))
+            Dim dLow As Double = {697, 770, 852, 941}(iKey \ 3), dHigh As Double = {1209, 1336, 1477}(iKey Mod 3)
+            For i As Integer = 4000 + d * 2400 To 4000 + d * 2400 + 2399
+                oSamples(i) = If(i < 4800 + d * 2400, CShort(8000 * Math.Sin(2 * Math.PI * dLow * i / 8000) + 8000 * Math.Sin(2 * Math.PI * dHigh * i / 8000)), 0S)
+            Next
+        Next
+        Return oSamples
+    End Function
+
+    Private Shared Function Wav(oSamples As Short()) As Byte()
+        Using oStream As New MemoryStream, oWriter As New BinaryWriter(oStream)
+            oWriter.Write(Text.Encoding.ASCII.GetBytes("RIFF")) : oWriter.Write(36 + oSamples.Length * 2)
+            oWriter.Write(Text.Encoding.ASCII.GetBytes("WAVEfmt ")) : oWriter.Write(16) : oWriter.Write(1S) : oWriter.Write(1S)
+            oWriter.Write(8000) : oWriter.Write(16000) : oWriter.Write(2S) : oWriter.Write(16S)
+            oWriter.Write(Text.Encoding.ASCII.GetBytes("data")) : oWriter.Write(oSamples.Length * 2)
+            For Each iSample As Short In oSamples : oWriter.Write(iSample) : Next
+            Return oStream.ToArray()
+        End Using
+    End Function
+
     ''' <summary>A processed call as the post-processor leaves it in the upload queue: the record and its encrypted audio.</summary>
     Protected Shared Function WriteProcessedCall(sCallID As String) As Byte()
         Directory.CreateDirectory(UploadQueue)
@@ -83,6 +126,20 @@ End Class
 
 Public Class UploadTests
     Inherits ApiTestBase
+
+    <Fact>
+    Public Sub FinishedCallIsPostProcessedAndStoredByTheServer()
+        WriteFinishedCall("call-0", "5")
+        Service.StartService()
+
+        Assert.True(WaitFor(Function() File.Exists(StoredCall("call-0")), 30), "the call is processed and uploaded")
+        Dim oStored As JObject = JObject.Parse(File.ReadAllText(StoredCall("call-0")))
+        Assert.Equal("5", CStr(oStored("caller")("Keypresses")(0)("Key")))
+        Assert.EndsWith(".mp3", CStr(oStored("audiofilename")))
+        Dim bAudio As Byte() = File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(StoredCall("call-0")), "call-0-" & CStr(oStored("audiofilename"))))
+        Assert.Equal("ID3", Text.Encoding.ASCII.GetString(bAudio, 0, 3))
+        Assert.Empty(Directory.GetFiles(PostProcessQueue))
+    End Sub
 
     <Fact>
     Public Sub ProcessedCallIsUploadedThenQueuedForTheLocalArchive()
@@ -153,6 +210,16 @@ Public Class ServerTests
 
         Assert.True(WaitFor(Function() gEnabledHandset.Count = 3, 15))
         Assert.Equal({"201", "202", "203"}, File.ReadAllText(AppFolder & "enabled.handsets").Split(","c).OrderBy(Function(s) s).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub PingSendsThePhoneRegistrationsWhenTheyChange()
+        Service.StartService()
+        oRegistrations.AddOrUpdate(New RegistrationsClass.RegistrationClass("00:11:22:33:44:55", "127.0.0.2", "Alice", "201", "UA", Date.UtcNow.AddHours(1)))
+        oUploadMonitor.mForcePing = True
+
+        Dim sNode As String = StoredDocument("recordingnodes/" & gMachineSid)
+        Assert.True(WaitFor(Function() File.Exists(sNode) AndAlso File.ReadAllText(sNode).Contains("00:11:22:33:44:55"), 10))
     End Sub
 
     <Fact>

@@ -24,6 +24,7 @@ Namespace PelvoLioApi
         Private ReadOnly port As Integer
         Private ReadOnly accounts As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly taskQueues As New Dictionary(Of String, List(Of JObject))
+        Private ReadOnly pollCounts As New Dictionary(Of String, Integer)
         Private listener As TcpListener = Nothing
         Private certificate As X509Certificate2 = Nothing
         Private nextTaskId As Integer = 1
@@ -145,9 +146,14 @@ Namespace PelvoLioApi
                 If query.StartsWith("wait=") Then Integer.TryParse(query.Substring(5), waitSeconds)
                 Dim deadline As Date = Date.UtcNow.AddSeconds(waitSeconds)
                 SyncLock taskQueues
-                    While (Not taskQueues.ContainsKey(key) OrElse taskQueues(key).Count = 0) AndAlso Date.UtcNow < deadline
-                        Monitor.Wait(taskQueues, deadline - Date.UtcNow)
+                    ' A node polls once at a time: a new poll answers the older ones empty.
+                    Dim poll As Integer = If(pollCounts.ContainsKey(key), pollCounts(key), 0) + 1
+                    pollCounts(key) = poll
+                    Monitor.PulseAll(taskQueues)
+                    While (Not taskQueues.ContainsKey(key) OrElse taskQueues(key).Count = 0) AndAlso Date.UtcNow < deadline AndAlso pollCounts(key) = poll
+                        Monitor.Wait(taskQueues, TimeSpan.FromTicks(Math.Max(0, (deadline - Date.UtcNow).Ticks)))
                     End While
+                    If pollCounts(key) <> poll Then Return "[]"
                     Dim delivered As New JArray()
                     If taskQueues.ContainsKey(key) Then
                         For Each task As JObject In taskQueues(key) : delivered.Add(task) : Next
