@@ -240,7 +240,7 @@ Public Class ArchiveTests
     ''' <summary>An uploaded call as the upload monitor leaves it in the archive queue: record and audio.</summary>
     Private Sub QueueUploadedCall()
         Directory.CreateDirectory(AppFolder & "Archives")
-        Dim oRecord As New CallRecordDocumentClass With {.CallID = "call-5", .StartDateTimeUTC = New Date(2026, 12, 15, 12, 0, 0, DateTimeKind.Utc), .DurationSec = 42, .ProcessedAudioFilename = "call-5.mp3"}
+        Dim oRecord As New CallRecordDocumentClass With {.CallID = "call-5", .StartDateTimeUTC = New Date(2026, 12, 15, 12, 0, 0, DateTimeKind.Local).ToUniversalTime(), .DurationSec = 42, .ProcessedAudioFilename = "call-5.mp3"}
         oRecord.Caller.PhoneNumber = "201"
         File.WriteAllBytes(Path.Combine(AppFolder & "Archives", "call-5.mp3"), New Byte(999) {})
         oRecord.Save(Path.Combine(AppFolder & "Archives", "CallRecord5.xml"))
