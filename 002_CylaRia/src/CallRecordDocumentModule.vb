@@ -13,7 +13,7 @@ Public Module CallRecordDocumentModule
     ''' Turns each party's audio into an 8 kHz 16-bit WAV (keypresses found in it are added when
     ''' the signalling gave none), joins the parties into one WAV (stereo: caller left, destination
     ''' right), encodes it to MP3 and leaves that encrypted, with the record, in the upload queue.
-    ''' The sources and the intermediate files are removed.
+    ''' The sources and the intermediate files are removed; a call that fails is put aside.
     ''' </summary>
     <Extension()>
     Public Sub ProcessAudioAndMoveToOutgoing(ByVal cd As CallRecordDocumentClass)
@@ -65,6 +65,16 @@ Public Module CallRecordDocumentModule
             cd.Save(Path.Combine(sOutgoingFolder, StringTable.CachedString67().Replace("*", sName)))
             oSource.Delete()
             Main.hPostProcessLog.LogNormal("Processed call " & cd.ToString() & " into '" & sOutgoingFolder & "'.")
+        Catch
+            ' A call that cannot be processed is put aside, as PostProcessClass does with a record that
+            ' cannot be loaded, so that the queue does not take it again at once.
+            Directory.CreateDirectory(Main.gApplicationPath & StringTable.GetString2533())
+            For Each sFile As String In {cd.Filename}.Concat(cd.Caller.AudioFilenames.Concat(cd.Destination.AudioFilenames).Select(Function(sAudio) Path.Combine(sFolder, sAudio)))
+                Dim sAside As String = Main.gApplicationPath & StringTable.GetString2534() & Path.GetFileName(sFile)
+                If File.Exists(sAside) Then File.Delete(sAside)
+                If File.Exists(sFile) Then File.Move(sFile, sAside)
+            Next
+            Throw
         Finally
             For Each sFile As String In lWork
                 If File.Exists(sFile) Then File.Delete(sFile)

@@ -17,9 +17,10 @@ Public MustInherit Class ApiTestBase
     Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests")
 
     Protected Sub New()
-        ' The connection limit that WebHelper sets for the API host, also for the tests' own requests to it,
-        ' which may be the first to open that host's connections.
-        Net.ServicePointManager.DefaultConnectionLimit = Environment.ProcessorCount * 16
+        ' The connection limit that WebHelper sets, also when an earlier request (the handset monitor's, or
+        ' the tests' own) opened the API host's connections with the default of 2, which the long poll for
+        ' tasks of a stopped service may still hold.
+        Net.ServicePointManager.FindServicePoint(New Uri(PelvoLioConnection.API_BASE_URI)).ConnectionLimit = Environment.ProcessorCount * 16
         If oApi Is Nothing Then
             oApi = New PelvoLioApi.ApiServer(ApiData)
             oApi.AddAccount(Username & "@" & Domain, Password)
@@ -31,6 +32,9 @@ Public MustInherit Class ApiTestBase
         Settings.ArchiveLocalPath = ArchiveFolder
         For Each sFolder In {PostProcessQueue, UploadQueue, AppFolder & "Archives", ArchiveFolder, ResultsFolder, AppFolder & StringTable.LazyString1525()}
             If Directory.Exists(sFolder) Then Directory.Delete(sFolder, True)
+        Next
+        For Each sAside As String In Directory.GetFiles(AppFolder, StringTable.GetString2534() & "*")
+            File.Delete(sAside)
         Next
         Directory.CreateDirectory(ArchiveFolder)
         Chilkat.Zip.AcceptUnlockForTests(False)
@@ -208,7 +212,7 @@ Public Class ServerTests
         GiveApi("PUT", "/handsets", "[{""m_enabledhandset"":[""201"",""202""]},{""m_enabledhandset"":[""203""]}]")
         Service.StartService()
 
-        Assert.True(WaitFor(Function() gEnabledHandset.Count = 3, 15))
+        Assert.True(WaitFor(Function() gEnabledHandset.Count = 3 AndAlso File.Exists(AppFolder & "enabled.handsets"), 15))
         Assert.Equal({"201", "202", "203"}, File.ReadAllText(AppFolder & "enabled.handsets").Split(","c).OrderBy(Function(s) s).ToArray())
     End Sub
 
@@ -280,7 +284,27 @@ Public Class ArchiveTests
 End Class
 
 Public Class PostProcessTests
-    Inherits ServiceTestBase
+    Inherits ApiTestBase
+
+    ''' <summary>
+    ''' G.711 audio: the WAV of the in-process step starts with the table's tokens, which ffmpeg cannot
+    ''' read, so the call is put aside instead of being taken again and again.
+    ''' </summary>
+    <Fact>
+    Public Sub CallWhoseAudioCannotBeProcessedIsPutAside()
+        Directory.CreateDirectory(PostProcessQueue)
+        Dim oRecord As New CallRecordDocumentClass With {.CallID = "call-6", .StartDateTimeUTC = Date.UtcNow, .DurationSec = 1}
+        oRecord.Caller.AudioFilenames.Add("call-6.caller.alaw")
+        oRecord.Destination.AudioFilenames.Add("call-6.destination.alaw")
+        File.WriteAllBytes(Path.Combine(PostProcessQueue, "call-6.caller.alaw"), New Byte(7999) {})
+        File.WriteAllBytes(Path.Combine(PostProcessQueue, "call-6.destination.alaw"), New Byte(7999) {})
+        oRecord.Save(Path.Combine(PostProcessQueue, StringTable.CachedString67()))
+        Service.StartService()
+
+        Assert.True(WaitFor(Function() Directory.GetFiles(PostProcessQueue).Length = 0, 15))
+        Assert.True(File.Exists(AppFolder & StringTable.GetString2534() & StringTable.CachedString67()))
+        Assert.True(File.Exists(AppFolder & StringTable.GetString2534() & "call-6.caller.alaw"))
+    End Sub
 
     ''' <summary>
     ''' The in-process G.711 step of the post-processor. The WAV header's chunk tags are entries of
