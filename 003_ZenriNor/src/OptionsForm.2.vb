@@ -9,7 +9,6 @@ Partial Public Class OptionsForm
     ''' </summary>
     Public Property oHelpPacketFilterForm As HelpPacketFilterForm
     Public Property oHelpNumberFormatForm As HelpNumberFormatForm
-    Public Property lRemoteCaptureList As BindingList(Of ServiceTrayInterface.TrayInterface.RemoteCapture)
 
     ''' <summary>
     ''' Closes the help windows along with the dialog, so none is left open after the settings

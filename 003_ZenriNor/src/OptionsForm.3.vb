@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports ServiceTrayInterface.TrayInterface
 Imports System.Runtime.Remoting
 Imports System.Net.NetworkInformation
 Imports Newtonsoft.Json

@@ -34,7 +34,7 @@ Partial Public Class OptionsForm
     ''' Opens the log folder in Explorer. Every failure is swallowed, so the click can silently do
     ''' nothing.
     ''' </summary>
-    Private Sub btnLogOpen_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub btnLogOpen_Click(sender As System.Object, e As System.EventArgs) Handles btnLogOpen.Click
         Dim oExplorer As New Process
         Dim sFolderPath As String = String.Empty
 
@@ -137,19 +137,19 @@ Partial Public Class OptionsForm
         btnApply.Enabled = True
     End Sub
 
-    Private Sub ddRetentionDays_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub ddRetentionDays_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles ddRetentionDays.SelectedIndexChanged
         btnApply.Enabled = True
     End Sub
 
-    Private Sub ddConcurrentUploadThreads_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub ddConcurrentUploadThreads_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles ddConcurrentUploadThreads.SelectedIndexChanged
         btnApply.Enabled = True
     End Sub
 
-    Private Sub txtProxyServer_TextChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub txtProxyServer_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtProxyServername.TextChanged
         btnApply.Enabled = True
     End Sub
 
-    Private Sub txtProxyPort_TextChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub txtProxyPort_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtProxyPort.TextChanged
         btnApply.Enabled = True
     End Sub
 
@@ -169,7 +169,7 @@ Partial Public Class OptionsForm
     ''' Capturing other packets is allowed only while VoIP capture is on. Unchecking VoIP greys out
     ''' and clears the Other option, and clearing it raises its own CheckedChanged as well.
     ''' </summary>
-    Private Sub cbWritePcapVoIP_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbWritePcapVoIP_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbWritePcapVoIP.CheckedChanged
         If cbWritePcapVoIP.Checked Then
             cbWritePcapOther.Enabled = True
             lblOtherPackets.Enabled = True
@@ -181,11 +181,11 @@ Partial Public Class OptionsForm
         btnApply.Enabled = True
     End Sub
 
-    Private Sub cbWritePcapOther_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbWritePcapOther_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbWritePcapOther.CheckedChanged
         btnApply.Enabled = True
     End Sub
 
-    Private Sub cbDebugEnabled_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbDebugEnabled_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbDebugEnabled.CheckedChanged
         btnApply.Enabled = True
     End Sub
 
@@ -351,11 +351,11 @@ Partial Public Class OptionsForm
         btnApply.Enabled = True
     End Sub
 
-    Private Sub btnLogPathDefault_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub btnLogPathDefault_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles btnLogPathDefault.CheckedChanged
         btnApply.Enabled = True
     End Sub
 
-    Private Sub btnLogPathPath_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub btnLogPathPath_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles btnLogPathPath.CheckedChanged
         btnApply.Enabled = True
     End Sub
 
@@ -363,12 +363,12 @@ Partial Public Class OptionsForm
     ''' Any edit to the path, even clearing it, switches the choice to the custom path. Setting Text
     ''' from the folder picker also comes through here.
     ''' </summary>
-    Private Sub txtLogPath_TextChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub txtLogPath_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtLogPath.TextChanged
         btnLogPathPath.Checked = True
         btnApply.Enabled = True
     End Sub
 
-    Private Sub btnPathChange_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub btnPathChange_Click(sender As System.Object, e As System.EventArgs) Handles btnPathChange.Click
         Dim fb As New FolderBrowserDialog
 
         ' The current folder is preselected only if it exists. A MyComputer root lets the tree
@@ -385,7 +385,7 @@ Partial Public Class OptionsForm
         End If
     End Sub
 
-    Private Sub cbLANRawRTP_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbLANRawRTP_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbLanRawRTP.CheckedChanged
         btnApply.Enabled = True
     End Sub
 
@@ -458,20 +458,6 @@ Partial Public Class OptionsForm
 
     Private Sub Label44_Click(sender As System.Object, e As System.EventArgs)
 
-    End Sub
-
-    ''' <summary>
-    ''' Show, BringToFront and Activate together bring the window forward even if it is already
-    ''' open. Errors are shown with the method name so the source can be told apart.
-    ''' </summary>
-    Private Sub TemplatesButton_Click(sender As System.Object, e As System.EventArgs)
-        Try
-            NumberTemplatesForm.Show()
-            NumberTemplatesForm.BringToFront()
-            NumberTemplatesForm.Activate()
-        Catch ex As Exception
-            MsgBox("::TemplatesButton_Click(). Exception, " & ex.Message & ".")
-        End Try
     End Sub
 
     Private Sub txtLDAPServerName_TextChanged(sender As System.Object, e As System.EventArgs)
@@ -777,19 +763,19 @@ Partial Public Class OptionsForm
     ''' Local and STUN address modes blank the manual address. Manual mode leaves the typed text as
     ''' it is.
     ''' </summary>
-    Private Sub rbSIPEndpointIPAddressLocal_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub rbSIPEndpointIPAddressLocal_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles rbSIPEndpointIPAddressLocal.CheckedChanged
         If rbSIPEndpointIPAddressLocal.Checked = True Then
             txtSIPEndpointIPAddressManual.Text = String.Empty
         End If
         btnApply.Enabled = True
     End Sub
-    Private Sub rbSIPEndpointIPAddressSTUN_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub rbSIPEndpointIPAddressSTUN_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles rbSIPEndpointIPAddressSTUN.CheckedChanged
         If rbSIPEndpointIPAddressSTUN.Checked = True Then
             txtSIPEndpointIPAddressManual.Text = String.Empty
         End If
         btnApply.Enabled = True
     End Sub
-    Private Sub rbSIPEndpointIPAddressManual_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub rbSIPEndpointIPAddressManual_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles rbSIPEndpointIPAddressManual.CheckedChanged
         btnApply.Enabled = True
     End Sub
 

@@ -1,12 +1,10 @@
 Imports System.ComponentModel
 Imports System.Xml.Serialization
-Imports ServiceTrayInterface.TrayInterface
 
 Partial Public Class OptionsForm
     Inherits System.Windows.Forms.Form
 
 #Region "variables"
-    Public Property lRemoteCaptureList As BindingList(Of RemoteCapture)
 
 #End Region
 

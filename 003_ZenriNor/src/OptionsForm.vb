@@ -1,4 +1,3 @@
-Imports ServiceTrayInterface.TrayInterface
 Imports System.ComponentModel
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
