@@ -20,7 +20,6 @@ Public Class StartupForm
       ' until the mouse passes over it.
       NotifyIcon1.Visible = False
       NotifyIcon1.Dispose()
-      Application.Exit()
     Catch ex As Exception
     End Try
   End Sub
