@@ -6,11 +6,11 @@ Public Class AboutForm
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents lblVersion As New Label With {.AutoSize = True, .Location = New Point(12, 12)}
-    Friend WithEvents btnOK As New Button With {.Text = "OK", .Location = New Point(200, 70)}
+    Friend WithEvents btnOK As New Button With {.Text = "OK", .Location = New Point(230, 70)}
 
     Public Sub New()
         Text = "About"
-        ClientSize = New Size(290, 105)
+        ClientSize = New Size(320, 105)
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False
@@ -25,7 +25,7 @@ Public Class AboutForm
             Dim oTray As ServiceTrayInterface.TrayInterface = Activator.GetObject(GetType(ServiceTrayInterface.TrayInterface), "ipc://DaldaRo/SystemTrayRemoteObj")
             sServerVersion = oTray.ServerVersion
         Catch ex As Exception
-            sServerVersion = "not available (the service is stopped)"
+            sServerVersion = "- (the service is stopped)"
         End Try
         lblVersion.Text = My.Application.Info.Title & " version " & My.Application.Info.Version.ToString() & vbCrLf & vbCrLf &
                           "Service version " & sServerVersion

@@ -10,7 +10,7 @@ Public Class HelpNumberFormatForm
     Public Sub New()
         Text = "Number Format Help"
         ClientSize = New Size(480, 300)
-        Controls.Add(New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Vertical, .Dock = DockStyle.Fill,
+        Controls.Add(New Label With {.Dock = DockStyle.Fill, .Padding = New Padding(8),
             .Text = "Each row rewrites the phone numbers of recorded calls. Match is a regular expression; a number that it matches is replaced by Replace, in which $1, $2 ... stand for the groups in parentheses of Match. Rows with an empty Match are not used." & vbCrLf & vbCrLf &
                     "Pattern elements: ^ start, $ end, \d a digit, \d{4} four digits, . any character, * + ? repeat, ( ) a group, [0-5] a range." & vbCrLf & vbCrLf &
                     "Examples:" & vbCrLf &

@@ -10,7 +10,7 @@ Public Class HelpPacketFilterForm
     Public Sub New()
         Text = "Packet Filter Help"
         ClientSize = New Size(480, 300)
-        Controls.Add(New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Vertical, .Dock = DockStyle.Fill,
+        Controls.Add(New Label With {.Dock = DockStyle.Fill, .Padding = New Padding(8),
             .Text = "The packet filter limits the packets that are captured. It takes the pcap filter syntax (as tcpdump); leave it empty to capture every packet." & vbCrLf & vbCrLf &
                     "Primitives: host 10.0.0.5, net 10.0.0.0/24, port 5060, portrange 10000-20000, udp, tcp, ip, vlan." & vbCrLf &
                     "Direction: src host 10.0.0.5, dst port 5060." & vbCrLf &
