@@ -139,6 +139,29 @@ Public Class CaptureTests
     End Sub
 
     <Fact>
+    Public Sub CallsNotKeptLeaveNoRecordAndStoppedMediaEndsACall()
+        Dim oCalls As CallsClass = oEthernetMonitor.Adapters(0).oPacketProcessor.oCalls
+        Dim oDuplicate As CallClass = NewCall("call-6", "10.0.0.1", 40000, "10.0.0.2", 40002)
+        oDuplicate.KeepRecording = False
+        oCalls.Add(oDuplicate)
+        oCalls.RemoveByCallID("call-6")
+        Assert.False(IO.File.Exists(IO.Path.Combine(QueueFolder, "CallRecord" & oDuplicate.UniqueID & ".xml")))
+
+        ' While recording is disabled the call's RTP is not kept; once its media stops the
+        ' inactivity check ends the call and writes its record.
+        Dim oCall As CallClass = NewCall("call-7", "10.0.0.1", 40000, "10.0.0.2", 40002)
+        gRecordingDisabled = True
+        Dim oAdapter As EthernetMonitorAdapter = Capture(oCall, New List(Of KeyValuePair(Of Date, Byte())) From {CapturePackets.Rtp(T0, "10.0.0.1", 40000, 8, 1, 1, 0, 160)})
+        gRecordingDisabled = False
+        oAdapter.oPacketProcessor.oCalls.RemoveInactive(Date.UtcNow.AddSeconds(1))
+        Assert.Equal(0L, oAdapter.oPacketProcessor.oCalls.InProgress)
+        Dim oRecord As New XmlDocument
+        oRecord.Load(IO.Path.Combine(QueueFolder, "CallRecord" & oCall.UniqueID & ".xml"))
+        Assert.Equal("0", oRecord.SelectSingleNode("/call/@durationsec").Value)
+        Assert.Null(oRecord.SelectSingleNode("//audio"))
+    End Sub
+
+    <Fact>
     Public Sub WithoutACardOneAdapterHoldsTheCallsAndCountsThem()
         Assert.Single(oEthernetMonitor.Adapters)
         Dim oCalls As CallsClass = oEthernetMonitor.Adapters(0).oPacketProcessor.oCalls
