@@ -68,8 +68,9 @@ Public Class PacketProcessorClass
     End Sub
 
     ''' <summary>
-    ''' RTP audio goes into the party's stream; an RFC 2833 event ends up once in the party's DTMF
-    ''' list, timed from the call's start. Nothing is recorded while recording is disabled.
+    ''' RTP audio of a known codec goes into the party's stream (comfort noise and the like stay
+    ''' out); an RFC 2833 event ends up once in the party's DTMF list, timed from the call's start.
+    ''' Nothing is recorded while recording is disabled.
     ''' </summary>
     Private Sub ProcessRTP(oParty As CallPartyClass, oUdpPacket As UdpPacket, dtArrivalUTC As Date)
         oParty.LastActivityUTC = Date.UtcNow
@@ -78,7 +79,7 @@ Public Class PacketProcessorClass
         If TypeOf oMessage Is RTPAudioMessageClass Then
             Dim oAudio As RTPAudioMessageClass = CType(oMessage, RTPAudioMessageClass)
             oAudio.ArrivalTimeUTC = dtArrivalUTC
-            oParty.mRTPStreamClass.AddPacket(oAudio)
+            If RTPPayloadTypeToeNum(oAudio.PayloadType) <> RTPAudioType.Unknown Then oParty.mRTPStreamClass.AddPacket(oAudio)
         ElseIf TypeOf oMessage Is RTPDTMFMessageClass Then
             Dim oDTMF As RTPDTMFMessageClass = CType(oMessage, RTPDTMFMessageClass)
             If Not oDTMF.EndOfEvent Then
