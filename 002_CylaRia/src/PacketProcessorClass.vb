@@ -99,6 +99,7 @@ Public Class PacketProcessorClass
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP (REGISTER, NEC NOTIFY, INVITE, BYE).
         ' issue 8: MGCP, H.225 RAS, ShoreTel call control, Alcatel, RTCP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeUdpSignalling(oUdpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
 
@@ -109,6 +110,7 @@ Public Class PacketProcessorClass
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP over TCP.
         ' issue 8: Megaco/H.225/Q.931 in TPKT, MiNET, ShoreTel call control and HTTP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeTcpSignalling(oTcpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
 
@@ -120,6 +122,7 @@ Public Class PacketProcessorClass
         hLog.LogDebug("VOIP: " & oDecodedMessage.ToString)
         ' issue 7: SIP messages.
         ' issue 8: the other decoders' messages.
+        ProcessDecoderMessage(oDecodedMessage)
     End Sub
 
 End Class

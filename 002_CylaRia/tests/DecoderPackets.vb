@@ -53,7 +53,7 @@ Friend Module DecoderPackets
     ''' Writes a pcap file (Ethernet link type) holding the frames one millisecond apart.
     ''' </summary>
     Friend Function WritePcap(ParamArray bFrames()() As Byte) As String
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".pcap")
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), System.Guid.NewGuid.ToString("N") & ".pcap")
         Using oWriter As New IO.BinaryWriter(IO.File.Create(sFile))
             oWriter.Write(&HA1B2C3D4UI) : oWriter.Write(CUShort(2)) : oWriter.Write(CUShort(4))
             oWriter.Write(0UI) : oWriter.Write(0UI) : oWriter.Write(65535UI) : oWriter.Write(1UI)
