@@ -67,4 +67,17 @@ Friend Module DecoderPackets
         Return sFile
     End Function
 
+    ''' <summary>
+    ''' Writes the frames into a pcap file and captures it through an adapter, as EthernetMonitor
+    ''' makes them; returns that adapter's packet processor once the file is read.
+    ''' </summary>
+    Friend Function Replay(ParamArray bFrames()() As Byte) As CylaRia.PacketProcessorClass
+        Dim oDevice As New SharpPcap.LibPcap.CaptureFileReaderDevice(WritePcap(bFrames))
+        Dim oStopped As New Threading.ManualResetEvent(False)
+        AddHandler oDevice.OnCaptureStopped, Sub(sender, status) oStopped.Set()
+        Dim oAdapter As New CylaRia.EthernetMonitorAdapter(oDevice)
+        If Not oStopped.WaitOne(10000) Then Throw New TimeoutException("capture file not read")
+        Return oAdapter.oPacketProcessor
+    End Function
+
 End Module
