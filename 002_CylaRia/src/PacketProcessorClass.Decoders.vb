@@ -15,6 +15,10 @@ Partial Public Class PacketProcessorClass
     ''' The call in which each handset (by IP address) was last seen, for messages that name no call.
     ''' </summary>
     Private mCallIDByEndpoint As New Dictionary(Of String, String)
+    ''' <summary>
+    ''' The sending card's address of the frame being processed, for RAS registrations.
+    ''' </summary>
+    Private mLastSourceMAC As String = String.Empty
 
     ''' <summary>
     ''' Hands the UDP payload to each decoder in turn; each answers Nothing for what is not its own

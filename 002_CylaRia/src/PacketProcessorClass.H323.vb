@@ -7,8 +7,6 @@ Partial Public Class PacketProcessorClass
 
     Private Sub DecodeH323(oPacket As TransportPacket, ByRef oMessage As DecodedMessageClass)
         If TypeOf oPacket Is UdpPacket Then
-            Dim oFrame As EthernetPacket = TryCast(oPacket.ParentPacket?.ParentPacket, EthernetPacket)
-            mLastSourceMAC = If(oFrame Is Nothing, String.Empty, oFrame.SourceHardwareAddress.ToString)
             oMessage = Aliasing.SignallingDecoder.ParseUdpPayload(CType(oPacket, UdpPacket))
         ElseIf oPacket.PayloadData.Length > 4 AndAlso oPacket.PayloadData(0) = 3 Then
             oMessage = Aliasing.SignallingDecoder.ParseTcpPayload(CType(oPacket, TcpPacket), oPacket.PayloadData.Length)
@@ -34,10 +32,6 @@ Partial Public Class PacketProcessorClass
     ''' hour, as a handset re-registers well within that.
     ''' </summary>
     Private Const RAS_REGISTRATION_SECONDS As Integer = 3600
-    ''' <summary>
-    ''' The sending card's address of the frame being processed, for registrations.
-    ''' </summary>
-    Private mLastSourceMAC As String = String.Empty
 
     ''' <summary>
     ''' Q.931 set-up starts a call between the calling and called numbers (display text names the

@@ -40,6 +40,7 @@ Public Class PacketProcessorClass
     Public Sub ProcessPacket(oRawCapture As RawCapture)
         Try
             Dim oPacket As Packet = oRawCapture.GetPacket()
+            mLastSourceMAC = If(TypeOf oPacket Is EthernetPacket, CType(oPacket, EthernetPacket).SourceHardwareAddress.ToString, String.Empty)
             Dim oIPv4Packet As IPv4Packet = oPacket.Extract(Of IPv4Packet)()
             If oIPv4Packet Is Nothing Then Exit Sub
             If (oIPv4Packet.FragmentFlags And 1) = 1 OrElse oIPv4Packet.FragmentOffset > 0 Then

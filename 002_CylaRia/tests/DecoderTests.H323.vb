@@ -71,4 +71,28 @@ Partial Public Class DecoderTests
         Assert.Null(Aliasing.SignallingDecoder.ParseUdpPayload(Udp("10.0.5.1", 1719, "10.0.5.2", 1719, bRequest.Take(64).ToArray)))
     End Sub
 
+    <Fact>
+    Public Sub H323_SetupStartsCallAvayaKeysAndScreenReachPartyAndDisplayReleaseEndsIt()
+        Dim bSetup = Q931Frame(5, Bytes(&H6C, 6, 1, &H80, 50, 48, 49, 50), Bytes(&H70, 4, &H81, 51, 48, 49), Bytes(&H28, 2, 65, 66), UserUser(Bytes(&H20, 0)))
+        Dim bKey = Q931Frame(&H62, UserUser(H225NonStandard(Bytes(5, 1, 0, &H7F, 5))))
+        Dim bScreen = Q931Frame(&H62, UserUser(H225NonStandard(Bytes(7, 1, 0, &HA3, &HE3, 72, 105))))
+        Dim oProcessor = Replay(TcpFrame("10.5.1.1", 1720, "10.5.1.2", 1720, bSetup), TcpFrame("10.5.1.1", 1720, "10.5.1.2", 1720, bKey), TcpFrame("10.5.1.1", 1720, "10.5.1.2", 1720, bScreen))
+        Dim oCall As CallClass = oProcessor.oCalls.GetCallByID("Q931:5")
+        Assert.Equal({"2012", "AB", "301"}, {oCall.Caller.Phonenumber, oCall.Caller.Name, oCall.Destination.Phonenumber})
+        Assert.Equal("5", oCall.Caller.DTMFEvents.KeysOnly)
+        Assert.StartsWith("Hi ", oProcessor.Displays("10.5.1.2").ReadLine(0))
+
+        oProcessor = Replay(TcpFrame("10.5.1.1", 1720, "10.5.1.2", 1720, bSetup), TcpFrame("10.5.1.2", 1720, "10.5.1.1", 1720, Q931Frame(&H5A, Bytes(&H8, 2, &H80, &H90), UserUser(Bytes(&H25, 0)))))
+        Assert.Null(oProcessor.oCalls.GetCallByID("Q931:5"))
+    End Sub
+
+    <Fact>
+    Public Sub RAS_RegistrationRequestRegistersTheAliasAtItsAddress()
+        If Main.oRegistrations Is Nothing Then Main.oRegistrations = New RegistrationsClass
+        Dim bRequest(64) As Byte
+        bRequest(0) = 14 : bRequest(1) = 128 : bRequest(33) = &H63 : bRequest(34) = &H33
+        Replay(UdpFrame("10.5.2.1", 1719, "10.5.2.2", 1719, bRequest))
+        Assert.Equal("10.5.2.1", Main.oRegistrations.LookupViaPhoneNumber("[#310][#80][#80][#80]").IPAddress)
+    End Sub
+
 End Class
