@@ -102,9 +102,10 @@ Partial Public Class PacketProcessorClass
     End Function
 
     ''' <summary>
-    ''' Acts on a message of these decoders; False for a message of another kind.
+    ''' Acts on a message of these decoders; other messages (RTCP, plain MGCP notification requests
+    ''' and responses, those of other decoders) change nothing here.
     ''' </summary>
-    Private Function ProcessDecoderMessage(oMessage As DecodedMessageClass) As Boolean
+    Private Sub ProcessDecoderMessage(oMessage As DecodedMessageClass)
         Dim bDone As Boolean = False
         ProcessH323(oMessage, bDone)
         If bDone Then
@@ -137,11 +138,8 @@ Partial Public Class PacketProcessorClass
             oCalls.RemoveByCallID(CType(oMessage, ShoretelHttpModule.ShoretelHttpCallEndMessageClass).CallID)
         ElseIf TypeOf oMessage Is MGCPCreateConnectionMessageClass OrElse TypeOf oMessage Is MGCPModifyConnectionMessageClass OrElse TypeOf oMessage Is MGCPDeleteConnectionMessageClass OrElse TypeOf oMessage Is MGCPPanasonicNotificationRequestMessageClass Then
             ProcessMGCP(oMessage)
-        ElseIf Not (TypeOf oMessage Is MGCPNotificationRequestMessageClass OrElse TypeOf oMessage Is MGCPResponseMessageClass OrElse TypeOf oMessage Is RTCPMessageClass) Then
-            Return False
         End If
-        Return True
-    End Function
+    End Sub
 
     ''' <summary>
     ''' H.323 (Q.931, H.225, RAS) and Megaco, in PacketProcessorClass.H323.vb: the TPKT and RAS
