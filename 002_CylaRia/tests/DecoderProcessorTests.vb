@@ -17,10 +17,12 @@ Public Class DecoderProcessorTests
         Dim oProcessor = Replay(
             TcpFrame("10.1.1.1", 3999, "10.1.1.2", 1000, DecoderTests.MiNETHeader(&H8169)),
             TcpFrame("10.1.1.1", 3999, "10.1.1.2", 1000, DecoderTests.MiNETCallInfo("2001", 2, "Pat", "5550100")),
-            TcpFrame("10.1.1.9", 6800, "10.1.1.2", 1000, DecoderTests.MiNETOpenTXStream(40000)))
+            TcpFrame("10.1.1.9", 6800, "10.1.1.2", 1000, DecoderTests.MiNETOpenTXStream(40000)),
+            TcpFrame("10.1.1.9", 6800, "10.1.1.2", 1000, DecoderTests.MiNETDisplayUpdate(3, 1, "Pat")))
         Dim oCall As CallClass = oProcessor.oCalls.GetCallByID("MiNET:2001")
         Assert.Equal({"5550100", "Pat", "2001"}, {oCall.Caller.Phonenumber, oCall.Caller.Name, oCall.Destination.Phonenumber})
         Assert.True(oCall.Destination.RXAudioAddressContains("127[#59]0[#59]0[#59]1", 40000))
+        Assert.Equal("   Pat ", oProcessor.Displays("10.1.1.2").ReadLine(1).Substring(0, 7))
 
         oProcessor = Replay(
             TcpFrame("10.1.1.1", 3999, "10.1.1.3", 1000, DecoderTests.MiNETHeader(&H8169)),

@@ -46,6 +46,15 @@ Partial Public Class DecoderTests
         Return b
     End Function
 
+    ''' <summary>
+    ''' A PMS text message (inbound, type 13) writing sText at column iX of row iY.
+    ''' </summary>
+    Friend Shared Function MiNETDisplayUpdate(iX As Integer, iY As Integer, sText As String) As Byte()
+        Dim b = Fields(176, 25, sText)
+        b(3) = 1 : b(11) = 13 : b(16) = &H25 : b(21) = CByte(iY) : b(22) = CByte(iX) : b(24) = CByte(sText.Length)
+        Return b
+    End Function
+
     <Fact>
     Public Sub MiNET_DecodesBodyAgainstPriorHeaderAndStreamsAndRejectsOthers()
         MiNETModule.MiNETDecode(Tcp("10.0.1.1", 3999, "10.0.1.2", 1000, MiNETHeader(&H8169)), 18)
