@@ -40,6 +40,7 @@ Public Class PacketProcessorClass
     Public Sub ProcessPacket(oRawCapture As RawCapture)
         Try
             Dim oPacket As Packet = oRawCapture.GetPacket()
+            mLastSourceMAC = If(TypeOf oPacket Is EthernetPacket, CType(oPacket, EthernetPacket).SourceHardwareAddress.ToString, String.Empty)
             Dim oIPv4Packet As IPv4Packet = oPacket.Extract(Of IPv4Packet)()
             If oIPv4Packet Is Nothing Then Exit Sub
             If (oIPv4Packet.FragmentFlags And 1) = 1 OrElse oIPv4Packet.FragmentOffset > 0 Then
@@ -100,6 +101,7 @@ Public Class PacketProcessorClass
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP (REGISTER, NEC NOTIFY, INVITE, BYE).
         ' issue 8: MGCP, H.225 RAS, ShoreTel call control, Alcatel, RTCP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeUdpSignalling(oUdpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
 
@@ -110,6 +112,7 @@ Public Class PacketProcessorClass
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP over TCP.
         ' issue 8: Megaco/H.225/Q.931 in TPKT, MiNET, ShoreTel call control and HTTP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeTcpSignalling(oTcpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
 
@@ -121,6 +124,7 @@ Public Class PacketProcessorClass
         hLog.LogDebug("VOIP: " & oDecodedMessage.ToString)
         ' issue 7: SIP messages.
         ' issue 8: the other decoders' messages.
+        ProcessDecoderMessage(oDecodedMessage)
     End Sub
 
 End Class

@@ -53,7 +53,7 @@ Friend Module DecoderPackets
     ''' Writes a pcap file (Ethernet link type) holding the frames one millisecond apart.
     ''' </summary>
     Friend Function WritePcap(ParamArray bFrames()() As Byte) As String
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".pcap")
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), System.Guid.NewGuid.ToString("N") & ".pcap")
         Using oWriter As New IO.BinaryWriter(IO.File.Create(sFile))
             oWriter.Write(&HA1B2C3D4UI) : oWriter.Write(CUShort(2)) : oWriter.Write(CUShort(4))
             oWriter.Write(0UI) : oWriter.Write(0UI) : oWriter.Write(65535UI) : oWriter.Write(1UI)
@@ -65,6 +65,19 @@ Friend Module DecoderPackets
             Next
         End Using
         Return sFile
+    End Function
+
+    ''' <summary>
+    ''' Writes the frames into a pcap file and captures it through an adapter, as EthernetMonitor
+    ''' makes them; returns that adapter's packet processor once the file is read.
+    ''' </summary>
+    Friend Function Replay(ParamArray bFrames()() As Byte) As CylaRia.PacketProcessorClass
+        Dim oDevice As New SharpPcap.LibPcap.CaptureFileReaderDevice(WritePcap(bFrames))
+        Dim oStopped As New Threading.ManualResetEvent(False)
+        AddHandler oDevice.OnCaptureStopped, Sub(sender, status) oStopped.Set()
+        Dim oAdapter As New CylaRia.EthernetMonitorAdapter(oDevice)
+        If Not oStopped.WaitOne(10000) Then Throw New TimeoutException("capture file not read")
+        Return oAdapter.oPacketProcessor
     End Function
 
 End Module
