@@ -7,6 +7,7 @@ Public Class Main_Service
     Inherits System.ServiceProcess.ServiceBase
 
     Private oHardDriveMonitor As HardDriveMonitorClass = Nothing
+    Friend oSIPRECManager As SIPRECManager = Nothing
 
     Public Sub New()
         ServiceName = "CylaRia"
@@ -71,7 +72,9 @@ Public Class Main_Service
     ''' The front-ends that create calls, each when its own settings are filled in.
     ''' </summary>
     Private Sub StartCapture()
-        ' issue 7: SIPRECManager when SIPRECUDPPort, SIPRECTLSPort or SIPRECTCPPort is set.
+        If (My.Settings.SIPRECUDPPort & My.Settings.SIPRECTLSPort & My.Settings.SIPRECTCPPort).Replace(",", "").Trim.Length > 0 Then
+            oSIPRECManager = New SIPRECManager : oSIPRECManager.Start()
+        End If
         ' issue 10: NetSapiensListnerClass (it checks NetsapiensEndpointListenURL itself) and oTAPIListner.
         ' issue 9: HandsetMonitorClass (it fills gEnabledHandset for the Mitel worker).
         ' issue 10: MiSslTunnelWorkerClass when MitelTunnelIPAddress is set, then MiSRCWorkerClass when the
@@ -80,7 +83,8 @@ Public Class Main_Service
 
     Private Sub StopCapture()
         ' issue 10: MiSRCWorkerClass and MiSslTunnelWorkerClass stop here; issue 9: HandsetMonitorClass.
-        ' issue 10: oTAPIListner and NetSapiensListnerClass stop here; issue 7: SIPRECManager.
+        ' issue 10: oTAPIListner and NetSapiensListnerClass stop here.
+        If oSIPRECManager IsNot Nothing Then oSIPRECManager.Stop() : oSIPRECManager = Nothing
     End Sub
 
     Friend Sub RestartCapture(bNeedsRemoveMitelIni As Boolean)

@@ -40,6 +40,7 @@ Public Class PacketProcessorClass
     Public Sub ProcessPacket(oRawCapture As RawCapture)
         Try
             Dim oPacket As Packet = oRawCapture.GetPacket()
+            mLastSourceMAC = If(TypeOf oPacket Is EthernetPacket, CType(oPacket, EthernetPacket).SourceHardwareAddress.ToString, String.Empty)
             Dim oIPv4Packet As IPv4Packet = oPacket.Extract(Of IPv4Packet)()
             If oIPv4Packet Is Nothing Then Exit Sub
             If (oIPv4Packet.FragmentFlags And 1) = 1 OrElse oIPv4Packet.FragmentOffset > 0 Then
@@ -98,6 +99,7 @@ Public Class PacketProcessorClass
     Private Sub ProcessUdpSignalling(oUdpPacket As UdpPacket)
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP (REGISTER, NEC NOTIFY, INVITE, BYE).
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeSIP(oUdpPacket, oUdpPacket.SourcePort, oUdpPacket.DestinationPort)
         ' issue 8: MGCP, H.225 RAS, ShoreTel call control, Alcatel, RTCP.
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
@@ -108,6 +110,7 @@ Public Class PacketProcessorClass
     Private Sub ProcessTcpSignalling(oTcpPacket As TcpPacket)
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP over TCP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeSIP(oTcpPacket, oTcpPacket.SourcePort, oTcpPacket.DestinationPort)
         ' issue 8: Megaco/H.225/Q.931 in TPKT, MiNET, ShoreTel call control and HTTP.
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
@@ -119,6 +122,7 @@ Public Class PacketProcessorClass
     Private Sub ProcessDecodedMessage(oDecodedMessage As DecodedMessageClass)
         hLog.LogDebug("VOIP: " & oDecodedMessage.ToString)
         ' issue 7: SIP messages.
+        ProcessSIP(oDecodedMessage)
         ' issue 8: the other decoders' messages.
     End Sub
 
