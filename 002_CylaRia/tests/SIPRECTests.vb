@@ -158,6 +158,35 @@ Public Class SIPRECTests
     End Sub
 
     <Fact>
+    Public Sub TcpMessagesSplitJoinedCompactOrMalformed()
+        Settings.SIPRECTCPPort = iPort.ToString
+        Service.StartService()
+        Using oClient As New TcpClient("127.0.0.1", iPort) With {.ReceiveTimeout = 5000}
+            Dim oStream As IO.Stream = oClient.GetStream
+            ' Compact header names, a folded header, and no Call-ID (dropped) before a complete one.
+            Dim sCompact As String = "OPTIONS sip:recorder@127.0.0.1 SIP/2.0" & vbCrLf & "v: SIP/2.0/TCP 127.0.0.1:5099" & vbCrLf &
+                                     "f: <sip:1001@127.0.0.1>" & vbCrLf & vbTab & ";tag=folded" & vbCrLf & "t: <sip:2002@127.0.0.1>" & vbCrLf &
+                                     "i: compact-1" & vbCrLf & "CSeq: 1 OPTIONS" & vbCrLf & "l: 0" & vbCrLf & vbCrLf
+            Dim sNoCallID As String = Request("OPTIONS", "x", 1, "", "").Replace("Call-ID: x" & vbCrLf, "")
+            Dim oBytes As Byte() = Encoding.UTF8.GetBytes(vbCrLf & sNoCallID & sCompact)
+            oStream.Write(oBytes, 0, oBytes.Length)
+            Dim oBuffer(65535) As Byte
+            Dim sAnswer As String = Encoding.UTF8.GetString(oBuffer, 0, oStream.Read(oBuffer, 0, oBuffer.Length))
+            Assert.Contains(StringTable.CachedString351() & "compact-1", sAnswer)
+            Assert.Single(sAnswer.Split({"SIP/2.0 200 OK"}, StringSplitOptions.RemoveEmptyEntries))
+            Assert.Contains(StringTable.CachedString349() & "<sip:1001@127.0.0.1> ;tag=folded", sAnswer)
+            ' One INVITE written in two pieces, the cut inside its body.
+            Dim oInvite As Byte() = Encoding.UTF8.GetBytes(Request("INVITE", "split-1", 1, "application/sdp", SDP(49170)))
+            oStream.Write(oInvite, 0, oInvite.Length - 10)
+            Threading.Thread.Sleep(200)
+            Assert.Null(Calls.GetCallByID("split-1"))
+            oStream.Write(oInvite, oInvite.Length - 10, 10)
+            Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Encoding.UTF8.GetString(oBuffer, 0, oStream.Read(oBuffer, 0, oBuffer.Length)))
+            Assert.NotNull(CallAfterAnswer("split-1", True))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BroadsoftReInvitePausesAndResumesRecording()
         Settings.SIPRECUDPPort = iPort.ToString
         Service.StartService()
