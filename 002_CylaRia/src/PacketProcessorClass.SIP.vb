@@ -3,7 +3,7 @@ Imports PacketDotNet
 ''' <summary>
 ''' PacketProcessorClass for SIP seen on the wire (passive): REGISTER updates the registrations,
 ''' INVITE starts a call between From and To with the caller's receive audio address from its SDP,
-''' BYE ends it. SIP to or from the SIPREC listener's own ports is left to the listener.
+''' its 200 answer adds the destination's, BYE ends it. SIP to or from the SIPREC listener's own ports is left to the listener.
 ''' </summary>
 Partial Public Class PacketProcessorClass
 
@@ -62,6 +62,18 @@ Partial Public Class PacketProcessorClass
                 oCall.Caller.RXAudioFormat = oSDP.RXAudioFormat
                 oCall.Caller.SDPSessionID = oSDP.SessionID
                 oCall.Caller.RXAudioAddressAdd(If(oSDP.RXAudioAddress.Length > 0, oSDP.RXAudioAddress, oInvite.SourceAddress), oSDP.RXAudioPort)
+            End If
+        ElseIf TypeOf oDecodedMessage Is SipResponseMessageClass Then
+            ' The answer to the INVITE: the destination's receive audio address from its SDP.
+            Dim oAnswer As SipResponseMessageClass = CType(oDecodedMessage, SipResponseMessageClass)
+            Dim oCall As CallClass = oCalls.GetCallByID(oAnswer.CallID)
+            Dim oSDP As SIPSessionDescriptionClass = oAnswer.SipSessionDescription
+            If oCall Is Nothing OrElse oAnswer.RequestURI <> "200" OrElse Not oAnswer.Headers.Value("CSeq").EndsWith("INVITE") Then Exit Sub
+            If oCall.ConnectedDateTimeUTC = Date.MinValue Then oCall.ConnectedDateTimeUTC = Date.UtcNow
+            If oSDP IsNot Nothing AndAlso oSDP.RXAudioPort > 0 Then
+                oCall.Destination.RXAudioFormat = oSDP.RXAudioFormat
+                oCall.Destination.SDPSessionID = oSDP.SessionID
+                oCall.Destination.RXAudioAddressAdd(If(oSDP.RXAudioAddress.Length > 0, oSDP.RXAudioAddress, oAnswer.SourceAddress), oSDP.RXAudioPort)
             End If
         ElseIf TypeOf oDecodedMessage Is SipBYEMessageClass Then
             oCalls.RemoveByCallID(CType(oDecodedMessage, SipBYEMessageClass).CallID)

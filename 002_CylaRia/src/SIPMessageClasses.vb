@@ -78,6 +78,11 @@ Public Class SipACKMessageClass
     Inherits SipMessageClass
 End Class
 
+''' <summary>A response: RequestURI holds its status code.</summary>
+Public Class SipResponseMessageClass
+    Inherits SipMessageClass
+End Class
+
 ''' <summary>
 ''' One header of a SIP message. Repeated headers are held once, their values joined with ", ".
 ''' Its elements are the ";name=value" parameters of the value, inside and after the angle

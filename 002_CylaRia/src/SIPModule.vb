@@ -40,8 +40,8 @@ Public Module SIPModule
     End Property
 
     ''' <summary>
-    ''' Decodes one SIP request. Returns Nothing for a response, for a method the recorder does not
-    ''' handle, and for text that is not a SIP request with a Call-ID and a CSeq.
+    ''' Decodes one SIP request or response (its status code in RequestURI). Returns Nothing for a
+    ''' method the recorder does not handle, and for text that is not SIP with a Call-ID and a CSeq.
     ''' </summary>
     Public Function SIPDecode(oPayload As Byte()) As DecodedMessageClass
         If oPayload Is Nothing OrElse oPayload.Length = 0 Then Return Nothing
@@ -60,7 +60,8 @@ Public Module SIPModule
 
         Dim sLines() As String = sText.Substring(0, iHeadEnd).Split({vbCrLf, vbLf}, StringSplitOptions.None)
         Dim sRequestLine() As String = sLines(0).Trim.Split(" "c)
-        If sRequestLine.Length <> 3 OrElse sRequestLine(2) <> "SIP/2.0" Then Return Nothing
+        Dim bResponse As Boolean = sRequestLine.Length >= 2 AndAlso sRequestLine(0) = "SIP/2.0"
+        If Not bResponse AndAlso (sRequestLine.Length <> 3 OrElse sRequestLine(2) <> "SIP/2.0") Then Return Nothing
 
         Dim oHeaders As SIPHeaders = SIPHeaders.Parse(sLines)
         If oHeaders.Value("Call-ID").Length = 0 OrElse oHeaders.Value("CSeq").Length = 0 Then Return Nothing
@@ -87,7 +88,9 @@ Public Module SIPModule
         End If
 
         Dim oMessage As SipMessageClass
-        Select Case sRequestLine(0)
+        Select Case If(bResponse, "SIP/2.0", sRequestLine(0))
+            Case "SIP/2.0"
+                oMessage = New SipResponseMessageClass
             Case "INVITE"
                 oMessage = New SipINVITEMessageClass
             Case "INFO"

@@ -270,15 +270,18 @@ Public Class PassiveSIPTests
     End Function
 
     <Fact>
-    Public Sub RegisterInviteRtpAndByeFromThePcap()
+    Public Sub RegisterInviteAnswerRtpAndByeFromThePcap()
         Dim oFrames As New List(Of KeyValuePair(Of Date, Byte()))
         oFrames.Add(SipFrame(T0, "00-11-22-33-44-55", "10.0.0.5", "10.0.0.1",
                              "REGISTER sip:pbx SIP/2.0" & vbCrLf & "From: ""Desk 1001"" <sip:1001@pbx>;tag=r1" & vbCrLf & "To: <sip:1001@pbx>" & vbCrLf &
                              "Call-ID: reg-1" & vbCrLf & "CSeq: 1 REGISTER" & vbCrLf & "User-Agent: Phone 1.0" & vbCrLf & "Expires: 600" & vbCrLf & vbCrLf))
         oFrames.Add(SipFrame(T0.AddMilliseconds(10), "00-11-22-33-44-55", "10.0.0.5", "10.0.0.1",
                              SIPRECTests.Request("INVITE", "wire-1", 1, "application/sdp", SIPRECTests.SDP(40000))))
+        Dim sOK As String = SIPRECTests.Request("INVITE", "wire-1", 1, "application/sdp", SIPRECTests.SDP(41000)).Replace("INVITE sip:recorder@127.0.0.1 SIP/2.0", "SIP/2.0 200 OK")
+        oFrames.Add(SipFrame(T0.AddMilliseconds(50), "00-66-77-88-99-AA", "10.0.0.1", "10.0.0.5", sOK))
         For iSequence = 1 To 50
             oFrames.Add(CapturePackets.Rtp(T0.AddMilliseconds(100 + iSequence * 20), "10.0.0.5", 40000, 8, iSequence, &H5555, 9, 160))
+            If iSequence <= 25 Then oFrames.Add(CapturePackets.Rtp(T0.AddMilliseconds(100 + iSequence * 20), "10.0.0.1", 41000, 0, iSequence, &H6666, 9, 160))
         Next
         oFrames.Add(SipFrame(T0.AddSeconds(2), "00-11-22-33-44-55", "10.0.0.5", "10.0.0.1", SIPRECTests.Request("BYE", "wire-1", 2, "", "")))
 
@@ -305,6 +308,8 @@ Public Class PassiveSIPTests
         Assert.Equal("2002", oRecord.SelectSingleNode("/call/destination/@phonenumber").Value)
         Assert.Equal("10.0.0.5:40000", oRecord.SelectSingleNode("/call/caller/@mediaendpoint").Value)
         Assert.Equal(50 * 160, IO.File.ReadAllBytes(IO.Path.Combine(sQueue, oRecord.SelectSingleNode("/call/caller/audio/@filename").Value)).Length)
+        Assert.Equal("10.0.0.1:41000", oRecord.SelectSingleNode("/call/destination/@mediaendpoint").Value)
+        Assert.Equal(25 * 160, IO.File.ReadAllBytes(IO.Path.Combine(sQueue, oRecord.SelectSingleNode("/call/destination/audio/@filename").Value)).Length)
     End Sub
 
 End Class
