@@ -212,6 +212,27 @@ Public Class SIPRECTests
     End Sub
 
     <Fact>
+    Public Sub CiscoInviteTakesTheCallerAndDropsTheTransferredLeg()
+        Settings.SIPRECUDPPort = iPort.ToString
+        Service.StartService()
+        Using oClient As New UdpClient("127.0.0.1", iPort)
+            oClient.Client.ReceiveTimeout = 5000
+            Dim sFrom As String = "From: ""Alice"" <sip:1001@127.0.0.1>;tag=src1"
+            Dim sBLeg As String = Request("INVITE", "cisco-b", 1, "application/sdp", SDP(49170)).Replace(sFrom, sFrom & ";X-Cisco_Alt;CiscoRemoteRef_ci=42").Replace("CSeq: 1 INVITE" & vbCrLf, "CSeq: 1 INVITE" & vbCrLf & "Supported: timer, siprec" & vbCrLf)
+            Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, sBLeg))
+            Dim oBLeg As CallClass = CallAfterAnswer("cisco-b", True)
+            Assert.Equal("42", oBLeg.CiscoRefCi)
+            Assert.Equal("1001", oBLeg.Caller.Phonenumber)
+            Assert.Equal("Alice", oBLeg.Caller.Name)
+            Assert.True(oBLeg.KeepRecording)
+            ' The A leg of a transfer names the B leg's reference as its cili: a duplicate, not kept.
+            Dim sALeg As String = sBLeg.Replace("cisco-b", "cisco-a").Replace("CiscoRemoteRef_ci=42", "CiscoRemoteRef_ci=43;CiscoRemoteRef_cili=42")
+            Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, sALeg))
+            Assert.False(CallAfterAnswer("cisco-a", True).KeepRecording)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TlsGenericInviteWithTheConfiguredCertificate()
         Dim sFolder As String = IO.Path.Combine(LogFolder, "tls")
         IO.Directory.CreateDirectory(sFolder)
