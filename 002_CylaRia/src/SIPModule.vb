@@ -68,7 +68,7 @@ Public Module SIPModule
 
         Dim sBody As String = sText.Substring(iBodyStart)
         Dim iContentLength As Integer
-        If Integer.TryParse(oHeaders.Value("Content-Length"), iContentLength) AndAlso iContentLength < Encoding.UTF8.GetByteCount(sBody) Then
+        If Integer.TryParse(oHeaders.Value("Content-Length"), iContentLength) AndAlso iContentLength >= 0 AndAlso iContentLength < Encoding.UTF8.GetByteCount(sBody) Then
             sBody = Encoding.UTF8.GetString(Encoding.UTF8.GetBytes(sBody), 0, iContentLength)
         End If
 
@@ -88,7 +88,7 @@ Public Module SIPModule
         End If
 
         Dim oMessage As SipMessageClass
-        Select Case If(bResponse, "SIP/2.0", sRequestLine(0))
+        Select Case sRequestLine(0)
             Case "SIP/2.0"
                 oMessage = New SipResponseMessageClass
             Case "INVITE"
