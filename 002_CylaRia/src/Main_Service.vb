@@ -7,6 +7,8 @@ Public Class Main_Service
     Inherits System.ServiceProcess.ServiceBase
 
     Private oHardDriveMonitor As HardDriveMonitorClass = Nothing
+    Private oNetSapiensListner As NetSapiensListnerClass = Nothing
+    Private oMiSslTunnelWorker As MiSslTunnelWorkerClass = Nothing
 
     Public Sub New()
         ServiceName = "CylaRia"
@@ -72,15 +74,20 @@ Public Class Main_Service
     ''' </summary>
     Private Sub StartCapture()
         ' issue 7: SIPRECManager when SIPRECUDPPort, SIPRECTLSPort or SIPRECTCPPort is set.
-        ' issue 10: NetSapiensListnerClass (it checks NetsapiensEndpointListenURL itself) and oTAPIListner.
+        oNetSapiensListner = New NetSapiensListnerClass : oNetSapiensListner.Start()
         ' issue 9: HandsetMonitorClass (it fills gEnabledHandset for the Mitel worker).
-        ' issue 10: MiSslTunnelWorkerClass when MitelTunnelIPAddress is set, then MiSRCWorkerClass when the
-        '           OIG settings (ICPAddress, OIGAddress) are set.
+        If My.Settings.MitelTunnelIPAddress.Length > 0 AndAlso My.Settings.MitelSRCIPAddress.Length > 0 Then
+            oMiSslTunnelWorker = New MiSslTunnelWorkerClass : oMiSslTunnelWorker.Start()
+        End If
+        ' issue 10: MiSRCWorkerClass when the OIG settings (ICPAddress, OIGAddress) are set.
     End Sub
 
     Private Sub StopCapture()
-        ' issue 10: MiSRCWorkerClass and MiSslTunnelWorkerClass stop here; issue 9: HandsetMonitorClass.
-        ' issue 10: oTAPIListner and NetSapiensListnerClass stop here; issue 7: SIPRECManager.
+        ' issue 10: MiSRCWorkerClass stops here.
+        If oMiSslTunnelWorker IsNot Nothing Then oMiSslTunnelWorker.Stop() : oMiSslTunnelWorker = Nothing
+        ' issue 9: HandsetMonitorClass.
+        If oNetSapiensListner IsNot Nothing Then oNetSapiensListner.Stop() : oNetSapiensListner = Nothing
+        ' issue 7: SIPRECManager.
     End Sub
 
     Friend Sub RestartCapture(bNeedsRemoveMitelIni As Boolean)
