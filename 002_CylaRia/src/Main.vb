@@ -23,11 +23,11 @@ Public Module Main
     Public oRegistrations As RegistrationsClass = Nothing
     Public oReconfigureMonitor As ReconfigureMonitorClass = Nothing
     Public oRequestProcessMonitor As RequestProcessMonitorClass = Nothing
+    Public oTAPIListner As TAPIListnerClass = Nothing
     ' Declared here as their classes come into the build (README, "Left out of the build"):
     '   issue 6:  Public oEthernetMonitor As EthernetMonitor = Nothing
     '   issue 9:  Public oUploadMonitor As UploadMonitorClass = Nothing
     '             Public oRequestUploadMonitor As ServerRequestUploadMonitorClass = Nothing
-    '   issue 10: Public oTAPIListner As TAPIListnerClass = Nothing
 
     ''' <summary>The running service, for ReConfigureFunction.</summary>
     Friend oService As Main_Service = Nothing

@@ -75,6 +75,8 @@ Public Class Main_Service
     Private Sub StartCapture()
         ' issue 7: SIPRECManager when SIPRECUDPPort, SIPRECTLSPort or SIPRECTCPPort is set.
         oNetSapiensListner = New NetSapiensListnerClass : oNetSapiensListner.Start()
+        ' TAPI has no setting of its own: the listener starts, and runs once the library takes its serial number.
+        oTAPIListner = New TAPIListnerClass : oTAPIListner.Start()
         ' issue 9: HandsetMonitorClass (it fills gEnabledHandset for the Mitel worker).
         If My.Settings.MitelTunnelIPAddress.Length > 0 AndAlso My.Settings.MitelSRCIPAddress.Length > 0 Then
             oMiSslTunnelWorker = New MiSslTunnelWorkerClass : oMiSslTunnelWorker.Start()
@@ -86,6 +88,7 @@ Public Class Main_Service
         ' issue 10: MiSRCWorkerClass stops here.
         If oMiSslTunnelWorker IsNot Nothing Then oMiSslTunnelWorker.Stop() : oMiSslTunnelWorker = Nothing
         ' issue 9: HandsetMonitorClass.
+        If oTAPIListner IsNot Nothing Then oTAPIListner.Stop() : oTAPIListner = Nothing
         If oNetSapiensListner IsNot Nothing Then oNetSapiensListner.Stop() : oNetSapiensListner = Nothing
         ' issue 7: SIPRECManager.
     End Sub
