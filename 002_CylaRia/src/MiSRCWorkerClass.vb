@@ -321,10 +321,11 @@ Public Class MiSRCWorkerClass
                                         hLog.LogNormal(String.Format("Status: Found {0} DeviceNumber nodes", xmlNodes.Count))
 
                                         'wait to get some handsets
-                                        While gEnabledHandset.Count = 0
+                                        While gEnabledHandset.Count = 0 AndAlso Not RequestStop
                                             hLog.LogNormal("Waiting for handsets to be enabled.")
                                             Thread.Sleep(5000)
                                         End While
+                                        If RequestStop Then Exit Select
 
                                         ' A new bag is made for each registration, so devices from
                                         ' an earlier session are dropped. The controller below is
