@@ -9,6 +9,7 @@ Public Class Main_Service
     Private oHardDriveMonitor As HardDriveMonitorClass = Nothing
     Private oNetSapiensListner As NetSapiensListnerClass = Nothing
     Private oMiSslTunnelWorker As MiSslTunnelWorkerClass = Nothing
+    Private oMiSRCWorker As MiSRCWorkerClass = Nothing
 
     Public Sub New()
         ServiceName = "CylaRia"
@@ -81,11 +82,13 @@ Public Class Main_Service
         If My.Settings.MitelTunnelIPAddress.Length > 0 AndAlso My.Settings.MitelSRCIPAddress.Length > 0 Then
             oMiSslTunnelWorker = New MiSslTunnelWorkerClass : oMiSslTunnelWorker.Start()
         End If
-        ' issue 10: MiSRCWorkerClass when the OIG settings (ICPAddress, OIGAddress) are set.
+        If My.Settings.ICPAddress.Length > 0 AndAlso My.Settings.OIGAddress.Length > 0 Then
+            oMiSRCWorker = New MiSRCWorkerClass : oMiSRCWorker.Start()
+        End If
     End Sub
 
     Private Sub StopCapture()
-        ' issue 10: MiSRCWorkerClass stops here.
+        If oMiSRCWorker IsNot Nothing Then oMiSRCWorker.Stop() : oMiSRCWorker = Nothing
         If oMiSslTunnelWorker IsNot Nothing Then oMiSslTunnelWorker.Stop() : oMiSslTunnelWorker = Nothing
         ' issue 9: HandsetMonitorClass.
         If oTAPIListner IsNot Nothing Then oTAPIListner.Stop() : oTAPIListner = Nothing

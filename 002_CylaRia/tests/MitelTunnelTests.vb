@@ -4,7 +4,7 @@ Imports Xunit
 Public Class MitelTunnelTests
     ''' <summary>
     ''' The tunnel enrols through the native stand-in in the order MiSslTunnelWorkerClass drives it
-    ''' (whose thread places its ini beside the entry assembly, which a test host lacks), starts the
+    ''' (whose thread places its ini beside the entry assembly, here the test host's), starts the
     ''' tunnel from 127.0.0.1:6810 to the SRC settings, and the SRC peer answers a session request
     ''' sent through it. The reader finds a message's end by hidden entry 589, so the peer marks each
     ''' message with that token.

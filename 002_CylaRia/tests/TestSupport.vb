@@ -22,4 +22,30 @@ Friend Module TestSupport
         End While
         Return oCondition()
     End Function
+
+    ''' <summary>
+    ''' Runs a test body in a new domain that loads this assembly's config: Mono's Web API self-host
+    ''' needs its binding redirects to Web API 5.2.9, which the test host's own domain lacks. Web API
+    ''' tests all run so, because Mono shares an assembly loaded from the GAC with later domains.
+    ''' </summary>
+    Friend Sub RunInConfiguredDomain(oBody As CrossAppDomainDelegate)
+        Dim sAssembly As String = GetType(TestSupport).Assembly.Location
+        Dim oDomain As AppDomain = AppDomain.CreateDomain("configured", Nothing, New AppDomainSetup With {.ApplicationBase = IO.Path.GetDirectoryName(sAssembly), .ConfigurationFile = sAssembly & ".config"})
+        Try
+            oDomain.SetData("body", oBody)
+            oDomain.DoCallBack(AddressOf RunBody)
+            Dim sFailure As String = CStr(oDomain.GetData("failure"))
+            If sFailure IsNot Nothing Then Throw New Xunit.Sdk.XunitException(sFailure)
+        Finally
+            AppDomain.Unload(oDomain)
+        End Try
+    End Sub
+
+    Private Sub RunBody()
+        Try
+            CType(AppDomain.CurrentDomain.GetData("body"), CrossAppDomainDelegate)()
+        Catch ex As Exception
+            AppDomain.CurrentDomain.SetData("failure", ex.ToString)
+        End Try
+    End Sub
 End Module
