@@ -125,14 +125,14 @@ Public Class XMLSocketReader
                         iBytesRead = oClient.Client.Receive(oBuff, oBuff.Length, SocketFlags.None)
                     Catch ex As SocketException
                         ' Winsock codes: 10054 is a connection reset by the peer, 10060 is a
-                        ' receive timeout. A reset closes the client, so IsConnected reports
-                        ' False afterwards.
+                        ' receive timeout (10035, would block, under Mono on Linux). A reset
+                        ' closes the client, so IsConnected reports False afterwards.
                         Select Case ex.ErrorCode
                             Case 10054
                                 hLog.LogNormal(L.CachedString590)
                                 Close()
                                 Return Nothing
-                            Case 10060 'Timeout
+                            Case 10060, 10035 'Timeout
                                 Return Nothing
                             Case Else
                                 Throw
