@@ -80,4 +80,36 @@ Public Class MiSRCWorkerTests
             oPeer.Stop()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Push mode: when the OIG lets the session expire, the controller's refused keep-alive (every
+    ''' 30 s) shuts it down; the worker then closes the SRC link and registers again with a new SRC
+    ''' session and a new OIG session.
+    ''' </summary>
+    <Fact>
+    Public Sub ExpiredOigSessionStartsANewRegistration()
+        NewAdapter()
+        gEnabledHandset = New Concurrent.ConcurrentBag(Of String)({"2001"})
+        Using oOig As New OigServer(0, 10)
+            UseOig(oOig)
+            Dim oListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            oListener.Start()
+            CylaRia.My.MySettings.Default.EventHandlerUrl = "http://127.0.0.1:" & CType(oListener.LocalEndpoint, Net.IPEndPoint).Port & "/oig/events"
+            oListener.Stop()
+            Dim oPeer As New SrcPeer(6810, {"2001"}, {}) With {.MessageMark = App.Text.StringTable.CachedString589}
+            oPeer.Start()
+            Dim oWorker As New MiSRCWorkerClass
+            Try
+                oWorker.Start()
+                Assert.True(TestSupport.WaitFor(Function() oWorker.oigController IsNot Nothing, 20))
+                Dim oFirst As MitelOIGEngine.OIGController = oWorker.oigController
+                Assert.True(TestSupport.WaitFor(Function() oFirst.Shutdown, 45))
+                Assert.True(TestSupport.WaitFor(Function() oPeer.SessionCount >= 2 AndAlso oWorker.oigController IsNot oFirst AndAlso oWorker.oigController IsNot Nothing, 30))
+                Assert.NotEqual(oFirst.sessionIdent, oWorker.oigController.sessionIdent)
+            Finally
+                oWorker.Stop()
+                oPeer.Stop()
+            End Try
+        End Using
+    End Sub
 End Class
