@@ -58,7 +58,8 @@ Public Class CdcTests
     End Sub
 
     ''' <summary>
-    ''' CCOpen creates an unknown call; events for an unknown CallId change nothing and get 200;
+    ''' CCOpen creates an unknown call; Redirection and TerminationAttempt are only acknowledged, and
+    ''' events for an unknown CallId change nothing; all get 200;
     ''' an empty body or bad XML gets 400; without exactly one adapter every event gets 503.
     ''' </summary>
     <Fact>
@@ -72,6 +73,9 @@ Public Class CdcTests
         Assert.Equal("2002", oCalls.GetCallByID("call-2").Caller.Phonenumber)
         Assert.Equal(HttpStatusCode.OK, Post("<Cdc><Release><CallId>no-such-call</CallId></Release></Cdc>").StatusCode)
         Assert.Equal(HttpStatusCode.OK, Post("<Cdc><Answer><CallId>no-such-call</CallId><AnsweringPartyId>sip:1@pbx</AnsweringPartyId></Answer></Cdc>").StatusCode)
+        Assert.Equal(HttpStatusCode.OK, Post("<Cdc><Redirection><CallId>call-2</CallId><RedirectedToPartyId>sip:2003@pbx</RedirectedToPartyId></Redirection></Cdc>").StatusCode)
+        Assert.Equal(HttpStatusCode.OK, Post("<Cdc><TerminationAttempt><CallId>call-3</CallId><CalledPartyId>sip:2004@pbx</CalledPartyId></TerminationAttempt></Cdc>").StatusCode)
+        Assert.Null(oCalls.GetCallByID("call-3"))
         Assert.NotNull(oCalls.GetCallByID("call-2"))
 
         Assert.Equal(HttpStatusCode.BadRequest, Post("").StatusCode)
