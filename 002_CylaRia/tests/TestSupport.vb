@@ -1,7 +1,5 @@
 Imports Xunit
 
-' The service's parts share globals (logs, settings, the call list), so tests run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>Opens the service's main log once, in a temporary folder, as Main_Service does at start.</summary>
 Friend Module TestSupport
