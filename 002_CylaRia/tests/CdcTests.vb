@@ -30,10 +30,6 @@ Public Class CdcTests
 
     <Fact>
     Public Sub OriginationToReleaseWritesTheCallRecord()
-        TestSupport.RunInConfiguredDomain(AddressOf OriginationToRelease)
-    End Sub
-
-    Private Shared Sub OriginationToRelease()
         Dim oCalls = NewAdapter().oPacketProcessor.oCalls
         Assert.Equal(HttpStatusCode.OK, Post("<Cdc><Origination CaseId=""c1""><CallId>call-1</CallId><CallingPartyId>sip:2001@pbx</CallingPartyId><CalledPartyId>sip:5550100@pbx</CalledPartyId></Origination></Cdc>").StatusCode)
         Dim oCall As CallClass = oCalls.GetCallByID("call-1")
@@ -64,10 +60,6 @@ Public Class CdcTests
     ''' </summary>
     <Fact>
     Public Sub ErrorPathsAndUnknownCalls()
-        TestSupport.RunInConfiguredDomain(AddressOf ErrorPaths)
-    End Sub
-
-    Private Shared Sub ErrorPaths()
         Dim oCalls = NewAdapter().oPacketProcessor.oCalls
         Assert.Equal(HttpStatusCode.OK, Post("<Cdc><CCOpen CaseId=""sip:2002@pbx""><CallId>call-2</CallId><CccId>ccc-2</CccId></CCOpen></Cdc>").StatusCode)
         Assert.Equal("2002", oCalls.GetCallByID("call-2").Caller.Phonenumber)
@@ -94,10 +86,6 @@ Public Class CdcTests
     ''' </summary>
     <Fact>
     Public Sub ListenerAnswersAtItsUrlUntilStopped()
-        TestSupport.RunInConfiguredDomain(AddressOf RunListener)
-    End Sub
-
-    Private Shared Sub RunListener()
         TestSupport.OpenLog()
         CylaRia.My.MySettings.Default.NetsapiensEndpointListenURL = "http://127.0.0.1:18090/"
         Dim oListener As New NetSapiensListnerClass

@@ -10,6 +10,7 @@ Public Class MiSRCWorkerTests
         oEthernetMonitor = New EthernetMonitor
         Dim oAdapter As New EthernetMonitorAdapter(If(sDevice Is Nothing, Nothing, SharpPcap.LibPcap.LibPcapLiveDeviceList.Instance.First(Function(d) d.Name = sDevice)))
         oEthernetMonitor.Adapters.Add(oAdapter)
+        oAdapter.Start()
         Return oAdapter
     End Function
 

@@ -92,11 +92,15 @@ static void *accept_loop(void *arg)
 
 int _MiSslTunnelCreateInstance(tunnel_t **pInstance, const char *config, const char *password)
 {
-    char line[512], local[300] = "", remote[300] = "";
+    char line[512], local[300] = "", remote[300] = "", path[4096], *c;
     int in_local = 0;
     tunnel_t *t;
-    FILE *f = fopen(config, "r");
+    FILE *f;
     (void)password;
+    /* The caller builds the path Windows-style, with backslashes. */
+    snprintf(path, sizeof path, "%s", config);
+    for (c = path; *c; c++) if (*c == '\\') *c = '/';
+    f = fopen(path, "r");
     if (f == NULL) return MST_BAD_CONFIG;
     while (fgets(line, sizeof line, f)) {
         char key[64], value[300];

@@ -173,10 +173,14 @@ Namespace MitelSRC
     End Class
 
     Public Module Program
-        ''' <summary>MitelSRC.exe [port] [devices,comma,separated] [script file] [message mark]</summary>
+        ''' <summary>MitelSRC.exe port devices,comma,separated [script file] [message mark]</summary>
         Public Sub Main(args As String())
-            Dim iPort As Integer = If(args.Length > 0, CInt(args(0)), 6810)
-            Dim aDevices As String() = If(args.Length > 1, args(1).Split(","c), {"2001"})
+            If args.Length < 2 Then
+                Console.WriteLine("MitelSRC.exe <port> <devices,comma,separated> [script file] [message mark]")
+                Return
+            End If
+            Dim iPort As Integer = CInt(args(0))
+            Dim aDevices As String() = args(1).Split(","c)
             Dim aScript As String() = If(args.Length > 2, File.ReadAllLines(args(2)), New String() {})
             Dim oPeer As New SrcPeer(iPort, aDevices, aScript)
             If args.Length > 3 Then oPeer.MessageMark = args(3)
