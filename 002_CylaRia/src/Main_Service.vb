@@ -15,6 +15,9 @@ Public Class Main_Service
     Private oHandsetMonitor As HandsetMonitorClass = Nothing
     Private oRequestDownloadMonitor As ServerRequestDownloadMonitorClass = Nothing
     Private oWiresharkMonitor As WiresharkMonitorClass = Nothing
+    Private oNetSapiensListner As NetSapiensListnerClass = Nothing
+    Private oMiSslTunnelWorker As MiSslTunnelWorkerClass = Nothing
+    Private oMiSRCWorker As MiSRCWorkerClass = Nothing
 
     Public Sub New()
         ServiceName = "CylaRia"
@@ -99,16 +102,25 @@ Public Class Main_Service
         If (My.Settings.SIPRECUDPPort & My.Settings.SIPRECTLSPort & My.Settings.SIPRECTCPPort).Replace(",", "").Trim.Length > 0 Then
             oSIPRECManager = New SIPRECManager : oSIPRECManager.Start()
         End If
-        ' issue 10: NetSapiensListnerClass (it checks NetsapiensEndpointListenURL itself) and oTAPIListner.
+        oNetSapiensListner = New NetSapiensListnerClass : oNetSapiensListner.Start()
+        ' TAPI has no setting of its own: the listener starts, and runs once the library takes its serial number.
+        oTAPIListner = New TAPIListnerClass : oTAPIListner.Start()
+        ' The handset monitor fills gEnabledHandset for the Mitel worker.
         oHandsetMonitor = New HandsetMonitorClass : oHandsetMonitor.Start()
-        ' issue 10: MiSslTunnelWorkerClass when MitelTunnelIPAddress is set, then MiSRCWorkerClass when the
-        '           OIG settings (ICPAddress, OIGAddress) are set.
+        If My.Settings.MitelTunnelIPAddress.Length > 0 AndAlso My.Settings.MitelSRCIPAddress.Length > 0 Then
+            oMiSslTunnelWorker = New MiSslTunnelWorkerClass : oMiSslTunnelWorker.Start()
+        End If
+        If My.Settings.ICPAddress.Length > 0 AndAlso My.Settings.OIGAddress.Length > 0 Then
+            oMiSRCWorker = New MiSRCWorkerClass : oMiSRCWorker.Start()
+        End If
     End Sub
 
     Private Sub StopCapture()
-        ' issue 10: MiSRCWorkerClass and MiSslTunnelWorkerClass stop here.
+        If oMiSRCWorker IsNot Nothing Then oMiSRCWorker.Stop() : oMiSRCWorker = Nothing
+        If oMiSslTunnelWorker IsNot Nothing Then oMiSslTunnelWorker.Stop() : oMiSslTunnelWorker = Nothing
         If oHandsetMonitor IsNot Nothing Then oHandsetMonitor.Stop()
-        ' issue 10: oTAPIListner and NetSapiensListnerClass stop here.
+        If oTAPIListner IsNot Nothing Then oTAPIListner.Stop() : oTAPIListner = Nothing
+        If oNetSapiensListner IsNot Nothing Then oNetSapiensListner.Stop() : oNetSapiensListner = Nothing
         If oSIPRECManager IsNot Nothing Then oSIPRECManager.Stop() : oSIPRECManager = Nothing
     End Sub
 
