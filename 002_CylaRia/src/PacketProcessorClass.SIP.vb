@@ -12,9 +12,6 @@ Partial Public Class PacketProcessorClass
     ''' </summary>
     Private Const SIP_DEFAULT_REGISTRATION_SECONDS As Integer = 3600
 
-    ''' <summary>The source MAC address of the frame being processed (empty when it has none).</summary>
-    Private mLastSourceMAC As String = String.Empty
-
     Private Function DecodeSIP(oPacket As TransportPacket, iSourcePort As Integer, iDestinationPort As Integer) As DecodedMessageClass
         Dim oMessage As DecodedMessageClass = SIPDecode(oPacket.PayloadData)
         If oMessage Is Nothing Then Return Nothing
