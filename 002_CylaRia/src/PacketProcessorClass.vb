@@ -40,6 +40,7 @@ Public Class PacketProcessorClass
     Public Sub ProcessPacket(oRawCapture As RawCapture)
         Try
             Dim oPacket As Packet = oRawCapture.GetPacket()
+            mLastSourceMAC = If(TypeOf oPacket Is EthernetPacket, CType(oPacket, EthernetPacket).SourceHardwareAddress.ToString, String.Empty)
             Dim oIPv4Packet As IPv4Packet = oPacket.Extract(Of IPv4Packet)()
             If oIPv4Packet Is Nothing Then Exit Sub
             If (oIPv4Packet.FragmentFlags And 1) = 1 OrElse oIPv4Packet.FragmentOffset > 0 Then
@@ -68,8 +69,9 @@ Public Class PacketProcessorClass
     End Sub
 
     ''' <summary>
-    ''' RTP audio goes into the party's stream; an RFC 2833 event ends up once in the party's DTMF
-    ''' list, timed from the call's start. Nothing is recorded while recording is disabled.
+    ''' RTP audio of a known codec goes into the party's stream (comfort noise and the like stay
+    ''' out); an RFC 2833 event ends up once in the party's DTMF list, timed from the call's start.
+    ''' Nothing is recorded while recording is disabled.
     ''' </summary>
     Private Sub ProcessRTP(oParty As CallPartyClass, oUdpPacket As UdpPacket, dtArrivalUTC As Date)
         oParty.LastActivityUTC = Date.UtcNow
@@ -78,7 +80,7 @@ Public Class PacketProcessorClass
         If TypeOf oMessage Is RTPAudioMessageClass Then
             Dim oAudio As RTPAudioMessageClass = CType(oMessage, RTPAudioMessageClass)
             oAudio.ArrivalTimeUTC = dtArrivalUTC
-            oParty.mRTPStreamClass.AddPacket(oAudio)
+            If RTPPayloadTypeToeNum(oAudio.PayloadType) <> RTPAudioType.Unknown Then oParty.mRTPStreamClass.AddPacket(oAudio)
         ElseIf TypeOf oMessage Is RTPDTMFMessageClass Then
             Dim oDTMF As RTPDTMFMessageClass = CType(oMessage, RTPDTMFMessageClass)
             If Not oDTMF.EndOfEvent Then
@@ -98,7 +100,9 @@ Public Class PacketProcessorClass
     Private Sub ProcessUdpSignalling(oUdpPacket As UdpPacket)
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP (REGISTER, NEC NOTIFY, INVITE, BYE).
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeSIP(oUdpPacket, oUdpPacket.SourcePort, oUdpPacket.DestinationPort)
         ' issue 8: MGCP, H.225 RAS, ShoreTel call control, Alcatel, RTCP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeUdpSignalling(oUdpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
 
@@ -108,7 +112,9 @@ Public Class PacketProcessorClass
     Private Sub ProcessTcpSignalling(oTcpPacket As TcpPacket)
         Dim oDecodedMessage As DecodedMessageClass = Nothing
         ' issue 7: SIP over TCP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeSIP(oTcpPacket, oTcpPacket.SourcePort, oTcpPacket.DestinationPort)
         ' issue 8: Megaco/H.225/Q.931 in TPKT, MiNET, ShoreTel call control and HTTP.
+        If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeTcpSignalling(oTcpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
 
@@ -119,7 +125,9 @@ Public Class PacketProcessorClass
     Private Sub ProcessDecodedMessage(oDecodedMessage As DecodedMessageClass)
         hLog.LogDebug("VOIP: " & oDecodedMessage.ToString)
         ' issue 7: SIP messages.
+        ProcessSIP(oDecodedMessage)
         ' issue 8: the other decoders' messages.
+        ProcessDecoderMessage(oDecodedMessage)
     End Sub
 
 End Class

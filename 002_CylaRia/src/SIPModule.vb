@@ -40,8 +40,8 @@ Public Module SIPModule
     End Property
 
     ''' <summary>
-    ''' Decodes one SIP request. Returns Nothing for a response, for a method the recorder does not
-    ''' handle, and for text that is not a SIP request with a Call-ID and a CSeq.
+    ''' Decodes one SIP request or response (its status code in RequestURI). Returns Nothing for a
+    ''' method the recorder does not handle, and for text that is not SIP with a Call-ID and a CSeq.
     ''' </summary>
     Public Function SIPDecode(oPayload As Byte()) As DecodedMessageClass
         If oPayload Is Nothing OrElse oPayload.Length = 0 Then Return Nothing
@@ -60,14 +60,15 @@ Public Module SIPModule
 
         Dim sLines() As String = sText.Substring(0, iHeadEnd).Split({vbCrLf, vbLf}, StringSplitOptions.None)
         Dim sRequestLine() As String = sLines(0).Trim.Split(" "c)
-        If sRequestLine.Length <> 3 OrElse sRequestLine(2) <> "SIP/2.0" Then Return Nothing
+        Dim bResponse As Boolean = sRequestLine.Length >= 2 AndAlso sRequestLine(0) = "SIP/2.0"
+        If Not bResponse AndAlso (sRequestLine.Length <> 3 OrElse sRequestLine(2) <> "SIP/2.0") Then Return Nothing
 
         Dim oHeaders As SIPHeaders = SIPHeaders.Parse(sLines)
         If oHeaders.Value("Call-ID").Length = 0 OrElse oHeaders.Value("CSeq").Length = 0 Then Return Nothing
 
         Dim sBody As String = sText.Substring(iBodyStart)
         Dim iContentLength As Integer
-        If Integer.TryParse(oHeaders.Value("Content-Length"), iContentLength) AndAlso iContentLength < Encoding.UTF8.GetByteCount(sBody) Then
+        If Integer.TryParse(oHeaders.Value("Content-Length"), iContentLength) AndAlso iContentLength >= 0 AndAlso iContentLength < Encoding.UTF8.GetByteCount(sBody) Then
             sBody = Encoding.UTF8.GetString(Encoding.UTF8.GetBytes(sBody), 0, iContentLength)
         End If
 
@@ -88,6 +89,8 @@ Public Module SIPModule
 
         Dim oMessage As SipMessageClass
         Select Case sRequestLine(0)
+            Case "SIP/2.0"
+                oMessage = New SipResponseMessageClass
             Case "INVITE"
                 oMessage = New SipINVITEMessageClass
             Case "INFO"
