@@ -94,6 +94,8 @@ Public Class MiSRCWorkerClass
             Catch ex As Exception
 
             End Try
+            ' A controller that the worker built while Stop waited is shut down as well.
+            If oigController IsNot Nothing Then oigController.Shutdown = True
             ' Clearing the field lets the next Start create a fresh thread.
             oThread = Nothing
         Catch ex As Exception
