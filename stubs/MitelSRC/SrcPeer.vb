@@ -38,6 +38,7 @@ Namespace MitelSRC
         End Sub
 
         Public Sub Start()
+            oListener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
             oListener.Start()
             Dim t As New Thread(AddressOf AcceptLoop) With {.IsBackground = True}
             t.Start()
