@@ -25,9 +25,8 @@ Public Module Main
     Public oRequestProcessMonitor As RequestProcessMonitorClass = Nothing
     Public oEthernetMonitor As EthernetMonitor = Nothing
     Public oTAPIListner As TAPIListnerClass = Nothing
-    ' Declared here as their classes come into the build (README, "Left out of the build"):
-    '   issue 9:  Public oUploadMonitor As UploadMonitorClass = Nothing
-    '             Public oRequestUploadMonitor As ServerRequestUploadMonitorClass = Nothing
+    Public oUploadMonitor As UploadMonitorClass = Nothing
+    Public oRequestUploadMonitor As ServerRequestUploadMonitorClass = Nothing
 
     ''' <summary>The running service, for ReConfigureFunction.</summary>
     Friend oService As Main_Service = Nothing

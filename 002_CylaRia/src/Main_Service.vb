@@ -7,6 +7,14 @@ Public Class Main_Service
     Inherits System.ServiceProcess.ServiceBase
 
     Private oHardDriveMonitor As HardDriveMonitorClass = Nothing
+    Friend oSIPRECManager As SIPRECManager = Nothing
+    Private oPostProcess As PostProcessClass = Nothing
+    Private oArchiveMonitor As ArchiveMonitorClass = Nothing
+    Private oRecordingNodeSettingsMonitor As RecordingNodeSettingsMonitorClass = Nothing
+    Private oFirewallMonitor As FirewallMonitorClass = Nothing
+    Private oHandsetMonitor As HandsetMonitorClass = Nothing
+    Private oRequestDownloadMonitor As ServerRequestDownloadMonitorClass = Nothing
+    Private oWiresharkMonitor As WiresharkMonitorClass = Nothing
     Private oNetSapiensListner As NetSapiensListnerClass = Nothing
     Private oMiSslTunnelWorker As MiSslTunnelWorkerClass = Nothing
     Private oMiSRCWorker As MiSRCWorkerClass = Nothing
@@ -35,14 +43,23 @@ Public Class Main_Service
             oEthernetMonitor = New EthernetMonitor : oEthernetMonitor.Start()
             ' issue 5 (after sti-ready): register SystemTrayServerClass on the IPC channel here.
 
-            ' issue 9: PostProcessClass, oUploadMonitor, ArchiveMonitorClass, oRequestUploadMonitor,
-            '          ServerRequestDownloadMonitorClass and RecordingNodeSettingsMonitorClass start here.
+            ' The queues: post-processing, upload, and the local archive queue that the upload monitor counts.
+            For Each sQueue As String In {App.Text.StringTable.LocalizedString2525(), App.Text.StringTable.LocalizedString2330(), App.Text.StringTable.CachedString64()}
+                IO.Directory.CreateDirectory(gApplicationPath & sQueue)
+            Next
+            ' The request upload monitor comes first: uploads give up once it is gone or stopping.
+            oRequestUploadMonitor = New ServerRequestUploadMonitorClass : oRequestUploadMonitor.Start()
+            oPostProcess = New PostProcessClass : oPostProcess.Start()
+            oUploadMonitor = New UploadMonitorClass : oUploadMonitor.Start()
+            oArchiveMonitor = New ArchiveMonitorClass : oArchiveMonitor.Start()
+            oRequestDownloadMonitor = New ServerRequestDownloadMonitorClass : oRequestDownloadMonitor.Start()
+            oRecordingNodeSettingsMonitor = New RecordingNodeSettingsMonitorClass : oRecordingNodeSettingsMonitor.Start()
             oRequestProcessMonitor = New RequestProcessMonitorClass : oRequestProcessMonitor.Start()
 
             oHardDriveMonitor = New HardDriveMonitorClass : oHardDriveMonitor.Start()
-            ' issue 9: FirewallMonitorClass (DecoderSupportModule.vb) starts here.
-            ' issue 7/9: WiresharkMonitorClass (Aliasing/MiscFunctionsClasses.vb) starts here.
+            oFirewallMonitor = New FirewallMonitorClass : oFirewallMonitor.Start()
             oReconfigureMonitor = New ReconfigureMonitorClass : oReconfigureMonitor.Start()
+            oWiresharkMonitor = New WiresharkMonitorClass : oWiresharkMonitor.Start()
 
             StartCapture()
             hLog.LogNormal("Service started.")
@@ -55,10 +72,18 @@ Public Class Main_Service
     Protected Overrides Sub OnStop()
         hLog.LogNormal("Service stopping.")
         StopCapture()
+        If oWiresharkMonitor IsNot Nothing Then oWiresharkMonitor.Stop()
         If oReconfigureMonitor IsNot Nothing Then oReconfigureMonitor.Stop()
+        If oFirewallMonitor IsNot Nothing Then oFirewallMonitor.Stop()
         If oHardDriveMonitor IsNot Nothing Then oHardDriveMonitor.Stop()
         If oRequestProcessMonitor IsNot Nothing Then oRequestProcessMonitor.Stop()
-        ' issue 9: the queue workers stop here, in reverse order of their start.
+        ' The request upload monitor stops first, so that uploads in progress give up.
+        If oRequestUploadMonitor IsNot Nothing Then oRequestUploadMonitor.Stop()
+        If oRequestDownloadMonitor IsNot Nothing Then oRequestDownloadMonitor.Stop()
+        If oRecordingNodeSettingsMonitor IsNot Nothing Then oRecordingNodeSettingsMonitor.Stop()
+        If oArchiveMonitor IsNot Nothing Then oArchiveMonitor.Stop()
+        If oUploadMonitor IsNot Nothing Then oUploadMonitor.Stop()
+        If oPostProcess IsNot Nothing Then oPostProcess.Stop()
         ' issue 5 (after sti-ready): unregister the IPC channel here.
         If oEthernetMonitor IsNot Nothing Then oEthernetMonitor.Stop()
         If oRegistrations IsNot Nothing Then oRegistrations.Stop()
@@ -74,11 +99,14 @@ Public Class Main_Service
     ''' The front-ends that create calls, each when its own settings are filled in.
     ''' </summary>
     Private Sub StartCapture()
-        ' issue 7: SIPRECManager when SIPRECUDPPort, SIPRECTLSPort or SIPRECTCPPort is set.
+        If (My.Settings.SIPRECUDPPort & My.Settings.SIPRECTLSPort & My.Settings.SIPRECTCPPort).Replace(",", "").Trim.Length > 0 Then
+            oSIPRECManager = New SIPRECManager : oSIPRECManager.Start()
+        End If
         oNetSapiensListner = New NetSapiensListnerClass : oNetSapiensListner.Start()
         ' TAPI has no setting of its own: the listener starts, and runs once the library takes its serial number.
         oTAPIListner = New TAPIListnerClass : oTAPIListner.Start()
-        ' issue 9: HandsetMonitorClass (it fills gEnabledHandset for the Mitel worker).
+        ' The handset monitor fills gEnabledHandset for the Mitel worker.
+        oHandsetMonitor = New HandsetMonitorClass : oHandsetMonitor.Start()
         If My.Settings.MitelTunnelIPAddress.Length > 0 AndAlso My.Settings.MitelSRCIPAddress.Length > 0 Then
             oMiSslTunnelWorker = New MiSslTunnelWorkerClass : oMiSslTunnelWorker.Start()
         End If
@@ -90,10 +118,10 @@ Public Class Main_Service
     Private Sub StopCapture()
         If oMiSRCWorker IsNot Nothing Then oMiSRCWorker.Stop() : oMiSRCWorker = Nothing
         If oMiSslTunnelWorker IsNot Nothing Then oMiSslTunnelWorker.Stop() : oMiSslTunnelWorker = Nothing
-        ' issue 9: HandsetMonitorClass.
+        If oHandsetMonitor IsNot Nothing Then oHandsetMonitor.Stop()
         If oTAPIListner IsNot Nothing Then oTAPIListner.Stop() : oTAPIListner = Nothing
         If oNetSapiensListner IsNot Nothing Then oNetSapiensListner.Stop() : oNetSapiensListner = Nothing
-        ' issue 7: SIPRECManager.
+        If oSIPRECManager IsNot Nothing Then oSIPRECManager.Stop() : oSIPRECManager = Nothing
     End Sub
 
     Friend Sub RestartCapture(bNeedsRemoveMitelIni As Boolean)
