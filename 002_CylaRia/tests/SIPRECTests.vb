@@ -20,6 +20,17 @@ Public Class SIPRECTests
         Settings.AdaptersSelected = New ArrayList From {"no-such-card"}
     End Sub
 
+    ''' <summary>The service's stop ends the calls still open; their records go with the queue folder.</summary>
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
+        ClearQueue()
+    End Sub
+
+    Friend Shared Sub ClearQueue()
+        Dim sQueue As String = gApplicationPath & StringTable.LocalizedString2525()
+        If gApplicationPath.Length > 0 AndAlso IO.Directory.Exists(sQueue) Then IO.Directory.Delete(sQueue, True)
+    End Sub
+
     Private Shared Function FreePort() As Integer
         Dim oProbe As New TcpListener(IPAddress.Loopback, 0)
         oProbe.Start()
@@ -279,6 +290,11 @@ Public Class PassiveSIPTests
     Public Sub New()
         Settings.AdaptersSelected = New ArrayList From {"no-such-card"}
         Service.StartService()
+    End Sub
+
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
+        SIPRECTests.ClearQueue()
     End Sub
 
     Private Shared Function SipFrame(dtArrival As Date, sSourceMAC As String, sSource As String, sDestination As String, sText As String) As KeyValuePair(Of Date, Byte())
