@@ -76,6 +76,7 @@ Friend Module DecoderPackets
         Dim oStopped As New Threading.ManualResetEvent(False)
         AddHandler oDevice.OnCaptureStopped, Sub(sender, status) oStopped.Set()
         Dim oAdapter As New CylaRia.EthernetMonitorAdapter(oDevice)
+        oAdapter.Start()
         If Not oStopped.WaitOne(10000) Then Throw New TimeoutException("capture file not read")
         Return oAdapter.oPacketProcessor
     End Function
