@@ -87,9 +87,9 @@ Public Class CdcTests
     <Fact>
     Public Sub ListenerAnswersAtItsUrlUntilStopped()
         TestSupport.OpenLog()
-        CylaRia.My.MySettings.Default.NetsapiensEndpointListenURL = "http://127.0.0.1:18090/"
+        CylaRia.My.MySettings.Default.NetsapiensEndpointListenURL = "http://127.0.0.1:" & TestSupport.FreePort() & "/"
         Dim oListener As New NetSapiensListnerClass
-        Dim sUrl As String = "http://127.0.0.1:18090/" & Uri.EscapeDataString(App.Text.StringTable.CachedString604)
+        Dim sUrl As String = CylaRia.My.MySettings.Default.NetsapiensEndpointListenURL & Uri.EscapeDataString(App.Text.StringTable.CachedString604)
         Using oClient As New HttpClient
             Try
                 oListener.Start()

@@ -93,10 +93,7 @@ Public Class MiSRCWorkerTests
         gEnabledHandset = New Concurrent.ConcurrentBag(Of String)({"2001"})
         Using oOig As New OigServer(0, 10)
             UseOig(oOig)
-            Dim oListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-            oListener.Start()
-            CylaRia.My.MySettings.Default.EventHandlerUrl = "http://127.0.0.1:" & CType(oListener.LocalEndpoint, Net.IPEndPoint).Port & "/oig/events"
-            oListener.Stop()
+            CylaRia.My.MySettings.Default.EventHandlerUrl = "http://127.0.0.1:" & TestSupport.FreePort() & "/oig/events"
             Dim oPeer As New SrcPeer(6810, {"2001"}, {}) With {.MessageMark = App.Text.StringTable.CachedString589}
             oPeer.Start()
             Dim oWorker As New MiSRCWorkerClass

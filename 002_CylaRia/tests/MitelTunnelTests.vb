@@ -11,11 +11,12 @@ Public Class MitelTunnelTests
     <Fact>
     Public Sub TunnelCarriesTheSrcSession()
         TestSupport.OpenLog()
-        Dim oPeer As New SrcPeer(16811, {"2001"}, {}) With {.MessageMark = App.Text.StringTable.CachedString589}
+        Dim iPeerPort As Integer = TestSupport.FreePort()
+        Dim oPeer As New SrcPeer(iPeerPort, {"2001"}, {}) With {.MessageMark = App.Text.StringTable.CachedString589}
         oPeer.Start()
         CylaRia.My.MySettings.Default.MitelTunnelIPAddress = "127.0.0.1"
         CylaRia.My.MySettings.Default.MitelSRCIPAddress = "127.0.0.1"
-        CylaRia.My.MySettings.Default.MitelSRCPort = "16811"
+        CylaRia.My.MySettings.Default.MitelSRCPort = iPeerPort.ToString
         Dim sCfg As String = IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetEntryAssembly().Location), "cfg")
         IO.Directory.CreateDirectory(sCfg)
         IO.File.Delete(IO.Path.Combine(sCfg, "misslConfig.ini"))

@@ -19,6 +19,14 @@ Friend Module TestSupport
         hLog = oTestLog
     End Sub
 
+    ''' <summary>A loopback TCP port that is free now.</summary>
+    Friend Function FreePort() As Integer
+        Dim oListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        oListener.Start()
+        FreePort = CType(oListener.LocalEndpoint, Net.IPEndPoint).Port
+        oListener.Stop()
+    End Function
+
     ''' <summary>Polls until the condition holds or the time is up.</summary>
     Friend Function WaitFor(oCondition As Func(Of Boolean), iSeconds As Integer) As Boolean
         Dim t As Date = Date.UtcNow.AddSeconds(iSeconds)
