@@ -32,11 +32,16 @@ Public Class CallsClass
         Return FirstCall(Function(c) c.NetsapiensCccId.Length > 0 AndAlso c.NetsapiensCccId = sNetsapiensCccId)
     End Function
 
+    ''' <summary>
+    ''' A party with this very number, else one whose number matches it through the number templates.
+    ''' </summary>
     Public Function FindCallPartyByPhoneNumber(sPhonenumber As String) As CallPartyClass
         SyncLock mCalls
-            For Each oCall As CallClass In mCalls
-                For Each oParty As CallPartyClass In {oCall.Caller, oCall.Destination}
-                    If PhoneNumberMatchineUtilitiesModule.PhonenumbersMatchViaTemplates(oParty.Phonenumber, sPhonenumber) Then Return oParty
+            For Each bViaTemplates As Boolean In {False, True}
+                For Each oCall As CallClass In mCalls
+                    For Each oParty As CallPartyClass In {oCall.Caller, oCall.Destination}
+                        If If(bViaTemplates, PhoneNumberMatchineUtilitiesModule.PhonenumbersMatchViaTemplates(oParty.Phonenumber, sPhonenumber), oParty.Phonenumber = sPhonenumber) Then Return oParty
+                    Next
                 Next
             Next
         End SyncLock
