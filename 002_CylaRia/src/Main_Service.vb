@@ -7,6 +7,7 @@ Public Class Main_Service
     Inherits System.ServiceProcess.ServiceBase
 
     Private oHardDriveMonitor As HardDriveMonitorClass = Nothing
+    Private oTrayChannel As Runtime.Remoting.Channels.Ipc.IpcServerChannel = Nothing
     Private oPostProcess As PostProcessClass = Nothing
     Private oArchiveMonitor As ArchiveMonitorClass = Nothing
     Private oRecordingNodeSettingsMonitor As RecordingNodeSettingsMonitorClass = Nothing
@@ -37,7 +38,13 @@ Public Class Main_Service
             oMachineMonitor = New MachineMonitorClass : oMachineMonitor.Start()
             oRegistrations = New RegistrationsClass : oRegistrations.Start()
             oEthernetMonitor = New EthernetMonitor : oEthernetMonitor.Start()
-            ' issue 5 (after sti-ready): register SystemTrayServerClass on the IPC channel here.
+            ' The tray app's server (ipc://DaldaRo/SystemTrayRemoteObj); its SIPREC address setter needs oMachineMonitor.
+            oTrayChannel = New Runtime.Remoting.Channels.Ipc.IpcServerChannel("DaldaRo")
+            Runtime.Remoting.Channels.ChannelServices.RegisterChannel(oTrayChannel, False)
+            ' A type stays registered for the life of the process; the channel goes with each stop.
+            If Not Runtime.Remoting.RemotingConfiguration.GetRegisteredWellKnownServiceTypes().Any(Function(oEntry) oEntry.ObjectUri = "SystemTrayRemoteObj") Then
+                Runtime.Remoting.RemotingConfiguration.RegisterWellKnownServiceType(GetType(SystemTrayServerClass), "SystemTrayRemoteObj", Runtime.Remoting.WellKnownObjectMode.Singleton)
+            End If
 
             ' The queues: post-processing, upload, and the local archive queue that the upload monitor counts.
             For Each sQueue As String In {App.Text.StringTable.LocalizedString2525(), App.Text.StringTable.LocalizedString2330(), App.Text.StringTable.CachedString64()}
@@ -80,7 +87,7 @@ Public Class Main_Service
         If oArchiveMonitor IsNot Nothing Then oArchiveMonitor.Stop()
         If oUploadMonitor IsNot Nothing Then oUploadMonitor.Stop()
         If oPostProcess IsNot Nothing Then oPostProcess.Stop()
-        ' issue 5 (after sti-ready): unregister the IPC channel here.
+        If oTrayChannel IsNot Nothing Then Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(oTrayChannel) : oTrayChannel = Nothing
         If oEthernetMonitor IsNot Nothing Then oEthernetMonitor.Stop()
         If oRegistrations IsNot Nothing Then oRegistrations.Stop()
         If oMachineMonitor IsNot Nothing Then oMachineMonitor.Stop()
