@@ -22,9 +22,10 @@ Public MustInherit Class ApiTestBase
         ' tasks of a stopped service may still hold.
         Net.ServicePointManager.FindServicePoint(New Uri(PelvoLioConnection.API_BASE_URI)).ConnectionLimit = Environment.ProcessorCount * 16
         If oApi Is Nothing Then
-            oApi = New PelvoLioApi.ApiServer(ApiData)
-            oApi.AddAccount(Username & "@" & Domain, Password)
-            oApi.Start()
+            Dim oServer As New PelvoLioApi.ApiServer(ApiData)
+            oServer.AddAccount(Username & "@" & Domain, Password)
+            oServer.Start()
+            oApi = oServer
         End If
         Settings.UploadDomainName = Domain
         Settings.UploadUsername = Username
