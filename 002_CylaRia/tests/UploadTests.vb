@@ -14,7 +14,7 @@ Public MustInherit Class ApiTestBase
     Protected Shared ReadOnly ApiData As String = Path.Combine(Path.GetTempPath(), "CylaRiaApiTests-" & System.Guid.NewGuid.ToString("N"))
     Private Shared oApi As PelvoLioApi.ApiServer = Nothing
     Protected Shared ReadOnly AppFolder As String = Path.GetDirectoryName(GetType(Main_Service).Assembly.Location) & Path.DirectorySeparatorChar
-    Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests")
+    Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests-" & System.Guid.NewGuid.ToString("N"))
 
     Protected Sub New()
         ' The connection limit that WebHelper sets, also when an earlier request (the handset monitor's, or
