@@ -14,7 +14,7 @@ Public MustInherit Class ApiTestBase
     Protected Shared ReadOnly ApiData As String = Path.Combine(Path.GetTempPath(), "CylaRiaApiTests-" & System.Guid.NewGuid.ToString("N"))
     Private Shared oApi As PelvoLioApi.ApiServer = Nothing
     Protected Shared ReadOnly AppFolder As String = Path.GetDirectoryName(GetType(Main_Service).Assembly.Location) & Path.DirectorySeparatorChar
-    Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests")
+    Protected Shared ReadOnly ArchiveFolder As String = Path.Combine(Path.GetTempPath(), "CylaRiaArchiveTests-" & System.Guid.NewGuid.ToString("N"))
 
     Protected Sub New()
         ' The connection limit that WebHelper sets, also when an earlier request (the handset monitor's, or
@@ -22,9 +22,10 @@ Public MustInherit Class ApiTestBase
         ' tasks of a stopped service may still hold.
         Net.ServicePointManager.FindServicePoint(New Uri(PelvoLioConnection.API_BASE_URI)).ConnectionLimit = Environment.ProcessorCount * 16
         If oApi Is Nothing Then
-            oApi = New PelvoLioApi.ApiServer(ApiData)
-            oApi.AddAccount(Username & "@" & Domain, Password)
-            oApi.Start()
+            Dim oServer As New PelvoLioApi.ApiServer(ApiData)
+            oServer.AddAccount(Username & "@" & Domain, Password)
+            oServer.Start()
+            oApi = oServer
         End If
         Settings.UploadDomainName = Domain
         Settings.UploadUsername = Username
