@@ -33,7 +33,9 @@ namespace MitelOIG
         }
 
         readonly TcpListener listener;
-        readonly X509Certificate2 certificate = MakeCertificate();
+        // Made once a process: servers started side by side share it.
+        static readonly Lazy<X509Certificate2> SharedCertificate = new Lazy<X509Certificate2>(MakeCertificate);
+        readonly X509Certificate2 certificate = SharedCertificate.Value;
         readonly TimeSpan sessionTimeout;
         readonly ConcurrentDictionary<long, Session> sessions = new ConcurrentDictionary<long, Session>();
         readonly ConcurrentDictionary<string, long> ids = new ConcurrentDictionary<string, long>();
