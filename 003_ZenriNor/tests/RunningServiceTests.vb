@@ -7,6 +7,19 @@
 Public Class RunningService
     Implements IDisposable
 
+    ''' <summary>
+    ''' Each run starts from the settings' defaults: Mono 6.8 saves the defaults that a run left
+    ''' untouched as empty values, which the next run would load.
+    ''' </summary>
+    Private ReadOnly bFreshSettings As Boolean = DeleteSavedSettings()
+
+    Private Shared Function DeleteSavedSettings() As Boolean
+        For Each sConfig As String In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "user.config", IO.SearchOption.AllDirectories)
+            IO.File.Delete(sConfig)
+        Next
+        Return True
+    End Function
+
     Private ReadOnly oDomain As AppDomain = AppDomain.CreateDomain("CylaRia", Nothing, AppDomain.CurrentDomain.SetupInformation)
     Friend ReadOnly Host As ServiceHost = CType(oDomain.CreateInstanceAndUnwrap(GetType(ServiceHost).Assembly.FullName, GetType(ServiceHost).FullName), ServiceHost)
 
@@ -84,5 +97,85 @@ Public Class RunningServiceTests
         StoppedServiceTests.WaitFor(Function() CStr(f.NotifyIcon1.Tag), Function(v) v <> "Tray test alarm" & vbCrLf & "Click to acknowledge")
         oService.Host.ClearAlarm("TrayTest")
         f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub OptionsLoadFromTheServiceAndApplyWritesTheChanges()
+        oTray.Location = "Loaded location"
+        Dim f As New OptionsForm
+        f.Show()
+        StoppedServiceTests.WaitFor(Function() f.AdaptersCheckedListBox.Items.Count, Function(v) v > 0)
+        Assert.Equal("Loaded location", f.txtLocation.Text)
+        Assert.Equal(oTray.LoggingDebug, f.cbDebugEnabled.Checked)
+        Assert.False(f.btnApply.Enabled)
+
+        f.txtLocation.Text = "Tray test location"
+        f.cbDebugEnabled.Checked = Not f.cbDebugEnabled.Checked
+        Assert.True(f.btnApply.Enabled)
+        f.btnApply.PerformClick()
+        Assert.False(f.btnApply.Enabled)
+        Assert.Equal("Tray test location", oTray.Location)
+        Assert.Equal(f.cbDebugEnabled.Checked, oTray.LoggingDebug)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub RemoteCaptureListAddEditRemoveReachTheService()
+        Dim onCellContentClick = GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim f As OptionsForm = ShowOptionsOnTab(Function(o) o.TabPageRemoteCapture)
+        WhenDialogOpens(Sub(d As RemoteServer)
+                            d.txtRemoteCaptureServername.Text = "capture1.local"
+                            d.txtRemoteCaptureUsername.Text = "rc"
+                            d.rbRemoteCaptureAuthPassword.Checked = True
+                            d.txtRemoteCaptureAuthPassword.Text = "pw1"
+                            d.btnApply.PerformClick()
+                        End Sub)
+        f.btnAddRemoteServer.PerformClick()
+        Assert.Equal("capture1.local", Assert.Single(f.lRemoteCaptureList).RemoteCaptureServername)
+
+        ' Edit: a click on the row's Edit button opens the dialog with the entry.
+        f.gridRemoteConnections.CurrentCell = f.gridRemoteConnections.Rows(0).Cells(2)
+        WhenDialogOpens(Sub(d As RemoteServer)
+                            Assert.Equal("capture1.local", d.txtRemoteCaptureServername.Text)
+                            d.txtRemoteCaptureServername.Text = "capture2.local"
+                            d.btnApply.PerformClick()
+                        End Sub)
+        onCellContentClick.Invoke(f.gridRemoteConnections, {New DataGridViewCellEventArgs(0, 0)})
+        f.btnOK.PerformClick()
+        Dim lSent = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of ServiceTrayInterface.TrayInterface.RemoteCapture))(oTray.RemoteCaptureListJSON)
+        Assert.Equal("capture2.local", Assert.Single(lSent).RemoteCaptureServername)
+        Assert.Equal("pw1", lSent(0).RemoteCaptureAuthPassword)
+
+        ' Reopened, the list comes from the service; the row's Delete button removes the entry.
+        f = ShowOptionsOnTab(Function(o) o.TabPageRemoteCapture)
+        f.gridRemoteConnections.CurrentCell = f.gridRemoteConnections.Rows(0).Cells(2)
+        onCellContentClick.Invoke(f.gridRemoteConnections, {New DataGridViewCellEventArgs(1, 0)})
+        Assert.Empty(f.lRemoteCaptureList)
+        f.btnOK.PerformClick()
+        Assert.Equal("", oTray.RemoteCaptureListJSON)
+    End Sub
+
+    Private Shared Function ShowOptionsOnTab(ByVal fTab As Func(Of OptionsForm, TabPage)) As OptionsForm
+        Dim f As New OptionsForm
+        f.Show()
+        StoppedServiceTests.WaitFor(Function() f.AdaptersCheckedListBox.Items.Count, Function(v) v > 0)
+        f.TabControl1.SelectedTab = fTab(f)
+        Return f
+    End Function
+
+    ''' <summary>
+    ''' Runs the action on the next modal dialog of type T once it shows (from a timer of this
+    ''' thread, which ticks inside the dialog's message loop).
+    ''' </summary>
+    Private Shared Sub WhenDialogOpens(Of T As Form)(ByVal fAct As Action(Of T))
+        Dim oTimer As New Timer With {.Interval = 50}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim d As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(o) o.Visible)
+                                    If d Is Nothing Then Return
+                                    oTimer.Stop()
+                                    oTimer.Dispose()
+                                    fAct(d)
+                                End Sub
+        oTimer.Start()
     End Sub
 End Class
