@@ -100,6 +100,27 @@ Public Class RunningServiceTests
     End Sub
 
     <Fact>
+    Public Sub MenuDisablesAndEnablesRecordingAndAboutShowsTheServiceVersion()
+        Dim f As New StartupForm
+        f.Show()
+        StoppedServiceTests.WaitFor(Function() f.DisableToolStripMenuItem.Available, Function(v) v)
+        f.DisableToolStripMenuItem.PerformClick()
+        Assert.True(oTray.RecordingDisabled)
+        StoppedServiceTests.WaitFor(Function() f.NotifyIcon1.Text, Function(v) v IsNot Nothing AndAlso v.StartsWith("Recording Disabled"))
+        Assert.True(f.EnableToolStripMenuItem.Available)
+        Assert.False(f.DisableToolStripMenuItem.Available)
+        f.EnableToolStripMenuItem.PerformClick()
+        Assert.False(oTray.RecordingDisabled)
+        StoppedServiceTests.WaitFor(Function() f.DisableToolStripMenuItem.Available, Function(v) v)
+
+        f.AboutToolStripMenuItem.PerformClick()
+        Dim oAbout As AboutForm = Application.OpenForms.OfType(Of AboutForm)().Single()
+        Assert.EndsWith("Service version " & oTray.ServerVersion, oAbout.lblVersion.Text)
+        oAbout.Close()
+        f.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub OptionsLoadFromTheServiceAndApplyWritesTheChanges()
         oTray.Location = "Loaded location"
         Dim f As New OptionsForm
