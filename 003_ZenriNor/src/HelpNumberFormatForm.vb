@@ -3,26 +3,16 @@
 ''' one at a time in oHelpNumberFormatForm.
 ''' </summary>
 Public Class HelpNumberFormatForm
-    Inherits System.Windows.Forms.Form
-
-    Public Property ParentOptionsForm As OptionsForm
+    Inherits HelpForm
 
     Public Sub New()
-        Text = "Number Format Help"
-        ClientSize = New Size(480, 300)
-        Controls.Add(New Label With {.Dock = DockStyle.Fill, .Padding = New Padding(8),
-            .Text = "Each row rewrites the phone numbers of recorded calls. Match is a regular expression; a number that it matches is replaced by Replace, in which $1, $2 ... stand for the groups in parentheses of Match. Rows with an empty Match are not used." & vbCrLf & vbCrLf &
-                    "Pattern elements: ^ start, $ end, \d a digit, \d{4} four digits, . any character, * + ? repeat, ( ) a group, [0-5] a range." & vbCrLf & vbCrLf &
-                    "Examples:" & vbCrLf &
-                    "  Match ^9(\d+)$    Replace $1    drops an outside-line prefix 9" & vbCrLf &
-                    "  Match ^(\d{4})$   Replace 555$1  turns extension 1234 into 5551234" & vbCrLf &
-                    "  Match ^\+1        Replace (empty)  drops a leading +1"})
-    End Sub
-
-    ''' <summary>
-    ''' Clears the dialog's reference, so that its Help link opens the window again.
-    ''' </summary>
-    Private Sub HelpNumberFormatForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        If ParentOptionsForm IsNot Nothing Then ParentOptionsForm.oHelpNumberFormatForm = Nothing
+        MyBase.New("Number Format Help",
+            "Each row rewrites the phone numbers of recorded calls. Match is a regular expression; a number that it matches is replaced by Replace, in which $1, $2 ... stand for the groups in parentheses of Match. Rows with an empty Match are not used." & vbCrLf & vbCrLf &
+            "Pattern elements: ^ start, $ end, \d a digit, \d{4} four digits, . any character, * + ? repeat, ( ) a group, [0-5] a range." & vbCrLf & vbCrLf &
+            "Examples:" & vbCrLf &
+            "  Match ^9(\d+)$    Replace $1    drops an outside-line prefix 9" & vbCrLf &
+            "  Match ^(\d{4})$   Replace 555$1  turns extension 1234 into 5551234" & vbCrLf &
+            "  Match ^\+1        Replace (empty)  drops a leading +1",
+            Sub(o) o.oHelpNumberFormatForm = Nothing)
     End Sub
 End Class

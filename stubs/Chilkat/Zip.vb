@@ -74,22 +74,19 @@ Namespace Chilkat
         End Function
 
         Public Function WriteZipAndClose() As Boolean
-            Try
-                If File.Exists(zipFilename) Then File.Delete(zipFilename)
-                Using archive As ZipArchive = ZipFile.Open(zipFilename, ZipArchiveMode.Create)
-                    WriteEntries(archive)
-                End Using
-                Return True
-            Catch ex As Exception
-                LastErrorText = ex.Message
-                Return False
-            End Try
+            Return WriteEntriesTo(zipFilename, ZipArchiveMode.Create)
         End Function
 
         ' Adds this zip's entries to the zip file already on disk, leaving its own entries there.
         Public Function QuickAppend(ByVal existingZipFilename As String) As Boolean
+            Return WriteEntriesTo(existingZipFilename, ZipArchiveMode.Update)
+        End Function
+
+        ' Create writes a new zip file in the place of any old one; Update adds to the file on disk.
+        Private Function WriteEntriesTo(ByVal filename As String, ByVal mode As ZipArchiveMode) As Boolean
             Try
-                Using archive As ZipArchive = ZipFile.Open(existingZipFilename, ZipArchiveMode.Update)
+                If mode = ZipArchiveMode.Create AndAlso File.Exists(filename) Then File.Delete(filename)
+                Using archive As ZipArchive = ZipFile.Open(filename, mode)
                     WriteEntries(archive)
                 End Using
                 Return True
