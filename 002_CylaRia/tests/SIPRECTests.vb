@@ -252,6 +252,9 @@ Public Class SIPRECTests
         Settings.SIPRECTLSCertificatePfxFilename = IO.Path.Combine(sFolder, "srs.pfx")
         Settings.SIPRECTLSCertificatePfxPassword = "secret"
         Settings.SIPRECTLSPort = iPort.ToString
+        ' Mono 6.8 can deadlock when its certificate and TLS providers are first set up on two threads at
+        ' once (the listener loading its certificate, this client making its SslStream): set up here first.
+        Dim oSetUp As New System.Security.Cryptography.X509Certificates.X509Certificate2(Settings.SIPRECTLSCertificatePfxFilename, "secret")
         Service.StartService()
         Using oClient As New TcpClient("127.0.0.1", iPort) With {.ReceiveTimeout = 5000}, oTls As New SslStream(oClient.GetStream, False, Function(o1, o2, o3, o4) True)
             oTls.AuthenticateAsClient("localhost", Nothing, System.Security.Authentication.SslProtocols.Tls12, False)
