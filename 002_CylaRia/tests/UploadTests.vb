@@ -67,7 +67,7 @@ Public MustInherit Class ApiTestBase
         Dim oClient As New Net.WebClient
         oClient.Credentials = Nothing
         oClient.Headers("Authorization") = "Basic " & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Username & "@" & Domain & ":" & Password))
-        oClient.UploadString(PelvoLioConnection.API_BASE_URI & sPath, sMethod, sJson)
+        If sMethod = "GET" Then oClient.DownloadString(PelvoLioConnection.API_BASE_URI & sPath) Else oClient.UploadString(PelvoLioConnection.API_BASE_URI & sPath, sMethod, sJson)
     End Sub
 
     ''' <summary>
@@ -231,6 +231,10 @@ Public Class ServerTests
     Public Sub TaskFromTheServerRunsAndItsFilesAreUploaded()
         Service.StartService()
         Dim sNode As String = "/recordingnodes/" & gMachineSid
+        ' The service leaves a request that it gives up on at its stop open, so a poll of the service of an
+        ' earlier test can still be waiting at the stand-in: a poll of the test's own answers it, and only
+        ' this service's poll can take the task.
+        GiveApi("GET", sNode & "/tasks?wait=0", Nothing)
         GiveApi("POST", sNode & "/tasks", "{""type"":""logs""}")
 
         Dim sTaskFolder As String = Path.Combine(ApiData, Username & "@" & Domain, "documents")
