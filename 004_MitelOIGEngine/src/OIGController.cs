@@ -93,7 +93,7 @@ namespace MitelOIGEngine
                 else
                 {
                     RegEventHandler(eventAddress);
-                    while (!IsEventHandlerReady)
+                    while (!IsEventHandlerReady && !Shutdown)
                     {
                         log.LogNormal("Wait for event handler ready!");
                         Thread.Sleep(5000);

@@ -14,10 +14,15 @@ namespace MitelOIGEngine.Tests
     {
         static readonly ConcurrentQueue<CallEvent> received = new ConcurrentQueue<CallEvent>();
 
+        // Mono's WCF can fail ("Collection was modified") when event handler hosts are set up on several
+        // threads at once, so the controllers start one at a time.
+        static readonly object starting = new object();
+
         public static OIGController Start(OigServer oig, string eventAddress, bool advanced, params string[] numbers)
         {
-            return new OIGController(received.Enqueue, "127.0.0.1", "127.0.0.1:" + oig.Port, eventAddress, new ConcurrentBag<string>(numbers),
-                "Recorder", "secret", "Company", "local", "1.0", "", advanced);
+            lock (starting)
+                return new OIGController(received.Enqueue, "127.0.0.1", "127.0.0.1:" + oig.Port, eventAddress, new ConcurrentBag<string>(numbers),
+                    "Recorder", "secret", "Company", "local", "1.0", "", advanced);
         }
 
         public static string EventAddress()

@@ -1,5 +1,7 @@
 using System;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Threading;
 using MitelOIG;
 using Xunit;
@@ -72,6 +74,27 @@ namespace MitelOIGEngine.Tests
         public void Dispose()
         {
             controller.Shutdown = true;
+            oig.Dispose();
+        }
+    }
+
+    public class EventHandlerFailureTests : IDisposable
+    {
+        readonly OigServer oig = new OigServer();
+        readonly TcpListener taken = new TcpListener(IPAddress.Loopback, 0);
+
+        [Fact]
+        public void Controller_returns_shut_down_when_its_event_handler_cannot_listen()
+        {
+            taken.Start();
+            var controller = Oig.Start(oig, "http://127.0.0.1:" + ((IPEndPoint)taken.LocalEndpoint).Port + "/oig/events", true, "6001");
+            Assert.True(controller.Shutdown);
+            Assert.False(controller.IsEventHandlerReady);
+        }
+
+        public void Dispose()
+        {
+            taken.Stop();
             oig.Dispose();
         }
     }
