@@ -94,10 +94,11 @@ Public Module CallRecordDocumentModule
         Dim sAudio As String = sName & Path.GetExtension(cd.ProcessedAudioFilename)
         File.Move(Path.Combine(Path.GetDirectoryName(cd.Filename), cd.ProcessedAudioFilename), Path.Combine(sArchiveQueue, sAudio))
         Dim sRecord As String = cd.Filename
+        Dim sArchivedRecord As String = Path.Combine(sArchiveQueue, "CallRecord" & sName & ".xml")
         cd.ProcessedAudioFilename = sAudio
-        cd.Save(Path.Combine(sArchiveQueue, "CallRecord" & sName & ".xml"))
+        cd.Save(sArchivedRecord)
         File.Delete(sRecord)
-        cd.Filename = Path.Combine(sArchiveQueue, "CallRecord" & sName & ".xml")
+        cd.Filename = sArchivedRecord
     End Sub
 
 End Module

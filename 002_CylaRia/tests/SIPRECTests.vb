@@ -31,14 +31,6 @@ Public Class SIPRECTests
         If gApplicationPath.Length > 0 AndAlso IO.Directory.Exists(sQueue) Then IO.Directory.Delete(sQueue, True)
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim oProbe As New TcpListener(IPAddress.Loopback, 0)
-        oProbe.Start()
-        Dim iFree As Integer = DirectCast(oProbe.LocalEndpoint, IPEndPoint).Port
-        oProbe.Stop()
-        Return iFree
-    End Function
-
     Private Shared ReadOnly Property Calls As CallsClass
         Get
             Return oEthernetMonitor.Adapters(0).oPacketProcessor.oCalls

@@ -38,15 +38,6 @@ Public MustInherit Class ServiceTestBase
         Return sText
     End Function
 
-    Protected Shared Function WaitFor(bCondition As Func(Of Boolean), Optional iSeconds As Integer = 5) As Boolean
-        Dim dUntil As Date = Date.UtcNow.AddSeconds(iSeconds)
-        Do Until bCondition()
-            If Date.UtcNow > dUntil Then Return False
-            Threading.Thread.Sleep(50)
-        Loop
-        Return True
-    End Function
-
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         Service.StopService()
         Settings.Reset()

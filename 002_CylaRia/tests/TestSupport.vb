@@ -28,7 +28,7 @@ Friend Module TestSupport
     End Function
 
     ''' <summary>Polls until the condition holds or the time is up.</summary>
-    Friend Function WaitFor(oCondition As Func(Of Boolean), iSeconds As Integer) As Boolean
+    Friend Function WaitFor(oCondition As Func(Of Boolean), Optional iSeconds As Integer = 5) As Boolean
         Dim t As Date = Date.UtcNow.AddSeconds(iSeconds)
         While Date.UtcNow < t
             If oCondition() Then Return True

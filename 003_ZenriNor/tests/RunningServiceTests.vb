@@ -123,9 +123,7 @@ Public Class RunningServiceTests
     <Fact>
     Public Sub OptionsLoadFromTheServiceAndApplyWritesTheChanges()
         oTray.Location = "Loaded location"
-        Dim f As New OptionsForm
-        f.Show()
-        StoppedServiceTests.WaitFor(Function() f.AdaptersCheckedListBox.Items.Count, Function(v) v > 0)
+        Dim f As OptionsForm = ShowLoadedOptions()
         Assert.Equal("Loaded location", f.txtLocation.Text)
         Assert.Equal(oTray.LoggingDebug, f.cbDebugEnabled.Checked)
         Assert.False(f.btnApply.Enabled)
@@ -143,7 +141,8 @@ Public Class RunningServiceTests
     <Fact>
     Public Sub RemoteCaptureListAddEditRemoveReachTheService()
         Dim onCellContentClick = GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Dim f As OptionsForm = ShowOptionsOnTab(Function(o) o.TabPageRemoteCapture)
+        Dim f As OptionsForm = ShowLoadedOptions()
+        f.TabControl1.SelectedTab = f.TabPageRemoteCapture
         WhenDialogOpens(Sub(d As RemoteServer)
                             d.txtRemoteCaptureServername.Text = "capture1.local"
                             d.txtRemoteCaptureUsername.Text = "rc"
@@ -168,7 +167,8 @@ Public Class RunningServiceTests
         Assert.Equal("pw1", lSent(0).RemoteCaptureAuthPassword)
 
         ' Reopened, the list comes from the service; the row's Delete button removes the entry.
-        f = ShowOptionsOnTab(Function(o) o.TabPageRemoteCapture)
+        f = ShowLoadedOptions()
+        f.TabControl1.SelectedTab = f.TabPageRemoteCapture
         f.gridRemoteConnections.CurrentCell = f.gridRemoteConnections.Rows(0).Cells(2)
         onCellContentClick.Invoke(f.gridRemoteConnections, {New DataGridViewCellEventArgs(1, 0)})
         Assert.Empty(f.lRemoteCaptureList)
@@ -176,11 +176,11 @@ Public Class RunningServiceTests
         Assert.Equal("", oTray.RemoteCaptureListJSON)
     End Sub
 
-    Private Shared Function ShowOptionsOnTab(ByVal fTab As Func(Of OptionsForm, TabPage)) As OptionsForm
+    ''' <summary>Options, shown once its Shown handler has listed the service's adapters.</summary>
+    Private Shared Function ShowLoadedOptions() As OptionsForm
         Dim f As New OptionsForm
         f.Show()
         StoppedServiceTests.WaitFor(Function() f.AdaptersCheckedListBox.Items.Count, Function(v) v > 0)
-        f.TabControl1.SelectedTab = fTab(f)
         Return f
     End Function
 
