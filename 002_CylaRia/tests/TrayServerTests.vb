@@ -101,3 +101,59 @@ Public Class TrayServerTests
         Assert.ThrowsAny(Of Runtime.Remoting.RemotingException)(Sub() oTray.NextActiveAlarmName())
     End Sub
 End Class
+
+''' <summary>
+''' Lives in an AppDomain of the service's own, whose My.Settings loads from user.config as at the
+''' start of a process, untouched by the harness.
+''' </summary>
+Public Class ServiceDomainHost
+    Inherits MarshalByRefObject
+
+    Private ReadOnly oService As New ServiceUnderTest
+
+    Public Sub StartService()
+        oService.StartService()
+    End Sub
+
+    Public Sub StopService()
+        oService.StopService()
+    End Sub
+
+    Public Function Setting(sName As String) As Object
+        Return Global.CylaRia.My.MySettings.Default(sName)
+    End Function
+End Class
+
+Public Class SettingsRestartTests
+
+    ''' <summary>The host in a new AppDomain of the service's; the settings' file is named after it.</summary>
+    Private Shared Function ServiceDomain(oDomain As AppDomain) As ServiceDomainHost
+        Return CType(oDomain.CreateInstanceAndUnwrap(GetType(ServiceDomainHost).Assembly.FullName, GetType(ServiceDomainHost).FullName), ServiceDomainHost)
+    End Function
+
+    <Fact>
+    Public Sub SettingChangedFromTheTrayKeepsTheOthersAtTheirDefaultsAfterARestart()
+        ' A new installation: no saved settings (the tests keep theirs in the output folder).
+        For Each sConfig As String In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "user.config", IO.SearchOption.AllDirectories)
+            IO.File.Delete(sConfig)
+        Next
+        Dim oDomains As AppDomain() = {"CylaRia service", "tray app", "CylaRia service"}.Select(Function(sName) AppDomain.CreateDomain(sName, Nothing, AppDomain.CurrentDomain.SetupInformation)).ToArray
+        Try
+            Dim oService As ServiceDomainHost = ServiceDomain(oDomains(0))
+            oService.StartService()
+            CType(oDomains(1).CreateInstanceAndUnwrap(GetType(TrayClient).Assembly.FullName, GetType(TrayClient).FullName), TrayClient).Location = "Set before the restart"
+            oService.StopService()
+
+            ' The next start reads the same user.config.
+            oService = ServiceDomain(oDomains(2))
+            Assert.Equal("Set before the restart", oService.Setting("Location"))
+            Assert.Equal("00:00:00", oService.Setting("UploadTimeStart"))
+            Assert.Equal("Your User Name", oService.Setting("UploadUsername"))
+            Assert.Equal(False, oService.Setting("LoggingDebug"))
+        Finally
+            For Each oDomain In oDomains
+                AppDomain.Unload(oDomain)
+            Next
+        End Try
+    End Sub
+End Class

@@ -7,19 +7,6 @@
 Public Class RunningService
     Implements IDisposable
 
-    ''' <summary>
-    ''' Each run starts from the settings' defaults: Mono 6.8 saves the defaults that a run left
-    ''' untouched as empty values, which the next run would load.
-    ''' </summary>
-    Private ReadOnly bFreshSettings As Boolean = DeleteSavedSettings()
-
-    Private Shared Function DeleteSavedSettings() As Boolean
-        For Each sConfig As String In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "user.config", IO.SearchOption.AllDirectories)
-            IO.File.Delete(sConfig)
-        Next
-        Return True
-    End Function
-
     Private ReadOnly oDomain As AppDomain = AppDomain.CreateDomain("CylaRia", Nothing, AppDomain.CurrentDomain.SetupInformation)
     Friend ReadOnly Host As ServiceHost = CType(oDomain.CreateInstanceAndUnwrap(GetType(ServiceHost).Assembly.FullName, GetType(ServiceHost).FullName), ServiceHost)
 

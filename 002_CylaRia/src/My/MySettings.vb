@@ -15,6 +15,18 @@ Namespace My
 
     Partial Friend NotInheritable Class MySettings
 
+        ''' <summary>
+        ''' Mono's settings provider saves a setting that still holds its default (never read, or
+        ''' read but not set) as an empty value, which loads empty at the next start. Before a save
+        ''' each such setting is given its value, so that the provider writes it.
+        ''' </summary>
+        Private Sub MySettings_SettingsSaving(sender As Object, e As Global.System.ComponentModel.CancelEventArgs) Handles Me.SettingsSaving
+            For Each oValue As Global.System.Configuration.SettingsPropertyValue In PropertyValues
+                Dim oCurrent As Object = oValue.PropertyValue
+                If oValue.UsingDefaultValue Then oValue.PropertyValue = oCurrent
+            Next
+        End Sub
+
         <Global.System.Configuration.UserScopedSettingAttribute(),
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("")>
