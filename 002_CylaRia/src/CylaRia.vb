@@ -160,13 +160,13 @@ Public NotInheritable Class MachineMonitorClass
 
                 Dim sTmp As String = SettingsAccess.Settings.SIPRECEndpointIPAddress
 
-                ' An empty setting means use the local address. "DETECT" means ask a public STUN
+                ' An empty setting means use the local address. "STUN" means ask a public STUN
                 ' server. Any other value is used as given.
                 If sTmp IsNot Nothing AndAlso sTmp.Length = 0 Then
 
                     SIPRECEndpointIPAddress = GetLocalMachineIPAddress()
 
-                ElseIf sTmp IsNot Nothing AndAlso sTmp = "DETECT" Then
+                ElseIf sTmp IsNot Nothing AndAlso sTmp = "STUN" Then
 
                     Try
                         Dim detectSocket As New System.Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)

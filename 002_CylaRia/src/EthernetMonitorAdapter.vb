@@ -21,13 +21,13 @@ Public Class EthernetMonitorAdapter
     End Sub
 
     ''' <summary>
-    ''' Opens the device (promiscuous, with the LANPacketFilter setting on a network card) and starts
+    ''' Opens the device (promiscuous, each packet handed on at once, with the LANPacketFilter setting on a network card) and starts
     ''' capturing; throws when the device cannot be opened.
     ''' </summary>
     Public Sub Start()
         If mDevice Is Nothing Then Exit Sub
         AddHandler mDevice.OnPacketArrival, PacketArrivalHandler(Me)
-        mDevice.Open(DeviceModes.Promiscuous, 1000)
+        mDevice.Open(DeviceModes.Promiscuous Or DeviceModes.MaxResponsiveness, 1000)
         If TypeOf mDevice Is LibPcap.LibPcapLiveDevice AndAlso My.Settings.LANPacketFilter.Length > 0 Then mDevice.Filter = My.Settings.LANPacketFilter
         mDevice.StartCapture()
     End Sub

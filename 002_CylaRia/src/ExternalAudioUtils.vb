@@ -1002,11 +1002,11 @@ Module ExternalAudioUtils
                         Dim cDigit As String = DTMFdetector.Detect(MyBuffer)
                         If (String.IsNullOrEmpty(cDigit) = False) Then
                             ' The stream position is the end of the 800-byte block just read,
-                            ' counted from the first data byte. Dividing by 8 and taking off 100
-                            ' (which is 800 / 8) moves the stamp back to the start of that block
-                            ' on the same scale. For a digit found in the second block: (1600 / 8)
-                            ' - 100 = 100.
-                            Dim timeMs As Long = CLng(((InputAudioFileStream.Position - wavHdrSize) / 8.0) - 100)
+                            ' counted from the first data byte. 16-bit audio at 8 kHz is 16 bytes
+                            ' a millisecond, so dividing by 16 and taking off 50 (which is 800 / 16)
+                            ' gives the start of that block. For a digit found in the second block:
+                            ' (1600 / 16) - 50 = 50.
+                            Dim timeMs As Long = CLng(((InputAudioFileStream.Position - wavHdrSize) / 16.0) - 50)
                             DetectedDigitsList.Add(New KeyValuePair(Of Long, String)(timeMs, cDigit))
                             hPostProcessLog.LogDebug("Detector found Digit '" & cDigit & "' at time [ms] '" & timeMs.ToString & "' in Audio File: '" & InputAudioFilename & "'.")
                         End If

@@ -99,9 +99,9 @@ Public Class PacketProcessorClass
     ''' </summary>
     Private Sub ProcessUdpSignalling(oUdpPacket As UdpPacket)
         Dim oDecodedMessage As DecodedMessageClass = Nothing
-        ' issue 7: SIP (REGISTER, NEC NOTIFY, INVITE, BYE).
+        ' SIP (REGISTER, NEC NOTIFY, INVITE, BYE).
         If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeSIP(oUdpPacket, oUdpPacket.SourcePort, oUdpPacket.DestinationPort)
-        ' issue 8: MGCP, H.225 RAS, ShoreTel call control, Alcatel, RTCP.
+        ' MGCP, H.225 RAS, ShoreTel call control, Alcatel, RTCP.
         If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeUdpSignalling(oUdpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
@@ -111,9 +111,9 @@ Public Class PacketProcessorClass
     ''' </summary>
     Private Sub ProcessTcpSignalling(oTcpPacket As TcpPacket)
         Dim oDecodedMessage As DecodedMessageClass = Nothing
-        ' issue 7: SIP over TCP.
+        ' SIP over TCP.
         If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeSIP(oTcpPacket, oTcpPacket.SourcePort, oTcpPacket.DestinationPort)
-        ' issue 8: Megaco/H.225/Q.931 in TPKT, MiNET, ShoreTel call control and HTTP.
+        ' Megaco/H.225/Q.931 in TPKT, MiNET, ShoreTel call control and HTTP.
         If oDecodedMessage Is Nothing Then oDecodedMessage = DecodeTcpSignalling(oTcpPacket)
         If oDecodedMessage IsNot Nothing Then ProcessDecodedMessage(oDecodedMessage)
     End Sub
@@ -124,9 +124,9 @@ Public Class PacketProcessorClass
     ''' </summary>
     Private Sub ProcessDecodedMessage(oDecodedMessage As DecodedMessageClass)
         hLog.LogDebug("VOIP: " & oDecodedMessage.ToString)
-        ' issue 7: SIP messages.
+        ' SIP messages.
         ProcessSIP(oDecodedMessage)
-        ' issue 8: the other decoders' messages.
+        ' The other decoders' messages.
         ProcessDecoderMessage(oDecodedMessage)
     End Sub
 

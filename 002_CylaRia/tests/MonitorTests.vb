@@ -41,7 +41,7 @@ Public Class MachineMonitorTests
     Inherits ServiceTestBase
 
     <Fact>
-    Public Sub EmptySettingUsesTheLocalAddressAndDetectNowTakesALiteral()
+    Public Sub EmptySettingUsesTheLocalAddressDetectNowTakesALiteralAndSTUNAsksSTUN()
         Service.StartService()
         Assert.True(WaitFor(Function() oMachineMonitor.LocalMachineIPAddress.Length > 0))
         Assert.Equal(UtilitiesModule.GetLocalMachineIPAddress(), oMachineMonitor.LocalMachineIPAddress)
@@ -54,6 +54,13 @@ Public Class MachineMonitorTests
         Assert.Equal(oMachineMonitor.LocalMachineIPAddress, oMachineMonitor.SIPRECEndpointIPAddress)
         oMachineMonitor.bDetectNow = True
         Assert.True(WaitFor(Function() oMachineMonitor.SIPRECEndpointIPAddress = "10.20.30.40"))
+
+        ' The tray app's word for STUN asks STUN; no server answers here, so the address falls back
+        ' to the local one or keeps its value.
+        Settings.SIPRECEndpointIPAddress = "STUN"
+        oMachineMonitor.bDetectNow = True
+        Assert.False(WaitFor(Function() oMachineMonitor.SIPRECEndpointIPAddress = "STUN", 5))
+        Assert.Contains(oMachineMonitor.SIPRECEndpointIPAddress, {oMachineMonitor.LocalMachineIPAddress, "10.20.30.40"})
     End Sub
 End Class
 

@@ -214,6 +214,32 @@ Public Class SIPRECTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The destination's RTP, captured on the loopback card, is all in the record when the BYE comes
+    ''' right after the last packet.
+    ''' </summary>
+    <Fact>
+    Public Sub UdpCallWithAPromptByeKeepsAllItsCapturedAudio()
+        Settings.AdaptersSelected = New ArrayList From {"lo"}
+        Settings.SIPRECUDPPort = iPort.ToString
+        Service.StartService()
+        Using oClient As New UdpClient("127.0.0.1", iPort), oRtp As New UdpClient
+            oClient.Client.ReceiveTimeout = 5000
+            Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("INVITE", "udp-1", 1, "application/sdp", SDP(49170))))
+            Dim oCall As CallClass = CallAfterAnswer("udp-1", True)
+            Dim oTo As New IPEndPoint(IPAddress.Parse(oMachineMonitor.LocalMachineIPAddress), oCall.Destination.RXAudioAddressFirstEntryPort)
+            For i = 1 To 25
+                Dim oPacket(171) As Byte
+                oPacket(0) = &H80 : oPacket(1) = 8 : oPacket(3) = CByte(i) : oPacket(6) = CByte(i) : oPacket(11) = 7
+                oRtp.Send(oPacket, oPacket.Length, oTo)
+                Threading.Thread.Sleep(20)
+            Next
+            Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("BYE", "udp-1", 2, "", "")))
+            Dim oRecord As XmlDocument = Record(oCall)
+            Assert.Equal(25 * 160, IO.File.ReadAllBytes(IO.Path.Combine(gApplicationPath & StringTable.LocalizedString2525(), oRecord.SelectSingleNode("/call/destination/audio/@filename").Value)).Length)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CiscoInviteTakesTheCallerAndDropsTheTransferredLeg()
         Settings.SIPRECUDPPort = iPort.ToString

@@ -140,6 +140,8 @@ Public Class UploadTests
         Assert.True(WaitFor(Function() File.Exists(StoredCall("call-0")), 30), "the call is processed and uploaded")
         Dim oStored As JObject = JObject.Parse(File.ReadAllText(StoredCall("call-0")))
         Assert.Equal("5", CStr(oStored("caller")("Keypresses")(0)("Key")))
+        ' The digit's tone starts 0.5 s into the audio; the detector reads 800-byte (50 ms) blocks.
+        Assert.InRange(CLng(oStored("caller")("Keypresses")(0)("TimeMs")), 450L, 550L)
         Assert.EndsWith(".mp3", CStr(oStored("audiofilename")))
         Dim bAudio As Byte() = File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(StoredCall("call-0")), "call-0-" & CStr(oStored("audiofilename"))))
         Assert.Equal("ID3", Text.Encoding.ASCII.GetString(bAudio, 0, 3))
