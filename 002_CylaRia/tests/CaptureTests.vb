@@ -59,8 +59,9 @@ Public Class CaptureTests
         Return oRecord
     End Function
 
-    Private Function Audio(oRecord As XmlDocument, sParty As String) As Byte()
-        Return IO.File.ReadAllBytes(IO.Path.Combine(QueueFolder, oRecord.SelectSingleNode("/call/" & sParty & "/audio/@filename").Value))
+    ''' <summary>A party's audio file that the record names, in the post-process queue.</summary>
+    Friend Shared Function Audio(oRecord As XmlDocument, sParty As String) As Byte()
+        Return IO.File.ReadAllBytes(IO.Path.Combine(gApplicationPath & App.Text.StringTable.LocalizedString2525(), oRecord.SelectSingleNode("/call/" & sParty & "/audio/@filename").Value))
     End Function
 
     <Fact>

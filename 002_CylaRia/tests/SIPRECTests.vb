@@ -210,7 +210,7 @@ Public Class SIPRECTests
             Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("BYE", "bs-1", 2, "", "")))
             CallAfterAnswer("bs-1", False)
             Dim oRecord As XmlDocument = Record(oCall)
-            Assert.Equal(100 * 160, IO.File.ReadAllBytes(IO.Path.Combine(gApplicationPath & StringTable.LocalizedString2525(), oRecord.SelectSingleNode("/call/caller/audio/@filename").Value)).Length)
+            Assert.Equal(100 * 160, CaptureTests.Audio(oRecord, "caller").Length)
         End Using
     End Sub
 
@@ -236,7 +236,7 @@ Public Class SIPRECTests
             Next
             Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("BYE", "udp-1", 2, "", "")))
             Dim oRecord As XmlDocument = Record(oCall)
-            Assert.Equal(25 * 160, IO.File.ReadAllBytes(IO.Path.Combine(gApplicationPath & StringTable.LocalizedString2525(), oRecord.SelectSingleNode("/call/destination/audio/@filename").Value)).Length)
+            Assert.Equal(25 * 160, CaptureTests.Audio(oRecord, "destination").Length)
         End Using
     End Sub
 
@@ -365,9 +365,9 @@ Public Class PassiveSIPTests
         Assert.Equal("1001", oRecord.SelectSingleNode("/call/caller/@phonenumber").Value)
         Assert.Equal("2002", oRecord.SelectSingleNode("/call/destination/@phonenumber").Value)
         Assert.Equal("10.0.0.5:40000", oRecord.SelectSingleNode("/call/caller/@mediaendpoint").Value)
-        Assert.Equal(50 * 160, IO.File.ReadAllBytes(IO.Path.Combine(sQueue, oRecord.SelectSingleNode("/call/caller/audio/@filename").Value)).Length)
+        Assert.Equal(50 * 160, CaptureTests.Audio(oRecord, "caller").Length)
         Assert.Equal("10.0.0.1:41000", oRecord.SelectSingleNode("/call/destination/@mediaendpoint").Value)
-        Assert.Equal(25 * 160, IO.File.ReadAllBytes(IO.Path.Combine(sQueue, oRecord.SelectSingleNode("/call/destination/audio/@filename").Value)).Length)
+        Assert.Equal(25 * 160, CaptureTests.Audio(oRecord, "destination").Length)
     End Sub
 
 End Class
