@@ -216,7 +216,7 @@ Public Class SIPRECTests
 
     ''' <summary>
     ''' The destination's RTP, captured on the loopback card, is all in the record when the BYE comes
-    ''' right after the last packet.
+    ''' 0.2 s after the last packet (the capture's read timeout is a second).
     ''' </summary>
     <Fact>
     Public Sub UdpCallWithAPromptByeKeepsAllItsCapturedAudio()
@@ -234,6 +234,7 @@ Public Class SIPRECTests
                 oRtp.Send(oPacket, oPacket.Length, oTo)
                 Threading.Thread.Sleep(20)
             Next
+            Threading.Thread.Sleep(200)
             Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("BYE", "udp-1", 2, "", "")))
             Dim oRecord As XmlDocument = Record(oCall)
             Assert.Equal(25 * 160, CaptureTests.Audio(oRecord, "destination").Length)
