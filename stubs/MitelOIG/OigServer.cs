@@ -237,7 +237,16 @@ namespace MitelOIG
         // A self-signed certificate for 127.0.0.1 with its key, made with Mono's own Mono.Security.
         static X509Certificate2 MakeCertificate()
         {
-            var key = new RSACryptoServiceProvider(2048);
+            // Mono pads a key's private numbers to full length, and one that begins with a zero byte
+            // goes into the key bag as a non-minimal INTEGER that Mono's TLS (btls) cannot load:
+            // every handshake with the certificate would fail. Such a key is made again.
+            RSACryptoServiceProvider key;
+            RSAParameters numbers;
+            do
+            {
+                key = new RSACryptoServiceProvider(2048);
+                numbers = key.ExportParameters(true);
+            } while (new[] { numbers.D, numbers.DP, numbers.DQ, numbers.InverseQ }.Any(n => n[0] == 0));
             var builder = new Mono.Security.X509.X509CertificateBuilder(3)
             {
                 SerialNumber = new byte[] { 1 },
