@@ -36,10 +36,12 @@ Public Module Main
     End Sub
 
     ''' <summary>
-    ''' TLS policy of the service's own HTTP requests: a certificate is accepted only when the policy reports no errors.
+    ''' TLS policy of every HTTPS request of the process: SendHttpWebRequest sets it process-wide, so it
+    ''' also answers for the Mitel OIG's requests and, like OIGController's own callback that it replaces,
+    ''' accepts every certificate (an OIG commonly has its own, untrusted one).
     ''' </summary>
     Public Function ValidateCertificate(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
-        Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+        Return True
     End Function
 
     ''' <summary>

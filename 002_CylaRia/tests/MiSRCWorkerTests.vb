@@ -23,6 +23,24 @@ Public Class MiSRCWorkerTests
     End Sub
 
     ''' <summary>
+    ''' Starts an SRC peer on 6810 (device 2001, the script's calls) and the worker, waits for its OIG
+    ''' controller, runs the check, and stops both.
+    ''' </summary>
+    Private Shared Sub RunWorker(lScript As String(), oCheck As Action(Of MiSRCWorkerClass, SrcPeer))
+        Dim oPeer As New SrcPeer(6810, {"2001"}, lScript) With {.MessageMark = App.Text.StringTable.CachedString589}
+        oPeer.Start()
+        Dim oWorker As New MiSRCWorkerClass
+        Try
+            oWorker.Start()
+            Assert.True(TestSupport.WaitFor(Function() oWorker.oigController IsNot Nothing, 20))
+            oCheck(oWorker, oPeer)
+        Finally
+            oWorker.Stop()
+            oPeer.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' With the SRC peer on 127.0.0.1:6810 and the OIG stand-in, the worker opens the SRC session and
     ''' the OIG controller (polling) for the peer's devices. An OIG call event of the entitled handset
     ''' makes the call "OIG:2001"; its unsolicited status asks for its audio, and the peer's RTP is
@@ -36,22 +54,15 @@ Public Class MiSRCWorkerTests
         gEnabledHandset = New Concurrent.ConcurrentBag(Of String)({"2001"})
         Using oOig As New OigServer()
             UseOig(oOig)
-            Dim oPeer As New SrcPeer(6810, {"2001"}, {"wait 8000", "pointer 2001 Success", "status 2001 connected", "wait 2500", "drop"}) With {.MessageMark = App.Text.StringTable.CachedString589}
-            oPeer.Start()
-            Dim oWorker As New MiSRCWorkerClass
-            Try
-                oWorker.Start()
-                Assert.True(TestSupport.WaitFor(Function() oWorker.oigController IsNot Nothing, 10))
-                oOig.Call("2001", "2002")
-                Assert.True(TestSupport.WaitFor(Function() oCalls.GetCallByID("OIG:2001") IsNot Nothing, 8))
-                Assert.Equal("2002", oCalls.GetCallByID("OIG:2001").Destination.Phonenumber)
-                Assert.True(TestSupport.WaitFor(Function() oPeer.Received.Contains("start_handset_audio_req"), 10))
-                Assert.True(TestSupport.WaitFor(Function() oPeer.SessionCount >= 2, 20))
-                Assert.NotEqual("", CylaRia.My.MySettings.Default.OldMitelSessionId)
-            Finally
-                oWorker.Stop()
-                oPeer.Stop()
-            End Try
+            RunWorker({"wait 8000", "pointer 2001 Success", "status 2001 connected", "wait 2500", "drop"},
+                      Sub(oWorker, oPeer)
+                          oOig.Call("2001", "2002")
+                          Assert.True(TestSupport.WaitFor(Function() oCalls.GetCallByID("OIG:2001") IsNot Nothing, 8))
+                          Assert.Equal("2002", oCalls.GetCallByID("OIG:2001").Destination.Phonenumber)
+                          Assert.True(TestSupport.WaitFor(Function() oPeer.Received.Contains("start_handset_audio_req"), 10))
+                          Assert.True(TestSupport.WaitFor(Function() oPeer.SessionCount >= 2, 20))
+                          Assert.NotEqual("", CylaRia.My.MySettings.Default.OldMitelSessionId)
+                      End Sub)
         End Using
         oAdapter.StopBegin()
         oAdapter.Stop()
@@ -61,6 +72,24 @@ Public Class MiSRCWorkerTests
         Assert.Equal("OIG:2001", oRecord.DocumentElement.GetAttribute("voipcallid"))
         Assert.Equal("2001", oRecord.SelectSingleNode("/call/caller/@phonenumber").Value)
         Assert.NotNull(oRecord.SelectSingleNode("/call/destination/audio"))
+    End Sub
+
+    ''' <summary>
+    ''' A request of the service (SendHttpWebRequest) sets the process's certificate check again; the
+    ''' OIG's untrusted certificate must still pass it, so a later OIG call event still reaches the worker.
+    ''' </summary>
+    <Fact>
+    Public Sub OigEventsStillArriveAfterARequestOfTheService()
+        Dim oCalls = NewAdapter().oPacketProcessor.oCalls
+        gEnabledHandset = New Concurrent.ConcurrentBag(Of String)({"2001"})
+        Using oOig As New OigServer()
+            UseOig(oOig)
+            RunWorker({}, Sub(oWorker, oPeer)
+                              Assert.Throws(Of Net.WebException)(Function() SendHttpWebRequestText("GET", "http://127.0.0.1:" & TestSupport.FreePort() & "/"))
+                              oOig.Call("2001", "2002")
+                              Assert.True(TestSupport.WaitFor(Function() oCalls.GetCallByID("OIG:2001") IsNot Nothing, 8))
+                          End Sub)
+        End Using
     End Sub
 
     ''' <summary>The worker waits for an entitled handset after the SRC session; Stop still returns.</summary>
@@ -94,20 +123,12 @@ Public Class MiSRCWorkerTests
         Using oOig As New OigServer(0, 10)
             UseOig(oOig)
             CylaRia.My.MySettings.Default.EventHandlerUrl = "http://127.0.0.1:" & TestSupport.FreePort() & "/oig/events"
-            Dim oPeer As New SrcPeer(6810, {"2001"}, {}) With {.MessageMark = App.Text.StringTable.CachedString589}
-            oPeer.Start()
-            Dim oWorker As New MiSRCWorkerClass
-            Try
-                oWorker.Start()
-                Assert.True(TestSupport.WaitFor(Function() oWorker.oigController IsNot Nothing, 20))
-                Dim oFirst As MitelOIGEngine.OIGController = oWorker.oigController
-                Assert.True(TestSupport.WaitFor(Function() oFirst.Shutdown, 45))
-                Assert.True(TestSupport.WaitFor(Function() oPeer.SessionCount >= 2 AndAlso oWorker.oigController IsNot oFirst AndAlso oWorker.oigController IsNot Nothing, 30))
-                Assert.NotEqual(oFirst.sessionIdent, oWorker.oigController.sessionIdent)
-            Finally
-                oWorker.Stop()
-                oPeer.Stop()
-            End Try
+            RunWorker({}, Sub(oWorker, oPeer)
+                              Dim oFirst As MitelOIGEngine.OIGController = oWorker.oigController
+                              Assert.True(TestSupport.WaitFor(Function() oFirst.Shutdown, 45))
+                              Assert.True(TestSupport.WaitFor(Function() oPeer.SessionCount >= 2 AndAlso oWorker.oigController IsNot oFirst AndAlso oWorker.oigController IsNot Nothing, 30))
+                              Assert.NotEqual(oFirst.sessionIdent, oWorker.oigController.sessionIdent)
+                          End Sub)
         End Using
     End Sub
 End Class
