@@ -10,13 +10,17 @@ Public Class CaptureTests
     Inherits ServiceTestBase
 
     Private Shared ReadOnly T0 As New Date(2026, 1, 2, 3, 4, 5, DateTimeKind.Utc)
-    Private ReadOnly QueueFolder As String
+    ''' <summary>The post-process queue beside the running service, where a call's end writes its record and audio.</summary>
+    Friend Shared ReadOnly Property QueueFolder As String
+        Get
+            Return gApplicationPath & App.Text.StringTable.LocalizedString2525()
+        End Get
+    End Property
 
     Public Sub New()
         ' No card is selected, so the service keeps the one adapter without capture.
         Settings.AdaptersSelected = New ArrayList From {"no-such-card"}
         Service.StartService()
-        QueueFolder = gApplicationPath & "[#2525]"
         If IO.Directory.Exists(QueueFolder) Then IO.Directory.Delete(QueueFolder, True)
     End Sub
 
@@ -61,7 +65,7 @@ Public Class CaptureTests
 
     ''' <summary>A party's audio file that the record names, in the post-process queue.</summary>
     Friend Shared Function Audio(oRecord As XmlDocument, sParty As String) As Byte()
-        Return IO.File.ReadAllBytes(IO.Path.Combine(gApplicationPath & App.Text.StringTable.LocalizedString2525(), oRecord.SelectSingleNode("/call/" & sParty & "/audio/@filename").Value))
+        Return IO.File.ReadAllBytes(IO.Path.Combine(QueueFolder, oRecord.SelectSingleNode("/call/" & sParty & "/audio/@filename").Value))
     End Function
 
     <Fact>

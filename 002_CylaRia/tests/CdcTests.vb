@@ -46,7 +46,7 @@ Public Class CdcTests
 
         Assert.Equal(HttpStatusCode.OK, Post("<Cdc><Release><CallId>call-1</CallId><ReleaseReason>normal</ReleaseReason></Release></Cdc>").StatusCode)
         Assert.Null(oCalls.GetCallByID("call-1"))
-        Dim sRecord As String = Assert.Single(IO.Directory.GetFiles(gApplicationPath & App.Text.StringTable.LocalizedString2525(), "*.xml"))
+        Dim sRecord As String = Assert.Single(IO.Directory.GetFiles(CaptureTests.QueueFolder, "*.xml"))
         Dim oRecord As New Xml.XmlDocument
         oRecord.Load(sRecord)
         Assert.Equal("2001", oRecord.SelectSingleNode("/call/caller/@phonenumber").Value)

@@ -66,7 +66,7 @@ Public Class MiSRCWorkerTests
         End Using
         oAdapter.StopBegin()
         oAdapter.Stop()
-        Dim sRecord As String = Assert.Single(IO.Directory.GetFiles(gApplicationPath & App.Text.StringTable.LocalizedString2525(), "*.xml"))
+        Dim sRecord As String = Assert.Single(IO.Directory.GetFiles(CaptureTests.QueueFolder, "*.xml"))
         Dim oRecord As New Xml.XmlDocument
         oRecord.Load(sRecord)
         Assert.Equal("OIG:2001", oRecord.DocumentElement.GetAttribute("voipcallid"))

@@ -27,8 +27,7 @@ Public Class SIPRECTests
     End Sub
 
     Friend Shared Sub ClearQueue()
-        Dim sQueue As String = gApplicationPath & StringTable.LocalizedString2525()
-        If gApplicationPath.Length > 0 AndAlso IO.Directory.Exists(sQueue) Then IO.Directory.Delete(sQueue, True)
+        If gApplicationPath.Length > 0 AndAlso IO.Directory.Exists(CaptureTests.QueueFolder) Then IO.Directory.Delete(CaptureTests.QueueFolder, True)
     End Sub
 
     Private Shared ReadOnly Property Calls As CallsClass
@@ -89,7 +88,7 @@ Public Class SIPRECTests
     End Function
 
     Private Shared Function Record(oCall As CallClass) As XmlDocument
-        Dim sFile As String = IO.Path.Combine(gApplicationPath & StringTable.LocalizedString2525(), "CallRecord" & oCall.UniqueID & ".xml")
+        Dim sFile As String = IO.Path.Combine(CaptureTests.QueueFolder, "CallRecord" & oCall.UniqueID & ".xml")
         Assert.True(WaitFor(Function() IO.File.Exists(sFile)))
         Dim oRecord As New XmlDocument
         oRecord.LoadXml(IO.File.ReadAllText(sFile))
@@ -359,9 +358,8 @@ Public Class PassiveSIPTests
         Assert.Equal("Desk 1001", oRegistration.DisplayName)
         Assert.True(oRegistration.ExpiresDateTimeUTC > Date.UtcNow.AddSeconds(500))
 
-        Dim sQueue As String = gApplicationPath & StringTable.LocalizedString2525()
         Dim oRecord As New XmlDocument
-        Dim sFile As String = IO.Directory.GetFiles(sQueue, "CallRecord*.xml").Single(Function(f) IO.File.ReadAllText(f).Contains("wire-1"))
+        Dim sFile As String = IO.Directory.GetFiles(CaptureTests.QueueFolder, "CallRecord*.xml").Single(Function(f) IO.File.ReadAllText(f).Contains("wire-1"))
         oRecord.LoadXml(IO.File.ReadAllText(sFile))
         Assert.Equal("1001", oRecord.SelectSingleNode("/call/caller/@phonenumber").Value)
         Assert.Equal("2002", oRecord.SelectSingleNode("/call/destination/@phonenumber").Value)
