@@ -428,7 +428,17 @@ namespace MitelOIGEngine
             string CRLF = string.Empty;
 
             // Obtain exclusive access to the mutex (Wait For 1s)  //
-            if (mMutex.WaitOne(1000, false) == false)
+            bool acquired;
+            try
+            {
+                acquired = mMutex.WaitOne(1000, false);
+            }
+            catch (AbandonedMutexException)
+            {
+                // The mutex is now owned by this thread and is released in the finally below.
+                acquired = true;
+            }
+            if (acquired == false)
             {
                 return false;
             }
