@@ -60,7 +60,7 @@ namespace MitelOIGEngine
                     sbyte test = (sbyte)signature[i];
 
                     sigtemp = sigtemp + test;
-                    if (i < signature.Length)
+                    if (i < signature.Length - 1)
                     {
                         sigtemp = sigtemp + ",";
                     }
