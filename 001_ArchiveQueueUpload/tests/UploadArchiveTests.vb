@@ -113,4 +113,22 @@ Public Class UploadArchiveTests
         Assert.Empty(Directory.GetFiles(outputFolder))
     End Sub
 
+    ' A holder that shares the log (another process, here a thread) ends while it holds the log's
+    ' mutex: the next line is still written, and the mutex is let go for the other writers.
+    <Fact>
+    Public Sub LogWritesOnAfterAHolderOfItsMutexEndedWithoutReleasingIt()
+        Dim oMutex As Threading.Mutex = CType(GetType(LogFile).GetField("mMutex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Main.hLog), Threading.Mutex)
+        Dim oHolder As New Threading.Thread(Sub() oMutex.WaitOne())
+        oHolder.Start()
+        oHolder.Join()
+        Main.hLog.LogNormal("first line")
+        Dim oWriter As New Threading.Thread(Sub() Main.hLog.LogNormal("second line"))
+        oWriter.Start()
+        oWriter.Join()
+
+        Dim text As String = LogText()
+        Assert.Contains("first line", text)
+        Assert.Contains("second line", text)
+    End Sub
+
 End Class

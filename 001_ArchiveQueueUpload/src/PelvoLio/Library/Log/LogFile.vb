@@ -423,7 +423,14 @@ Public Class LogFile
         Dim sEndOfLine As String = String.Empty
 
         ' // Get at the mutex first
-        If Not mMutex.WaitOne(1000, False) Then
+        Dim bAcquired As Boolean
+        Try
+            bAcquired = mMutex.WaitOne(1000, False)
+        Catch ex As AbandonedMutexException
+            ' // The mutex is now owned by this thread and is released in the Finally below
+            bAcquired = True
+        End Try
+        If Not bAcquired Then
             Return False
         End If
 
