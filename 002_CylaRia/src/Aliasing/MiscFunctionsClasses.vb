@@ -224,9 +224,9 @@ Module Decoder
                         binaryHexIndex += 2
 
                     Next
-                    Dim newStartData As New BinaryResult
-                    If newStartData.Decode(buffer, bufferKey) Then
-                        Me.Result = newStartData
+                    Dim binaryMessage As New BinaryResult
+                    If binaryMessage.Decode(buffer, bufferKey) Then
+                        Me.Result = binaryMessage
                         Return True
                     Else
                         Return False
@@ -249,9 +249,9 @@ Module Decoder
 
                     Next
 
-                    Dim musicOnHoldNotification As New TextResult
-                    If musicOnHoldNotification.Decode(buffer2, bufferKey) Then
-                        Me.Result = musicOnHoldNotification
+                    Dim textMessage As New TextResult
+                    If textMessage.Decode(buffer2, bufferKey) Then
+                        Me.Result = textMessage
                         Return True
                     Else
                         Return False
@@ -280,43 +280,43 @@ Module Decoder
 
                     Loop
                     If (Not (sdpNode) Is Nothing) Then
-                        Dim srtNotification As New SdpResult
-                        Dim ApplicationVoIPStreamStartInstancePrimaryDirectionGroup As TreeNode = sdpNode.GetSingle((sdpNode.Path & StringTable.GetString3458))
-                        Dim ApplicationVoIPStreamStartInstancePrimaryDirection As TreeNode = sdpNode.GetSingle((sdpNode.Path & StringTable.GetString3459))
+                        Dim sdpMessage As New SdpResult
+                        Dim offerNode As TreeNode = sdpNode.GetSingle((sdpNode.Path & StringTable.GetString3458))
+                        Dim answerNode As TreeNode = sdpNode.GetSingle((sdpNode.Path & StringTable.GetString3459))
 
-                        If (Not (ApplicationVoIPStreamStartInstancePrimaryDirectionGroup) Is Nothing) Then
-                            sdpText = ApplicationVoIPStreamStartInstancePrimaryDirectionGroup.GetValue((ApplicationVoIPStreamStartInstancePrimaryDirectionGroup.Path & StringTable.GetString3460))
-                            srtNotification.OfferDescription = CylaRia.SIPSessionDescriptionClass.Parse(sdpText)
+                        If (Not (offerNode) Is Nothing) Then
+                            sdpText = offerNode.GetValue((offerNode.Path & StringTable.GetString3460))
+                            sdpMessage.OfferDescription = CylaRia.SIPSessionDescriptionClass.Parse(sdpText)
                         End If
-                        If (Not (ApplicationVoIPStreamStartInstancePrimaryDirection) Is Nothing) Then
-                            sdpText = ApplicationVoIPStreamStartInstancePrimaryDirection.GetValue((ApplicationVoIPStreamStartInstancePrimaryDirection.Path & StringTable.GetString3460))
-                            srtNotification.AnswerDescription = CylaRia.SIPSessionDescriptionClass.Parse(sdpText)
+                        If (Not (answerNode) Is Nothing) Then
+                            sdpText = answerNode.GetValue((answerNode.Path & StringTable.GetString3460))
+                            sdpMessage.AnswerDescription = CylaRia.SIPSessionDescriptionClass.Parse(sdpText)
                         End If
 
-                        If (Not (Buffers.TryGetValue(sessionKey, srtNotification.Buffer))) Then
+                        If (Not (Buffers.TryGetValue(sessionKey, sdpMessage.Buffer))) Then
                             Main.hLog.LogNormal((StringTable.GetString3461 & sessionKey))
                         End If
-                        Me.Result = srtNotification
+                        Me.Result = sdpMessage
                     End If
                 End If
 
-                Dim xmlMediaControlBody As TreeNode() = root.GetAll(StringTable.GetString3462)
-                If (Not (xmlMediaControlBody) Is Nothing) Then
-                    Dim xmlMediaControl2 As TreeNode = Nothing
+                Dim infoNodes As TreeNode() = root.GetAll(StringTable.GetString3462)
+                If (Not (infoNodes) Is Nothing) Then
+                    Dim infoSource As TreeNode = Nothing
 
-                    For Each xmlMediaControl4 As TreeNode In xmlMediaControlBody
-                        If ((xmlMediaControl4.Value <> StringTable.GetString3455) AndAlso xmlMediaControl4.Value.StartsWith(StringTable.GetString3456)) Then
-                            If (Not (xmlMediaControl2) Is Nothing) Then
+                    For Each infoCandidate As TreeNode In infoNodes
+                        If ((infoCandidate.Value <> StringTable.GetString3455) AndAlso infoCandidate.Value.StartsWith(StringTable.GetString3456)) Then
+                            If (Not (infoSource) Is Nothing) Then
                                 Throw New Exception(StringTable.GetString3457)
                             End If
-                            xmlMediaControl2 = xmlMediaControl4
+                            infoSource = infoCandidate
                         End If
                     Next
-                    If (Not (xmlMediaControl2) Is Nothing) Then
-                        Dim infoNotification As New InfoResult
-                        Dim infoNode As TreeNode = xmlMediaControl2.GetSingle((xmlMediaControl2.Path & StringTable.GetString3463))
+                    If (Not (infoSource) Is Nothing) Then
+                        Dim infoMessage As New InfoResult
+                        Dim infoNode As TreeNode = infoSource.GetSingle((infoSource.Path & StringTable.GetString3463))
                         Main.hLog.LogDebug((StringTable.GetString3464 & infoNode.GetValue((infoNode.Path & StringTable.GetString3465)) & StringTable.GetString3466 & infoNode.GetValue((infoNode.Path & StringTable.GetString3467))))
-                        Me.Result = infoNotification
+                        Me.Result = infoMessage
                     End If
                 End If
 
