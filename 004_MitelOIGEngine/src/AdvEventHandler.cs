@@ -103,7 +103,7 @@ namespace MitelOIGEngine
 
         public CallEvent DisplayEvent(advEventMsg eventMsg)
         {
-            CallEvent welcomeScreen = new CallEvent();
+            CallEvent callInfo = new CallEvent();
 
             try
             {
@@ -119,45 +119,45 @@ namespace MitelOIGEngine
                             NullValueHandling = Newtonsoft.Json.NullValueHandling.Ignore
                         });
 
-                    welcomeScreen.RawMessage = "Raw message in Json : " + rawJsonString;
+                    callInfo.RawMessage = "Raw message in Json : " + rawJsonString;
                 }
                 catch (Exception ex)
                 {
-                    welcomeScreen.RawMessage = ex.Message;
+                    callInfo.RawMessage = ex.Message;
                 }
 
 
                 if (eventMsg.eventType == advEventMsgEventType.CALL_EVENT)
                 {
 
-                    welcomeScreen.ReceivedEventType = eventMsg.eventType.ToString();
-                    welcomeScreen.CallEventType = eventMsg.callEvent.type.ToString();
-                    welcomeScreen.CallState = eventMsg.callEvent.callState.ToString();
-                    welcomeScreen.EventCause = eventMsg.callEvent.cause.ToString();
+                    callInfo.ReceivedEventType = eventMsg.eventType.ToString();
+                    callInfo.CallEventType = eventMsg.callEvent.type.ToString();
+                    callInfo.CallState = eventMsg.callEvent.callState.ToString();
+                    callInfo.EventCause = eventMsg.callEvent.cause.ToString();
 
                     bool isSolved = false;
 
                     if (eventMsg.callEvent.device != null)
                     {
                         //CALLING_DEVICE calls with the destination CALLED_DEVICE
-                        if (welcomeScreen.CallState == "DELIVERED" && welcomeScreen.EventCause == "DELIVERED")
+                        if (callInfo.CallState == "DELIVERED" && callInfo.EventCause == "DELIVERED")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLED_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLED_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
                         //CALLING_DEVICE calling action is accepted by the destination CONNECTED_DEVICE
-                        if (welcomeScreen.CallState == "ESTABLISHED" && welcomeScreen.EventCause == "ANSWERED")
+                        if (callInfo.CallState == "ESTABLISHED" && callInfo.EventCause == "ANSWERED")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
 
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
@@ -165,19 +165,19 @@ namespace MitelOIGEngine
 
                         //IDLE means : this call hangup.
                         //To which CONNECTED_DEVICE did it hang up ? For the info
-                        if (welcomeScreen.CallState == "IDLE")
+                        if (callInfo.CallState == "IDLE")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "DROPPED_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "DROPPED_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
 
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
 
-                            if (String.IsNullOrEmpty(welcomeScreen.OtherDevice.Number) && String.IsNullOrEmpty(welcomeScreen.OtherDevice.Name))
+                            if (String.IsNullOrEmpty(callInfo.OtherDevice.Number) && String.IsNullOrEmpty(callInfo.OtherDevice.Name))
                             {
-                                welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
+                                callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
                             }
 
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
@@ -187,88 +187,88 @@ namespace MitelOIGEngine
                         //TRANSFERRED_DEVICE = destination for the transfer
                         //ActionFromNumber is the number of the phone responsable of the event
                         //OtherNumber is the device at the receiving end of the event
-                        if (welcomeScreen.CallState == "ESTABLISHED" && welcomeScreen.EventCause == "SUPERVISED_TRANSFER")
+                        if (callInfo.CallState == "ESTABLISHED" && callInfo.EventCause == "SUPERVISED_TRANSFER")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "TRANSFERRED_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.OtherDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.ThisDevice.Number;
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "TRANSFERRED_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.OtherDevice.Number;
+                            callInfo.OtherNumber = callInfo.ThisDevice.Number;
 
                             isSolved = true;
                         }
 
 
 
-                        if (welcomeScreen.CallState == "ESTABLISHED" && welcomeScreen.EventCause == "ANSWERED_INVOKED")
+                        if (callInfo.CallState == "ESTABLISHED" && callInfo.EventCause == "ANSWERED_INVOKED")
                         {
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLED_DEVICE");
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.OtherDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.ThisDevice.Number;
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLED_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.OtherDevice.Number;
+                            callInfo.OtherNumber = callInfo.ThisDevice.Number;
 
                             isSolved = true;
                         }
 
-                        if (welcomeScreen.CallState == "ORIGINATED" && welcomeScreen.EventCause == "NEW_CALL_INVOKED")
+                        if (callInfo.CallState == "ORIGINATED" && callInfo.EventCause == "NEW_CALL_INVOKED")
                         {
-                            welcomeScreen.OtherDevice = new DeviceDetail();
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.OtherDevice = new DeviceDetail();
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
-                        if (welcomeScreen.CallState == "HELD" && welcomeScreen.EventCause == "HARD_HOLD_INVOKED")
+                        if (callInfo.CallState == "HELD" && callInfo.EventCause == "HARD_HOLD_INVOKED")
                         {
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "WAITING_DEVICE");
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "HOLDING_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
-
-                            isSolved = true;
-                        }
-
-
-                        if (welcomeScreen.CallState == "ESTABLISHED" && welcomeScreen.EventCause == "RETRIEVE_INVOKED")
-                        {
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "WAITING_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "HOLDING_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
 
-                        if (welcomeScreen.CallState == "HELD" && welcomeScreen.EventCause == "HARD_HOLD")
+                        if (callInfo.CallState == "ESTABLISHED" && callInfo.EventCause == "RETRIEVE_INVOKED")
                         {
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "WAITING_DEVICE");
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "HOLDING_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
 
-                        if (welcomeScreen.CallState == "ORIGINATED" && welcomeScreen.EventCause == "CONS_CALL_INVOKED")
+                        if (callInfo.CallState == "HELD" && callInfo.EventCause == "HARD_HOLD")
                         {
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "HOLDING_DEVICE");
-
-                            welcomeScreen.ActionFromNumber = welcomeScreen.OtherDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.ThisDevice.Number;
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "WAITING_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "HOLDING_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
-                        if (welcomeScreen.CallState == "FAILED")
+
+                        if (callInfo.CallState == "ORIGINATED" && callInfo.EventCause == "CONS_CALL_INVOKED")
                         {
-                            welcomeScreen.OtherDevice = new DeviceDetail();
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "HOLDING_DEVICE");
+
+                            callInfo.ActionFromNumber = callInfo.OtherDevice.Number;
+                            callInfo.OtherNumber = callInfo.ThisDevice.Number;
+
+                            isSolved = true;
+                        }
+
+                        if (callInfo.CallState == "FAILED")
+                        {
+                            callInfo.OtherDevice = new DeviceDetail();
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
@@ -280,13 +280,13 @@ namespace MitelOIGEngine
                         //on the end of the conference, the existence either event has to be tracked for each call leg.
                         //In this code only the manager subscribed in the correlator gets the members positions.
                         //CALLED_DEVICE is the controller of the call. CONTROLLER_DEVICE is the phone
-                        if (welcomeScreen.CallState == "ESTABLISHED" && welcomeScreen.EventCause == "CONFERENCE_INVOKED")
+                        if (callInfo.CallState == "ESTABLISHED" && callInfo.EventCause == "CONFERENCE_INVOKED")
                         {
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLED_DEVICE"); //Controller for the current action
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLED_DEVICE"); //Controller for the current action
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
 
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
@@ -295,35 +295,35 @@ namespace MitelOIGEngine
                          * The event CONFERENCED is a confirmation event about the conference perhaps we want to mute this event
                          * to not confuse our progmram
                           */
-                        if (welcomeScreen.CallState == "ESTABLISHED" && welcomeScreen.EventCause == "CONFERENCED")
+                        if (callInfo.CallState == "ESTABLISHED" && callInfo.EventCause == "CONFERENCED")
                         {
-                            welcomeScreen.OtherDevice = new DeviceDetail(); //This is a confirmation event we may want to discard this information in
+                            callInfo.OtherDevice = new DeviceDetail(); //This is a confirmation event we may want to discard this information in
                                                                             //to our main program or discard it at this level
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
 
-                        if (welcomeScreen.CallState == "DELIVERED" && welcomeScreen.EventCause == "REDIRECTED_TO")
+                        if (callInfo.CallState == "DELIVERED" && callInfo.EventCause == "REDIRECTED_TO")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "ORIGINAL_DESTINATION_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "ORIGINAL_DESTINATION_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
 
-                        if (welcomeScreen.CallState == "DELIVERED" && welcomeScreen.EventCause == "DIVERTED_ALWAYS_TO")
+                        if (callInfo.CallState == "DELIVERED" && callInfo.EventCause == "DIVERTED_ALWAYS_TO")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "ORIGINAL_DESTINATION_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CALLING_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "ORIGINAL_DESTINATION_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
@@ -334,36 +334,36 @@ namespace MitelOIGEngine
                         //NEW_DESTINATION_DEVICE = destination for the transfer
                         //ActionFromNumber is the number of the phone responsable of the event
                         //OtherNumber is the device at the receiving end of the event
-                        if (welcomeScreen.CallState == "DELIVERED" && welcomeScreen.EventCause == "TRANSFER_INVOKED")
+                        if (callInfo.CallState == "DELIVERED" && callInfo.EventCause == "TRANSFER_INVOKED")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "NEW_DESTINATION_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "TRANSFERRED_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "NEW_DESTINATION_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "TRANSFERRED_DEVICE");
 
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
 
-                        if (welcomeScreen.CallState == "RECEIVED" && welcomeScreen.EventCause == "REMOTE_PARTY_UPDATE")
+                        if (callInfo.CallState == "RECEIVED" && callInfo.EventCause == "REMOTE_PARTY_UPDATE")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
 
 
-                        if (welcomeScreen.CallState == "RECEIVED" && welcomeScreen.EventCause == "TRANSFERRED_CALL")
+                        if (callInfo.CallState == "RECEIVED" && callInfo.EventCause == "TRANSFERRED_CALL")
                         {
-                            welcomeScreen.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
-                            welcomeScreen.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
+                            callInfo.ThisDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONNECTED_DEVICE");
+                            callInfo.OtherDevice = GetDeviceDetail(eventMsg.callEvent.device, "CONTROLLER_DEVICE");
 
-                            welcomeScreen.ActionFromNumber = welcomeScreen.ThisDevice.Number;
-                            welcomeScreen.OtherNumber = welcomeScreen.OtherDevice.Number;
+                            callInfo.ActionFromNumber = callInfo.ThisDevice.Number;
+                            callInfo.OtherNumber = callInfo.OtherDevice.Number;
 
                             isSolved = true;
                         }
@@ -377,24 +377,24 @@ namespace MitelOIGEngine
                         {
                             try
                             {
-                                welcomeScreen.UnknownMessage = "New type STATE : " + welcomeScreen.CallState + " CAUSE:" + welcomeScreen.EventCause + " ";
+                                callInfo.UnknownMessage = "New type STATE : " + callInfo.CallState + " CAUSE:" + callInfo.EventCause + " ";
                                 foreach (advEventMsgCallEventDevice deviceRow in eventMsg.callEvent.device)
                                 {
                                     foreach (advEventMsgCallEventDeviceDeviceAttribute deviceAttribut in deviceRow.deviceAttribute)
                                     {
-                                        welcomeScreen.UnknownMessage += ($@"[DEVICENAME : {deviceRow.deviceName}]");
+                                        callInfo.UnknownMessage += ($@"[DEVICENAME : {deviceRow.deviceName}]");
 
                                         if (deviceAttribut.attributeName.ToString().Equals("NUMBER"))
                                         {
-                                            welcomeScreen.UnknownMessage += "[NUMBER : " + deviceAttribut.attributeValue.ToString() + "]";
+                                            callInfo.UnknownMessage += "[NUMBER : " + deviceAttribut.attributeValue.ToString() + "]";
                                         }
                                         if (deviceAttribut.attributeName.ToString().Equals("NAME"))
                                         {
-                                            welcomeScreen.UnknownMessage += "[NAME : " + deviceAttribut.attributeValue.ToString() + "]";
+                                            callInfo.UnknownMessage += "[NAME : " + deviceAttribut.attributeValue.ToString() + "]";
                                         }
                                         if (deviceAttribut.attributeName.ToString().Equals("DEVICE_TYPE"))
                                         {
-                                            welcomeScreen.UnknownMessage += "[DEVICE_TYPE : " + deviceAttribut.attributeValue.ToString() + "]";
+                                            callInfo.UnknownMessage += "[DEVICE_TYPE : " + deviceAttribut.attributeValue.ToString() + "]";
                                         }
                                     }
                                 }
@@ -402,7 +402,7 @@ namespace MitelOIGEngine
                             }
                             catch (Exception ex)
                             {
-                                welcomeScreen.UnknownMessage = "Exception with new type please check the code. " + ex.Message;
+                                callInfo.UnknownMessage = "Exception with new type please check the code. " + ex.Message;
                             }
 
 
@@ -426,14 +426,14 @@ namespace MitelOIGEngine
             catch (Exception ex)
             {
 
-                welcomeScreen.InternalError = ex.Message;
+                callInfo.InternalError = ex.Message;
                 if (ex.InnerException != null)
                 {
-                    welcomeScreen.InternalError += " " + ex.InnerException.Message;
+                    callInfo.InternalError += " " + ex.InnerException.Message;
                 }
             }
 
-            return welcomeScreen;
+            return callInfo;
         }
 
 
