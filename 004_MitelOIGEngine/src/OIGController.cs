@@ -68,9 +68,6 @@ namespace MitelOIGEngine
                 LocalPassword = _localPassword;
                 Version = _version;
                 IsAdvancedHandler = isAdvancedHandler;
-                WSHttpBinding wshttpBinding = new WSHttpBinding();
-                wshttpBinding.Security.Mode = SecurityMode.Transport;
-                wshttpBinding.Security.Transport.ClientCredentialType = HttpClientCredentialType.None;
                 ServicePointManager.ServerCertificateValidationCallback = (RemoteCertificateValidationCallback)Delegate.Combine(ServicePointManager.ServerCertificateValidationCallback, new RemoteCertificateValidationCallback(OIGController.ValidateRemoteCertificate));
                 ProcessEventMethod = processEventMethod;
                 sessionServer = new SessionService.SessionService();
@@ -292,11 +289,11 @@ namespace MitelOIGEngine
         {
             try
             {
-                MitelOIGEngine.StandardCCService.monitorObject minitorObjectReq = new MitelOIGEngine.StandardCCService.monitorObject();
-                minitorObjectReq.sessionId = sessionIdent;
-                minitorObjectReq.objectId = objId;
+                MitelOIGEngine.StandardCCService.monitorObject monitorObjectReq = new MitelOIGEngine.StandardCCService.monitorObject();
+                monitorObjectReq.sessionId = sessionIdent;
+                monitorObjectReq.objectId = objId;
 
-                MitelOIGEngine.StandardCCService.monitorObjectResponse monitorResp = ccService.monitorObject(minitorObjectReq);
+                MitelOIGEngine.StandardCCService.monitorObjectResponse monitorResp = ccService.monitorObject(monitorObjectReq);
                 bool result = true;
                 if (monitorResp.@return.result)
                 {
@@ -304,7 +301,7 @@ namespace MitelOIGEngine
                 }
                 else
                 {
-                    log.LogDebug("Monitor failed for " + minitorObjectReq.objectId + " error: " + monitorResp.@return.errorDescription);
+                    log.LogDebug("Monitor failed for " + monitorObjectReq.objectId + " error: " + monitorResp.@return.errorDescription);
                     result = false;
                 }
                 return result;
@@ -360,11 +357,9 @@ namespace MitelOIGEngine
 
                 eventMode.Security.Transport.ClientCredentialType = HttpClientCredentialType.None;
 
-                AdvEventHandler advEventHandler = new AdvEventHandler();
-
                 System.Uri baseAddr = new System.Uri(eventAddress);
 
-                ServiceHost selfServiceHost = new ServiceHost(IsAdvancedHandler ? advEventHandler.GetType() : typeof(BasicEventHandler), baseAddr);
+                ServiceHost selfServiceHost = new ServiceHost(IsAdvancedHandler ? typeof(AdvEventHandler) : typeof(BasicEventHandler), baseAddr);
 
                 if (IsAdvancedHandler == true)
                 {
@@ -374,8 +369,6 @@ namespace MitelOIGEngine
                 {
                     selfServiceHost.AddServiceEndpoint(typeof(EventHandlerCCServicePortType), eventMode, baseAddr.ToString());
                 }
-
-                var smb = new System.ServiceModel.Description.ServiceMetadataBehavior();
 
                 var sdb = selfServiceHost.Description.Behaviors.Find<System.ServiceModel.Description.ServiceDebugBehavior>();
                 if (null == sdb) selfServiceHost.Description.Behaviors.Add(new System.ServiceModel.Description.ServiceDebugBehavior() { IncludeExceptionDetailInFaults = true });
@@ -512,7 +505,7 @@ namespace MitelOIGEngine
             {
                 MitelOIGEngine.SessionService.logout logout = new MitelOIGEngine.SessionService.logout();
 
-                if (!(sessionId == null || sessionId.Length == 00))
+                if (!(sessionId == null || sessionId.Length == 0))
                 {
 
                     logout.sessionId = System.Convert.ToInt64(sessionId);
