@@ -591,7 +591,7 @@ namespace MitelOIGEngine
                 StringBuilder builder = new StringBuilder();
                 string temp;
                 int startlocation = 0;
-                bool done = false;
+                bool scanning = false;
                 int P;
                 bool found;
                 int Year = 0;
@@ -606,18 +606,18 @@ namespace MitelOIGEngine
                     try
                     {
                         startlocation = 0;
-                        done = true;
+                        scanning = true;
                         found = false;
                         // Scans the full path for the first place where digits sit at offsets 0-3,
                         // 5-6 and 8-9, i.e. a yyyy?MM?dd shape; the separators are not checked.
-                        while (done)
+                        while (scanning)
                         {
                             builder.Length = 0;
                             startlocation = fname.IndexOfAny(digit, startlocation);
                             if (startlocation < 0)
                             {
                                 found = false;
-                                done = false;
+                                scanning = false;
                                 break;
                             }
                             found = true;
@@ -646,7 +646,7 @@ namespace MitelOIGEngine
 
                             if (found)
                             {
-                                done = false;
+                                scanning = false;
                             }
                             else
                             {
@@ -690,7 +690,7 @@ namespace MitelOIGEngine
         /// <param name="Today"></param>
         private bool OpenTodaysLogfile(DateTime Today)
         {
-            string largeFname = string.Empty;
+            string logFilename = string.Empty;
             bool PrintHeader = false;
 
             // Closes yesterday's handles first so only one file is held open.
@@ -708,7 +708,7 @@ namespace MitelOIGEngine
             if ((mOptions & LOGFILE_OPTION_TYPE.LOG_OPT_USE_NAME_AS_PREFIX) == LOGFILE_OPTION_TYPE.LOG_OPT_USE_NAME_AS_PREFIX)
             {
                 // Calculate filename depending on if Postfilename has been specified or not. //
-                largeFname = mLogPath + "\\" + mFileExtension
+                logFilename = mLogPath + "\\" + mFileExtension
                                             + "_" + Today.ToString("yyyy-MM-dd") + ".log";
             }
             else
@@ -716,13 +716,13 @@ namespace MitelOIGEngine
                 // Calculate filename depending on if Postfilename has been specified or not. //
                 if (mPostFilename.Length == 0)
                 {
-                    largeFname = mLogPath + "\\" + Today.ToString("yyyy-MM-dd")
+                    logFilename = mLogPath + "\\" + Today.ToString("yyyy-MM-dd")
                                           + "."
                                           + mFileExtension;
                 }
                 else
                 {
-                    largeFname = mLogPath + "\\" + Today.ToString("yyyy-MM-dd")
+                    logFilename = mLogPath + "\\" + Today.ToString("yyyy-MM-dd")
                                             + " "
                                             + mPostFilename
                                             + "."
@@ -731,7 +731,7 @@ namespace MitelOIGEngine
             }
             // Checked before opening because Append creates the file; the header goes only into a
             // newly created file.
-            if (File.Exists(largeFname) == false)
+            if (File.Exists(logFilename) == false)
             {
                 PrintHeader = true;
             }
@@ -740,7 +740,7 @@ namespace MitelOIGEngine
             {
                 // Append mode and FileShare.ReadWrite let other processes hold the same file open
                 // for writing too.
-                mLogFile = new FileStream(largeFname, FileMode.Append, FileAccess.Write, FileShare.ReadWrite);
+                mLogFile = new FileStream(logFilename, FileMode.Append, FileAccess.Write, FileShare.ReadWrite);
                 mLogStream = new StreamWriter(mLogFile);
                 // AutoFlush makes each line reach the file at once, which matters when processes
                 // interleave.
