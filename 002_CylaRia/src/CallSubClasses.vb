@@ -50,26 +50,26 @@ Public NotInheritable Class FragmentedPacketTrackerClass
                 ' Picks the fragment with the highest offset. Its offset plus length is the
                 ' expected payload size. For example, fragments at 0 (1480 bytes), 1480 (1480
                 ' bytes) and 2960 (500 bytes) give 2960 + 500 = 3460.
-                Dim oFirstFragment As Fragment = FragmentPackets.OrderByDescending(Function(a) a.BytesOffset).Take(1).Select(Function(b) b).SingleOrDefault
-                If oFirstFragment Is Nothing Then Return Nothing
-                Dim iCalcBytesLenth As Integer = oFirstFragment.BytesOffset + oFirstFragment.BytesLength
+                Dim oHighestOffsetFragment As Fragment = FragmentPackets.OrderByDescending(Function(a) a.BytesOffset).Take(1).Select(Function(b) b).SingleOrDefault
+                If oHighestOffsetFragment Is Nothing Then Return Nothing
+                Dim iExpectedBytesLength As Integer = oHighestOffsetFragment.BytesOffset + oHighestOffsetFragment.BytesLength
                 Dim iBytesLength As Integer = FragmentPackets.Sum(Function(a) a.BytesLength)
                 ' If the lengths don't add up to the expected size, a fragment is missing or a
                 ' copy arrived twice. The reassembler is then left in place, so a later call
                 ' can retry.
-                If iCalcBytesLenth <> iBytesLength Then Return Nothing
+                If iExpectedBytesLength <> iBytesLength Then Return Nothing
                 'For the moment only do UDP packets which start with the first fragment which has a bytesoffset of 0
-                Dim oLastFragment As Packet = FragmentPackets.Where(Function(a) a.BytesOffset = 0).Select(Function(b) b.Packet).SingleOrDefault
+                Dim oOffsetZeroPacket As Packet = FragmentPackets.Where(Function(a) a.BytesOffset = 0).Select(Function(b) b.Packet).SingleOrDefault
                 ' Only the offset-zero fragment holds the transport header. Two fragments at
                 ' offset zero make SingleOrDefault throw, which is logged and rethrown below.
-                If oLastFragment Is Nothing Then Return Nothing
+                If oOffsetZeroPacket Is Nothing Then Return Nothing
                 ' Needs the Ethernet, IPv4 and transport layers all parsed on the offset-zero
                 ' fragment. Otherwise nothing is built.
-                If oLastFragment.PayloadPacket Is Nothing OrElse oLastFragment.PayloadPacket.PayloadPacket Is Nothing OrElse oLastFragment.PayloadPacket.PayloadPacket.PayloadData Is Nothing Then Return Nothing
+                If oOffsetZeroPacket.PayloadPacket Is Nothing OrElse oOffsetZeroPacket.PayloadPacket.PayloadPacket Is Nothing OrElse oOffsetZeroPacket.PayloadPacket.PayloadPacket.PayloadData Is Nothing Then Return Nothing
                 ' Starts from the transport payload of the offset-zero fragment, so the
                 ' transport header is not copied.
-                Dim aReturnData(oLastFragment.PayloadPacket.PayloadPacket.PayloadData.Length - 1) As Byte
-                Array.ConstrainedCopy(oLastFragment.PayloadPacket.PayloadPacket.PayloadData, 0, aReturnData, 0, oLastFragment.PayloadPacket.PayloadPacket.PayloadData.Length)
+                Dim aReturnData(oOffsetZeroPacket.PayloadPacket.PayloadPacket.PayloadData.Length - 1) As Byte
+                Array.ConstrainedCopy(oOffsetZeroPacket.PayloadPacket.PayloadPacket.PayloadData, 0, aReturnData, 0, oOffsetZeroPacket.PayloadPacket.PayloadPacket.PayloadData.Length)
                 'Assemble the original packets data
                 For Each oPayload As Fragment In FragmentPackets.Where(Function(a) a.BytesOffset > 0).OrderBy(Function(b) b.BytesOffset).Select(Function(c) c).ToArray
                     'Strip out IP header, making sure only the data payload is bing added to the data payload
@@ -85,9 +85,9 @@ Public NotInheritable Class FragmentedPacketTrackerClass
                     Array.ConstrainedCopy(aIPv4PayloadData, 0, aReturnData, iOffset, aIPv4PayloadData.Length)
                 Next
                 'Use the data to replace the payload data for the first fragment
-                oLastFragment.PayloadPacket.PayloadPacket.PayloadData = aReturnData
+                oOffsetZeroPacket.PayloadPacket.PayloadPacket.PayloadData = aReturnData
                 'Done
-                Return oLastFragment
+                Return oOffsetZeroPacket
             Catch ex As Exception
                 ' The error is logged and then rethrown to the caller.
                 hLog.LogNormal("GetCompletePacket ERROR : " & ex.Message & vbCrLf & ex.StackTrace & vbCrLf)

@@ -140,12 +140,12 @@ Public NotInheritable Class MachineMonitorClass
 
     Private Sub tmrMain()
 
-        ' Both timestamps hold the next due time, not the last run. DateDiff(now, due) is the
+        ' Both timestamps hold the next due time. DateDiff(now, due) is the
         ' seconds still to wait: due in 180 s gives 180, so the step is skipped. MinValue gives a
         ' negative value, so both steps run on the first pass. If the clock moves back so the gap
         ' exceeds the interval, the step runs at once.
-        Dim lastRunLocalAddress As DateTime = DateTime.MinValue
-        Dim lastRunPcapDiskSpace As DateTime = DateTime.MinValue
+        Dim nextRunLocalAddress As DateTime = DateTime.MinValue
+        Dim nextRunPcapDiskSpace As DateTime = DateTime.MinValue
 
         Try
 
@@ -154,7 +154,7 @@ Public NotInheritable Class MachineMonitorClass
             While RequestStop = False
 
                 '1. Obtain the local machine IP address every 5 minutes
-                If bDetectNow = False AndAlso DateDiff(DateInterval.Second, DateTime.UtcNow, lastRunLocalAddress) >= 0 AndAlso DateDiff(DateInterval.Second, DateTime.UtcNow, lastRunLocalAddress) <= TimeSpan.FromMinutes(5).TotalSeconds Then GoTo SkipLocalAddress
+                If bDetectNow = False AndAlso DateDiff(DateInterval.Second, DateTime.UtcNow, nextRunLocalAddress) >= 0 AndAlso DateDiff(DateInterval.Second, DateTime.UtcNow, nextRunLocalAddress) <= TimeSpan.FromMinutes(5).TotalSeconds Then GoTo SkipLocalAddress
 
                 bDetectNow = False
 
@@ -202,12 +202,12 @@ Public NotInheritable Class MachineMonitorClass
 
                 ' Store when the next run is due (now plus 5 minutes) rather than now, to match
                 ' the check at the top of the loop.
-                lastRunLocalAddress = DateTime.UtcNow.AddMinutes(5)
+                nextRunLocalAddress = DateTime.UtcNow.AddMinutes(5)
 
 SkipLocalAddress:
 
                 '2. Verify enough disk space is available (if we are using PCAP logging) every 10 seconds
-                If DateDiff(DateInterval.Second, DateTime.UtcNow, lastRunPcapDiskSpace) >= 0 AndAlso DateDiff(DateInterval.Second, DateTime.UtcNow, lastRunPcapDiskSpace) <= TimeSpan.FromSeconds(10).TotalSeconds Then GoTo SkipPcapDisk
+                If DateDiff(DateInterval.Second, DateTime.UtcNow, nextRunPcapDiskSpace) >= 0 AndAlso DateDiff(DateInterval.Second, DateTime.UtcNow, nextRunPcapDiskSpace) <= TimeSpan.FromSeconds(10).TotalSeconds Then GoTo SkipPcapDisk
 
                 ' The next due time is only moved forward inside this branch. While both pcap
                 ' settings are off, they are re-read on every pass.
@@ -237,7 +237,7 @@ SkipLocalAddress:
                     Catch ex As Exception
                     End Try
 
-                    lastRunPcapDiskSpace = DateTime.UtcNow.AddSeconds(10)
+                    nextRunPcapDiskSpace = DateTime.UtcNow.AddSeconds(10)
 
                 End If
 
@@ -410,13 +410,13 @@ Public Class WMIMonitorClass
 
             For Each xAdapterObject As System.Management.ManagementObject In xManagementObjectSearcher.Get
 
-                Dim iNewGuidCollection As Int32 = 0
+                Dim iServiceName As Int32 = 0
                 Dim newAdapter As New NetworkAdapter
 
                 newAdapter.name = CStr(xAdapterObject.Properties("Name").Value)
                 newAdapter.hardware = CStr(xAdapterObject.Properties("Caption").Value)
                 newAdapter.macaddress = CStr(xAdapterObject.Properties("MACAddress").Value)
-                iNewGuidCollection = CInt(xAdapterObject.Properties("ServiceName").Value)
+                iServiceName = CInt(xAdapterObject.Properties("ServiceName").Value)
                 newAdapter.caption = CStr(xAdapterObject.Properties("DeviceID").Value)
                 newAdapter.physicaladapter = CBool(xAdapterObject.Properties("PhysicalAdapter").Value)
 
@@ -440,7 +440,7 @@ Public Class WMIMonitorClass
                 End Select
 
                 ' Adapters with no matching ServiceName keep the default Guid from New Guid.
-                If newGuidCollection.ContainsKey(iNewGuidCollection) Then newAdapter.guid = newGuidCollection.Item(iNewGuidCollection)
+                If newGuidCollection.ContainsKey(iServiceName) Then newAdapter.guid = newGuidCollection.Item(iServiceName)
 
                 Dim linkstate As Int32 = CInt(xAdapterObject.Properties("NetConnectionStatus").Value)
                 Select Case linkstate

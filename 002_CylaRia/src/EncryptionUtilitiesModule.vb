@@ -60,16 +60,16 @@ Module EncryptionUtilitiesModule
 
             Using oFile As New FileStream(InputFilename, FileMode.Open, FileAccess.Read)
 
-                Using DesEncrypt As New CryptoStream(oFile, (New TripleDESCryptoServiceProvider()).CreateDecryptor(cTrippleDESKey, cTrippleDESIV), CryptoStreamMode.Read)
+                Using DesDecrypt As New CryptoStream(oFile, (New TripleDESCryptoServiceProvider()).CreateDecryptor(cTrippleDESKey, cTrippleDESIV), CryptoStreamMode.Read)
                     Dim buffer As Byte() = New Byte(4095) {}
                     Dim readable As Integer = 0
-                    readable = DesEncrypt.Read(buffer, 0, buffer.Length)
+                    readable = DesDecrypt.Read(buffer, 0, buffer.Length)
                     While readable <> 0
                         hDecrypted.Write(buffer, 0, readable)
-                        readable = DesEncrypt.Read(buffer, 0, buffer.Length)
+                        readable = DesDecrypt.Read(buffer, 0, buffer.Length)
                     End While
-                    DesEncrypt.Close()
-                    DesEncrypt.Dispose()
+                    DesDecrypt.Close()
+                    DesDecrypt.Dispose()
                 End Using
             End Using
 

@@ -3,7 +3,7 @@
 ''' and archive paths exist.
 ''' </summary>
 Public Class HardDriveMonitorClass
-    Private mProcess As Threading.Thread = Nothing
+    Private mThread As Threading.Thread = Nothing
     Private Property RequestStop As Boolean = False
 
 
@@ -13,9 +13,9 @@ Public Class HardDriveMonitorClass
             ' reset afterwards, because Stop leaves it True.
             [Stop]()
             RequestStop = False
-            mProcess = New Threading.Thread(AddressOf Run)
-            mProcess.Name = App.Text.StringTable.CachedString136()
-            mProcess.Start()
+            mThread = New Threading.Thread(AddressOf Run)
+            mThread.Name = App.Text.StringTable.CachedString136()
+            mThread.Start()
         Catch ex As Exception
             hLog.LogNormal(App.Text.StringTable.CachedString137() & ex.Message & App.Text.StringTable.CachedString58() & ex.StackTrace & App.Text.StringTable.CachedString59())
             Throw
@@ -24,19 +24,19 @@ Public Class HardDriveMonitorClass
 
     Public Sub [Stop]()
         Try
-            If mProcess Is Nothing Then Return
+            If mThread Is Nothing Then Return
             hLog.LogDebug(App.Text.StringTable.CachedString138())
             RequestStop = True
             Try
                 ' Run notices the flag within one 100 ms sleep slice, plus the time the current
                 ' drive check takes. This loop polls every 10 ms until the thread has ended.
-                Do Until mProcess.ThreadState = Threading.ThreadState.Stopped
+                Do Until mThread.ThreadState = Threading.ThreadState.Stopped
                     System.Threading.Thread.Sleep(10)
                 Loop
             Catch ex As Exception
 
             End Try
-            mProcess = Nothing
+            mThread = Nothing
         Catch ex As Exception
             hLog.LogNormal(App.Text.StringTable.CachedString139() & ex.Message & App.Text.StringTable.CachedString58() & ex.StackTrace & App.Text.StringTable.CachedString59())
             Throw

@@ -58,13 +58,13 @@ Public Module MiNETModule
             ' The key comes from the destination address, so it matches the header sent to the
             ' same phone. A parent that is not IPv4 makes the cast throw, and the Catch returns
             ' Nothing.
-            Dim lSourceIPv4Address As UInt32 = BitConverter.ToUInt32(DirectCast(Packet.ParentPacket, PacketDotNet.IPv4Packet).DestinationAddress.GetAddressBytes, 0)
+            Dim lDestinationIPv4Address As UInt32 = BitConverter.ToUInt32(DirectCast(Packet.ParentPacket, PacketDotNet.IPv4Packet).DestinationAddress.GetAddressBytes, 0)
             ' With no earlier payload for this address, there is no header to decode this packet
             ' against.
-            If Not PriorPayloads.ContainsKey(lSourceIPv4Address) Then Return Nothing
+            If Not PriorPayloads.ContainsKey(lDestinationIPv4Address) Then Return Nothing
             ' The Finally block has not yet run, so this is still the previous payload and not the
             ' current one.
-            Dim bpriorPayloadData As Byte() = PriorPayloads.Item(lSourceIPv4Address)
+            Dim bpriorPayloadData As Byte() = PriorPayloads.Item(lDestinationIPv4Address)
             If bpriorPayloadData Is Nothing Then Return Nothing
             If bpriorPayloadData.Length <> 18 Then Return Nothing
             If bpriorPayloadData(0) <> &H3 Then Return Nothing
@@ -128,11 +128,11 @@ Public Module MiNETModule
                 If Packet IsNot Nothing Then
                     ' This runs on every exit path, including early returns and exceptions. Any
                     ' failure here is swallowed so that the decode result still comes back.
-                    Dim lSourceIPv4Address As UInt32 = BitConverter.ToUInt32(DirectCast(Packet.ParentPacket, PacketDotNet.IPv4Packet).DestinationAddress.GetAddressBytes, 0)
-                    If Not PriorPayloads.ContainsKey(lSourceIPv4Address) Then
-                        PriorPayloads.Add(lSourceIPv4Address, Packet.PayloadData)
+                    Dim lDestinationIPv4Address As UInt32 = BitConverter.ToUInt32(DirectCast(Packet.ParentPacket, PacketDotNet.IPv4Packet).DestinationAddress.GetAddressBytes, 0)
+                    If Not PriorPayloads.ContainsKey(lDestinationIPv4Address) Then
+                        PriorPayloads.Add(lDestinationIPv4Address, Packet.PayloadData)
                     Else
-                        PriorPayloads.Item(lSourceIPv4Address) = Packet.PayloadData
+                        PriorPayloads.Item(lDestinationIPv4Address) = Packet.PayloadData
                     End If
                 End If
             Catch

@@ -195,7 +195,7 @@ Public NotInheritable Class RegistrationsClass
     ''' <summary>
     ''' This holds the background thread made by Start. Stop sets it back to Nothing.
     ''' </summary>
-    Private RegistrationsThreadLock As Thread = Nothing
+    Private RegistrationsThread As Thread = Nothing
     Private _RequestStop As Boolean = False
     Private RegistrationsList As New List(Of RegistrationClass)
 
@@ -218,9 +218,9 @@ Public NotInheritable Class RegistrationsClass
     Public Sub Start()
         Try
             RequestStop = False
-            RegistrationsThreadLock = New System.Threading.Thread(AddressOf RegistrationsRunProcess)
+            RegistrationsThread = New System.Threading.Thread(AddressOf RegistrationsRunProcess)
             Try
-                RegistrationsThreadLock.Name = StringTable.LazyString1677()
+                RegistrationsThread.Name = StringTable.LazyString1677()
             Catch ex As Exception
             End Try
             Try
@@ -230,10 +230,10 @@ Public NotInheritable Class RegistrationsClass
                 ReadAllRegistrationsUsingLocks()
             Catch ex As Exception
             End Try
-            RegistrationsThreadLock.Start()
+            RegistrationsThread.Start()
             ' Priority is set only after Start. If this throws, the thread is already running and
             ' the failure is just logged.
-            RegistrationsThreadLock.Priority = ThreadPriority.Normal
+            RegistrationsThread.Priority = ThreadPriority.Normal
         Catch ex As Exception
             hLog.LogNormal(StringTable.LazyString1678() & ex.Message & StringTable.CachedString58() & ex.StackTrace & StringTable.CachedString59())
         End Try
@@ -241,18 +241,18 @@ Public NotInheritable Class RegistrationsClass
     Public Sub [Stop]()
         Try
             ' Stop does nothing if Start never ran or Stop already ran.
-            If RegistrationsThreadLock Is Nothing Then Exit Sub
+            If RegistrationsThread Is Nothing Then Exit Sub
             hLog.LogDebug(StringTable.LazyString1679())
             RequestStop = True
             Try
                 ' Waiting for Stopped keeps the final save below from running alongside a periodic
                 ' save on the worker thread.
-                While RegistrationsThreadLock.ThreadState <> ThreadState.Stopped
+                While RegistrationsThread.ThreadState <> ThreadState.Stopped
                     Thread.Sleep(10)
                 End While
             Catch ex As Exception
             End Try
-            RegistrationsThreadLock = Nothing
+            RegistrationsThread = Nothing
             Try
                 ' This saves once more, so changes made since the last periodic save reach the
                 ' file.

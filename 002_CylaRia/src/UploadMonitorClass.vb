@@ -7,10 +7,10 @@ Imports Aliasing
 ''' </summary>
 Public Class UploadMonitorClass
 
-    Private mThreadA As Threading.Thread = Nothing
-    Private mThreadB As Threading.Thread = Nothing
-    Private mThreadC As Threading.Thread = Nothing
-    Private mThreadD As Threading.Thread = Nothing
+    Private mUploadThread As Threading.Thread = Nothing
+    Private mPendingThread As Threading.Thread = Nothing
+    Private mPingThread As Threading.Thread = Nothing
+    Private mSoftwareCheckThread As Threading.Thread = Nothing
 
     Private mRequestStop As Boolean = False
 
@@ -70,26 +70,26 @@ Public Class UploadMonitorClass
 
             mRequestStop = False
 
-            mThreadA = New Threading.Thread(AddressOf Run)
-            mThreadA.Name = StringTable.GetString2922()
-            mThreadA.Start()
+            mUploadThread = New Threading.Thread(AddressOf Run)
+            mUploadThread.Name = StringTable.GetString2922()
+            mUploadThread.Start()
             ' Priority is set after Start, so each thread may run briefly at normal priority.
-            mThreadA.Priority = Threading.ThreadPriority.Lowest
+            mUploadThread.Priority = Threading.ThreadPriority.Lowest
 
-            mThreadB = New Threading.Thread(AddressOf PendingRun)
-            mThreadB.Name = StringTable.PendingThreadName()
-            mThreadB.Start()
-            mThreadB.Priority = Threading.ThreadPriority.Lowest
+            mPendingThread = New Threading.Thread(AddressOf PendingRun)
+            mPendingThread.Name = StringTable.PendingThreadName()
+            mPendingThread.Start()
+            mPendingThread.Priority = Threading.ThreadPriority.Lowest
 
-            mThreadC = New Threading.Thread(AddressOf PingRun)
-            mThreadC.Name = StringTable.PingThreadName()
-            mThreadC.Start()
-            mThreadC.Priority = Threading.ThreadPriority.Normal
+            mPingThread = New Threading.Thread(AddressOf PingRun)
+            mPingThread.Name = StringTable.PingThreadName()
+            mPingThread.Start()
+            mPingThread.Priority = Threading.ThreadPriority.Normal
 
-            mThreadD = New Threading.Thread(AddressOf NewSoftwareAvailableRun)
-            mThreadD.Name = StringTable.SoftwareCheckThreadName()
-            mThreadD.Start()
-            mThreadD.Priority = Threading.ThreadPriority.Normal
+            mSoftwareCheckThread = New Threading.Thread(AddressOf NewSoftwareAvailableRun)
+            mSoftwareCheckThread.Name = StringTable.SoftwareCheckThreadName()
+            mSoftwareCheckThread.Start()
+            mSoftwareCheckThread.Priority = Threading.ThreadPriority.Normal
 
         Catch ex As Exception
             Main.hUploadLog.LogNormal(StringTable.StartErrorPrefix() & ex.Message & StringTable.CachedString58() & ex.StackTrace & StringTable.CachedString59())
@@ -104,9 +104,9 @@ Public Class UploadMonitorClass
     Public Sub [Stop]()
         Try
 
-            ' Only mThreadA is cleared after stopping, so a Nothing here means the monitor is
+            ' Only mUploadThread is cleared after stopping, so a Nothing here means the monitor is
             ' already stopped or was never started.
-            If mThreadA Is Nothing Then
+            If mUploadThread Is Nothing Then
                 Exit Sub
             End If
 
@@ -117,30 +117,30 @@ Public Class UploadMonitorClass
             ' Start) does not block waiting on the others. The waits poll every 10 ms with no
             ' timeout.
             Try
-                While mThreadD.ThreadState <> Threading.ThreadState.Stopped
+                While mSoftwareCheckThread.ThreadState <> Threading.ThreadState.Stopped
                     Threading.Thread.Sleep(10)
                 End While
             Catch ex As Exception
             End Try
             Try
-                While mThreadC.ThreadState <> Threading.ThreadState.Stopped
+                While mPingThread.ThreadState <> Threading.ThreadState.Stopped
                     Threading.Thread.Sleep(10)
                 End While
             Catch ex As Exception
             End Try
             Try
-                While mThreadA.ThreadState <> Threading.ThreadState.Stopped
+                While mUploadThread.ThreadState <> Threading.ThreadState.Stopped
                     Threading.Thread.Sleep(10)
                 End While
             Catch ex As Exception
             End Try
             Try
-                While mThreadB.ThreadState <> Threading.ThreadState.Stopped
+                While mPendingThread.ThreadState <> Threading.ThreadState.Stopped
                     Threading.Thread.Sleep(10)
                 End While
             Catch ex As Exception
             End Try
-            mThreadA = Nothing
+            mUploadThread = Nothing
         Catch ex As Exception
             Main.hUploadLog.LogNormal(StringTable.StopErrorPrefix() & ex.Message & StringTable.CachedString58() & ex.StackTrace & StringTable.CachedString59())
             Throw
