@@ -388,7 +388,7 @@ Public Class ArchiveMonitorClass
             End Using
             Dim ms As Long = CLng((DateTime.UtcNow - dtStart).TotalMilliseconds)
             ' Chooses "millisecond" or "milliseconds" in the log text.
-            If (CLng(ms) = 1) Then
+            If (ms = 1) Then
                 hArchiveLog.LogNormal("AppendCallRecord - " & System.IO.Path.GetFileName(filenameAppend) & " appended to " & targetFile & " in " & ms.ToString & " millisecond.")
             Else
                 hArchiveLog.LogNormal("AppendCallRecord - " & System.IO.Path.GetFileName(filenameAppend) & " appended to " & targetFile & " in " & ms.ToString & " milliseconds.")

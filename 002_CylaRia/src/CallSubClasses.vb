@@ -134,7 +134,7 @@ Public NotInheritable Class FragmentedPacketTrackerClass
                 Dim iOffset As UInt16 = oIPPayloadPacket.FragmentOffset * 8
                 ' The whole Ethernet packet is kept, and the length recorded is the IP payload
                 ' length, without the IP header.
-                oFragmentPacket.AddFragment(oPacket, iOffset, CType(oIPPayloadPacket.PayloadLength, UInt16), blnMoreFragments)
+                oFragmentPacket.AddFragment(oPacket, iOffset, oIPPayloadPacket.PayloadLength, blnMoreFragments)
             End SyncLock
         Catch ex As Exception
             ' Unlike GetCompletePacket, errors here are only logged. A bad packet is skipped

@@ -97,7 +97,7 @@ Public Module UtilitiesModule
     End Function
 
     Public Function ReverseBytes(value As UInt16) As UInt16
-        Return CUShort((value And &HFFUS) << 8 Or (value And &HFF00US) >> 8)
+        Return (value And &HFFUS) << 8 Or (value And &HFF00US) >> 8
     End Function
 
     Public Function ByteArrayToString(bData() As Byte) As String

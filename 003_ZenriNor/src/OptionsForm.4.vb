@@ -88,7 +88,7 @@ Partial Public Class OptionsForm
 
 			If (cbIncludeIncompleteCallsInTotal.Checked.ToString <> cbIncludeIncompleteCallsInTotal.Tag) Then
 
-				objStartUp.IncludeIncompleteCallsInTotal = CBool(cbIncludeIncompleteCallsInTotal.Checked)
+				objStartUp.IncludeIncompleteCallsInTotal = cbIncludeIncompleteCallsInTotal.Checked
 				cbIncludeIncompleteCallsInTotal.Tag = cbIncludeIncompleteCallsInTotal.Checked.ToString
 
 			End If
@@ -98,13 +98,13 @@ Partial Public Class OptionsForm
 				' This setting is written straight to HKLM by this process rather than through the
 				' service. That needs write access to the key, and an exception here ends Save
 				' through the catch below.
-				My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PelvoLio\VoIPRecordingClient", "ShowSystemTray", CBool(cbShowSystemTray.Checked))
+				My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PelvoLio\VoIPRecordingClient", "ShowSystemTray", cbShowSystemTray.Checked)
 				cbShowSystemTray.Tag = cbShowSystemTray.Checked.ToString
 
 			End If
 			If (cbDebugEnabled.Checked.ToString <> cbDebugEnabled.Tag) Then
 
-				objStartUp.LoggingDebug = CBool(cbDebugEnabled.Checked)
+				objStartUp.LoggingDebug = cbDebugEnabled.Checked
 				cbDebugEnabled.Tag = cbDebugEnabled.Checked.ToString
 				bRestartPQCapture = True
 
@@ -147,28 +147,28 @@ Partial Public Class OptionsForm
 
 			If (cbWritePcapVoIP.Checked.ToString <> cbWritePcapVoIP.Tag) Then
 
-				objStartUp.WritePcapVoIP = CBool(cbWritePcapVoIP.Checked)
+				objStartUp.WritePcapVoIP = cbWritePcapVoIP.Checked
 				cbWritePcapVoIP.Tag = cbWritePcapVoIP.Checked.ToString
 
 			End If
 
 			If (cbWritePcapOther.Checked.ToString <> cbWritePcapOther.Tag) Then
 
-				objStartUp.WritePcapOther = CBool(cbWritePcapOther.Checked)
+				objStartUp.WritePcapOther = cbWritePcapOther.Checked
 				cbWritePcapOther.Tag = cbWritePcapOther.Checked.ToString
 
 			End If
 
 			If cbKeypadRecordDefaultEnabled.Checked.ToString <> cbKeypadRecordDefaultEnabled.Tag Then
 
-				objStartUp.KeypadRecordDefaultEnabled = CBool(cbKeypadRecordDefaultEnabled.Checked)
+				objStartUp.KeypadRecordDefaultEnabled = cbKeypadRecordDefaultEnabled.Checked
 				cbKeypadRecordDefaultEnabled.Tag = cbKeypadRecordDefaultEnabled.Checked
 
 			End If
 
 			If cbKeypadRecordOverlayToneOnPause.Checked.ToString <> cbKeypadRecordOverlayToneOnPause.Tag Then
 
-				objStartUp.KeypadRecordOverlayToneOnPause = CBool(cbKeypadRecordOverlayToneOnPause.Checked)
+				objStartUp.KeypadRecordOverlayToneOnPause = cbKeypadRecordOverlayToneOnPause.Checked
 				cbKeypadRecordOverlayToneOnPause.Tag = cbKeypadRecordOverlayToneOnPause.Checked
 
 			End If
@@ -296,7 +296,7 @@ Partial Public Class OptionsForm
 
 			If (cbLanRawRTP.Checked.ToString <> cbLanRawRTP.Tag) Then
 
-				objStartUp.LANRawRTP = CBool(cbLanRawRTP.Checked)
+				objStartUp.LANRawRTP = cbLanRawRTP.Checked
 				cbLanRawRTP.Tag = cbLanRawRTP.Checked.ToString
 				bRestartPQCapture = True
 

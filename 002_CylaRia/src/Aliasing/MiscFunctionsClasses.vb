@@ -499,7 +499,7 @@ Module Decoder
                             position += 10
                         Case &HAD
                             position += 1
-                            position += CInt(data(position) + 1)
+                            position += data(position) + 1
                         Case &HCA
                             position += 1
                             target.Column = 0
