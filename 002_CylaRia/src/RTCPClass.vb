@@ -129,34 +129,34 @@ Public Class RTCPSourceDescription
                     Select Case iItemType
                         Case 0 '  End of SDES items
                             Exit While
-                        Case 1
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.CNAME
                             ' ASCII decoding turns bytes above 0x7F into "?", and Trim removes
                             ' surrounding whitespace.
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim()
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.CNAME, sItem))
-                        Case 2
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.NAME
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim()
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.NAME, sItem))
-                        Case 3
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.EMAIL
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim()
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.EMAIL, sItem))
-                        Case 4
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.PHONE
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim()
                             ' PHONE items containing this text are dropped, but the offset
                             ' still advances past them.
                             If sItem.Contains("») this should not happen()") Then Exit Select
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.PHONE, sItem))
-                        Case 5
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.LOC
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim()
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.LOC, sItem))
-                        Case 6
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.TOOL
                             ' Double quotes and "»" are removed from TOOL text only.
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim().Replace("" & Chr(34), "").Replace("»", "")
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.TOOL, sItem))
-                        Case 7
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.NOTE
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim()
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.NOTE, sItem))
-                        Case 8
+                        Case RTCPSourceDescriptionChunk.SDES.SDESType.PRIV
                             Dim sItem As String = New System.Text.ASCIIEncoding().GetString(oBody, (iCommonLength + 2), (iItemLength)).Trim()
                             oChunk.SDESItems.Add(New RTCPSourceDescriptionChunk.SDES(RTCPSourceDescriptionChunk.SDES.SDESType.PRIV, sItem))
                         ' An unknown item type ends this chunk's items. The chunk is still
@@ -401,7 +401,7 @@ Public Module RTCPModule
             oMemoryStream.WriteByte(&H0)
 
             ' Item type 1 is CNAME and carries the machine name.
-            oMemoryStream.WriteByte(&H1)
+            oMemoryStream.WriteByte(RTCPSourceDescription.RTCPSourceDescriptionChunk.SDES.SDESType.CNAME)
             Dim cBuffer = Main.gMachineName
             ' The length byte is the character count. It matches the byte count because ASCII
             ' writes one byte per character. A name longer than 255 characters overflows the
@@ -410,7 +410,7 @@ Public Module RTCPModule
             WriteString(oMemoryStream, cBuffer)
 
             ' Item type 7 is NOTE.
-            oMemoryStream.WriteByte(&H7)
+            oMemoryStream.WriteByte(RTCPSourceDescription.RTCPSourceDescriptionChunk.SDES.SDESType.NOTE)
             Dim sNote = "Startup: " & DateTime.Now.ToString("yyyy-MM-dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & DateTime.Now.ToString("zzz", System.Globalization.CultureInfo.InvariantCulture).ToLower()
 
 
@@ -418,7 +418,7 @@ Public Module RTCPModule
             WriteString(oMemoryStream, sNote)
 
             ' Item type 6 is TOOL.
-            oMemoryStream.WriteByte(&H6)
+            oMemoryStream.WriteByte(RTCPSourceDescription.RTCPSourceDescriptionChunk.SDES.SDESType.TOOL)
             Dim sTool = "Tool: " & Main.gVersion
             oMemoryStream.WriteByte(sTool.Length)
             WriteString(oMemoryStream, sTool)
