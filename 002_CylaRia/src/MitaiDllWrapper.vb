@@ -545,7 +545,7 @@ Public Class MitaiDllWrapper
         EHDUCallback = &H260
         CallingNameUpdated = &H265
         FeaturesAllowedChanged = &H26A
-        BargeInvoked = &H26E  'MBRC-74512
+        BargeInvoked = &H26E
     End Enum
 
     ''' <summary>

@@ -1,5 +1,6 @@
 ''' <summary>
-''' Helpers that the service's classes call and no file of the first commit holds.
+''' Helpers that the service's classes share: local address, free space, XML (de)serialization, byte and
+''' text formatting, CPU speed and the file-in-use check.
 ''' </summary>
 Public Module UtilitiesModule
 
