@@ -23,34 +23,34 @@ Partial Public Class OptionsForm
 
 			' Activator.GetObject only builds a proxy and does not contact the service. The first
 			' property access below is what throws if the tray service is not listening.
-			Dim objStartUp As TrayInterface = Activator.GetObject(GetType(TrayInterface), "ipc://DaldaRo/SystemTrayRemoteObj")
+			Dim oTray As TrayInterface = Activator.GetObject(GetType(TrayInterface), "ipc://DaldaRo/SystemTrayRemoteObj")
 
 			Dim bRestartPQCapture As Boolean = False
-			Dim bClearDBQueue As Boolean = False
+			Dim bRemoveMitelIni As Boolean = False
 
 			' Text is trimmed before comparing, so adding or removing only surrounding spaces does
 			' not count as a change.
 			txtUploadDomainName.Text = txtUploadDomainName.Text.Trim()
 			If txtUploadDomainName.Text <> txtUploadDomainName.Tag Then
-				objStartUp.UploadDomainName = txtUploadDomainName.Text
+				oTray.UploadDomainName = txtUploadDomainName.Text
 				txtUploadDomainName.Tag = txtUploadDomainName.Text
 			End If
 
 			txtUploadUsername.Text = txtUploadUsername.Text.Trim()
 			If txtUploadUsername.Text <> txtUploadUsername.Tag Then
-				objStartUp.UploadUsername = txtUploadUsername.Text
+				oTray.UploadUsername = txtUploadUsername.Text
 				txtUploadUsername.Tag = txtUploadUsername.Text
 			End If
 
 			txtUploadPassword.Text = txtUploadPassword.Text.Trim()
 			If txtUploadPassword.Text <> txtUploadPassword.Tag Then
-				objStartUp.UploadPassword = txtUploadPassword.Text
+				oTray.UploadPassword = txtUploadPassword.Text
 				txtUploadPassword.Tag = txtUploadPassword.Text
 			End If
 
 			txtLocation.Text = txtLocation.Text.Trim()
 			If txtLocation.Text <> txtLocation.Tag Then
-				objStartUp.Location = txtLocation.Text
+				oTray.Location = txtLocation.Text
 				txtLocation.Tag = txtLocation.Text
 			End If
 
@@ -60,12 +60,12 @@ Partial Public Class OptionsForm
 				' the same way as the constant, so only a stored value other than "12:00:00am" is
 				' resent.
 				If ("12:00:00am" <> Date.Parse(dtStartTime.Tag).ToString("h:mm:ss", CultureInfo.InvariantCulture) & Date.Parse(dtStartTime.Tag).ToString("tt", CultureInfo.InvariantCulture).ToLower) Then
-					objStartUp.UploadTimeStart = "12:00:00am"
+					oTray.UploadTimeStart = "12:00:00am"
 					dtStartTime.Tag = "12:00:00am"
 				End If
 
 				If ("11:59:59pm" <> Date.Parse(dtStopTime.Tag).ToString("h:mm:ss", CultureInfo.InvariantCulture) & Date.Parse(dtStopTime.Tag).ToString("tt", CultureInfo.InvariantCulture).ToLower) Then
-					objStartUp.UploadTimeStop = "11:59:59pm"
+					oTray.UploadTimeStop = "11:59:59pm"
 					dtStopTime.Tag = "11:59:59pm"
 				End If
 
@@ -75,12 +75,12 @@ Partial Public Class OptionsForm
 				' differ and the date part is ignored. The service is sent 12-hour text with a
 				' lowercase suffix, for example 13:05:00 becomes "1:05:00pm".
 				If (dtStartTime.Value.ToString("H:mm:ss", CultureInfo.InvariantCulture) <> CDate(dtStartTime.Tag).ToString("H:mm:ss", CultureInfo.InvariantCulture)) Then
-					objStartUp.UploadTimeStart = dtStartTime.Value.ToString("h:mm:ss", CultureInfo.InvariantCulture) & dtStartTime.Value.ToString("tt", CultureInfo.InvariantCulture).ToLower
+					oTray.UploadTimeStart = dtStartTime.Value.ToString("h:mm:ss", CultureInfo.InvariantCulture) & dtStartTime.Value.ToString("tt", CultureInfo.InvariantCulture).ToLower
 					dtStartTime.Tag = dtStartTime.Value
 				End If
 
 				If (dtStopTime.Value.ToString("H:mm:ss", CultureInfo.InvariantCulture) <> CDate(dtStopTime.Tag).ToString("H:mm:ss", CultureInfo.InvariantCulture)) Then
-					objStartUp.UploadTimeStop = dtStopTime.Value.ToString("h:mm:ss", CultureInfo.InvariantCulture) & dtStopTime.Value.ToString("tt", CultureInfo.InvariantCulture).ToLower
+					oTray.UploadTimeStop = dtStopTime.Value.ToString("h:mm:ss", CultureInfo.InvariantCulture) & dtStopTime.Value.ToString("tt", CultureInfo.InvariantCulture).ToLower
 					dtStopTime.Tag = dtStopTime.Value
 				End If
 
@@ -88,7 +88,7 @@ Partial Public Class OptionsForm
 
 			If (cbIncludeIncompleteCallsInTotal.Checked.ToString <> cbIncludeIncompleteCallsInTotal.Tag) Then
 
-				objStartUp.IncludeIncompleteCallsInTotal = cbIncludeIncompleteCallsInTotal.Checked
+				oTray.IncludeIncompleteCallsInTotal = cbIncludeIncompleteCallsInTotal.Checked
 				cbIncludeIncompleteCallsInTotal.Tag = cbIncludeIncompleteCallsInTotal.Checked.ToString
 
 			End If
@@ -104,7 +104,7 @@ Partial Public Class OptionsForm
 			End If
 			If (cbDebugEnabled.Checked.ToString <> cbDebugEnabled.Tag) Then
 
-				objStartUp.LoggingDebug = cbDebugEnabled.Checked
+				oTray.LoggingDebug = cbDebugEnabled.Checked
 				cbDebugEnabled.Tag = cbDebugEnabled.Checked.ToString
 				bRestartPQCapture = True
 
@@ -114,7 +114,7 @@ Partial Public Class OptionsForm
 
 				' Val reads only the leading number, so "7 days" gives 7 and non-numeric text
 				' gives 0. CInt then rounds any fraction.
-				objStartUp.LoggingRetentionDays = CInt(Val(ddRetentionDays.Text))
+				oTray.LoggingRetentionDays = CInt(Val(ddRetentionDays.Text))
 				ddRetentionDays.Tag = ddRetentionDays.Text
 				bRestartPQCapture = True
 
@@ -122,7 +122,7 @@ Partial Public Class OptionsForm
 
 			If (ddConcurrentUploadThreads.Text <> ddConcurrentUploadThreads.Tag) Then
 
-				objStartUp.ConcurrentUploadThreads = CInt(Val(ddConcurrentUploadThreads.Text))
+				oTray.ConcurrentUploadThreads = CInt(Val(ddConcurrentUploadThreads.Text))
 				ddConcurrentUploadThreads.Tag = ddConcurrentUploadThreads.Text
 
 			End If
@@ -140,35 +140,35 @@ Partial Public Class OptionsForm
 
 				txtLogPath.Tag = sLogPath
 
-				objStartUp.LoggingPath = sLogPath
+				oTray.LoggingPath = sLogPath
 				bRestartPQCapture = True
 
 			End If
 
 			If (cbWritePcapVoIP.Checked.ToString <> cbWritePcapVoIP.Tag) Then
 
-				objStartUp.WritePcapVoIP = cbWritePcapVoIP.Checked
+				oTray.WritePcapVoIP = cbWritePcapVoIP.Checked
 				cbWritePcapVoIP.Tag = cbWritePcapVoIP.Checked.ToString
 
 			End If
 
 			If (cbWritePcapOther.Checked.ToString <> cbWritePcapOther.Tag) Then
 
-				objStartUp.WritePcapOther = cbWritePcapOther.Checked
+				oTray.WritePcapOther = cbWritePcapOther.Checked
 				cbWritePcapOther.Tag = cbWritePcapOther.Checked.ToString
 
 			End If
 
 			If cbKeypadRecordDefaultEnabled.Checked.ToString <> cbKeypadRecordDefaultEnabled.Tag Then
 
-				objStartUp.KeypadRecordDefaultEnabled = cbKeypadRecordDefaultEnabled.Checked
+				oTray.KeypadRecordDefaultEnabled = cbKeypadRecordDefaultEnabled.Checked
 				cbKeypadRecordDefaultEnabled.Tag = cbKeypadRecordDefaultEnabled.Checked
 
 			End If
 
 			If cbKeypadRecordOverlayToneOnPause.Checked.ToString <> cbKeypadRecordOverlayToneOnPause.Tag Then
 
-				objStartUp.KeypadRecordOverlayToneOnPause = cbKeypadRecordOverlayToneOnPause.Checked
+				oTray.KeypadRecordOverlayToneOnPause = cbKeypadRecordOverlayToneOnPause.Checked
 				cbKeypadRecordOverlayToneOnPause.Tag = cbKeypadRecordOverlayToneOnPause.Checked
 
 			End If
@@ -179,7 +179,7 @@ Partial Public Class OptionsForm
 			sTemp = (ddKeypadRecordStartResumeButton1.SelectedItem() & ddKeypadRecordStartResumeButton2.SelectedItem()).Replace("Disabled", "")
 			If sTemp <> (ddKeypadRecordStartResumeButton1.Tag & ddKeypadRecordStartResumeButton2.Tag).Replace("Disabled", "") Then
 
-				objStartUp.KeypadRecordStartResumeButton = (ddKeypadRecordStartResumeButton1.SelectedItem() & ddKeypadRecordStartResumeButton2.SelectedItem()).Replace("Disabled", "")
+				oTray.KeypadRecordStartResumeButton = (ddKeypadRecordStartResumeButton1.SelectedItem() & ddKeypadRecordStartResumeButton2.SelectedItem()).Replace("Disabled", "")
 				ddKeypadRecordStartResumeButton1.Tag = ddKeypadRecordStartResumeButton1.SelectedItem()
 				ddKeypadRecordStartResumeButton2.Tag = ddKeypadRecordStartResumeButton2.SelectedItem()
 
@@ -188,7 +188,7 @@ Partial Public Class OptionsForm
 			sTemp = (ddKeypadRecordPauseButton1.SelectedItem() & ddKeypadRecordPauseButton2.SelectedItem()).Replace("Disabled", "")
 			If sTemp <> (ddKeypadRecordPauseButton1.Tag & ddKeypadRecordPauseButton2.Tag).Replace("Disabled", "") Then
 
-				objStartUp.KeypadRecordPauseButton = (ddKeypadRecordPauseButton1.SelectedItem() & ddKeypadRecordPauseButton2.SelectedItem()).Replace("Disabled", "")
+				oTray.KeypadRecordPauseButton = (ddKeypadRecordPauseButton1.SelectedItem() & ddKeypadRecordPauseButton2.SelectedItem()).Replace("Disabled", "")
 				ddKeypadRecordPauseButton1.Tag = ddKeypadRecordPauseButton1.SelectedItem()
 				ddKeypadRecordPauseButton2.Tag = ddKeypadRecordPauseButton2.SelectedItem()
 
@@ -257,46 +257,46 @@ Partial Public Class OptionsForm
 			End If
 
 			If bNumberReplaceRegExChanged Then
-				objStartUp.NumberReplaceRegEx = lTupleList.ToArray()
+				oTray.NumberReplaceRegEx = lTupleList.ToArray()
 			End If
 
 			txtProxyServername.Text = txtProxyServername.Text.Trim()
 			If (txtProxyServername.Text <> txtProxyServername.Tag) Then
-				objStartUp.ProxyServername = txtProxyServername.Text
+				oTray.ProxyServername = txtProxyServername.Text
 
 				txtProxyServername.Tag = txtProxyServername.Text
 			End If
 
 			If (txtProxyPort.Text <> txtProxyPort.Tag) Then
 
-				objStartUp.ProxyPort = CInt(Val(txtProxyPort.Text))
+				oTray.ProxyPort = CInt(Val(txtProxyPort.Text))
 
 				txtProxyPort.Tag = txtProxyPort.Text
 			End If
 			txtProxyAuthDomain.Text = txtProxyAuthDomain.Text.Trim()
 			If (txtProxyAuthDomain.Text <> txtProxyAuthDomain.Tag) Then
-				objStartUp.ProxyAuthDomain = txtProxyAuthDomain.Text
+				oTray.ProxyAuthDomain = txtProxyAuthDomain.Text
 
 				txtProxyAuthDomain.Tag = txtProxyAuthDomain.Text
 			End If
 
 			txtProxyAuthUsername.Text = txtProxyAuthUsername.Text.Trim()
 			If (txtProxyAuthUsername.Text <> txtProxyAuthUsername.Tag) Then
-				objStartUp.ProxyAuthUsername = txtProxyAuthUsername.Text
+				oTray.ProxyAuthUsername = txtProxyAuthUsername.Text
 
 				txtProxyAuthUsername.Tag = txtProxyAuthUsername.Text
 			End If
 
 			txtProxyAuthPassword.Text = txtProxyAuthPassword.Text.Trim()
 			If (txtProxyAuthPassword.Text <> txtProxyAuthPassword.Tag) Then
-				objStartUp.ProxyAuthPassword = txtProxyAuthPassword.Text
+				oTray.ProxyAuthPassword = txtProxyAuthPassword.Text
 
 				txtProxyAuthPassword.Tag = txtProxyAuthPassword.Text
 			End If
 
 			If (cbLanRawRTP.Checked.ToString <> cbLanRawRTP.Tag) Then
 
-				objStartUp.LANRawRTP = cbLanRawRTP.Checked
+				oTray.LANRawRTP = cbLanRawRTP.Checked
 				cbLanRawRTP.Tag = cbLanRawRTP.Checked.ToString
 				bRestartPQCapture = True
 
@@ -305,7 +305,7 @@ Partial Public Class OptionsForm
 			txtNetworkPacketFilter.Text = txtNetworkPacketFilter.Text.Trim()
 			If (txtNetworkPacketFilter.Text <> txtNetworkPacketFilter.Tag) Then
 
-				objStartUp.LANPacketFilter = txtNetworkPacketFilter.Text
+				oTray.LANPacketFilter = txtNetworkPacketFilter.Text
 				txtNetworkPacketFilter.Tag = txtNetworkPacketFilter.Text
 				bRestartPQCapture = True
 
@@ -322,7 +322,7 @@ Partial Public Class OptionsForm
 
 			If (sArchiveLocalPath <> txtArchiveLocalPath.Tag) Then
 				txtArchiveLocalPath.Tag = sArchiveLocalPath
-				objStartUp.ArchiveLocalPath = sArchiveLocalPath
+				oTray.ArchiveLocalPath = sArchiveLocalPath
 			End If
 
 			If (ddArchiveMaxSizeBytes.Text <> ddArchiveMaxSizeBytes.Tag) Then
@@ -333,13 +333,13 @@ Partial Public Class OptionsForm
 				' falls back to the CD size.
 				Select Case ddArchiveMaxSizeBytes.Text
 					Case "CD-ROM (700MB)"
-						objStartUp.ArchiveMaxSizeBytes = 734003200
+						oTray.ArchiveMaxSizeBytes = 734003200
 					Case "DVD-ROM (4.3GB)"
-						objStartUp.ArchiveMaxSizeBytes = 4617089843
+						oTray.ArchiveMaxSizeBytes = 4617089843
 					Case "DVD-ROM Dual Layer (7.9GB)"
-						objStartUp.ArchiveMaxSizeBytes = 8482560410
+						oTray.ArchiveMaxSizeBytes = 8482560410
 					Case Else
-						objStartUp.ArchiveMaxSizeBytes = 734003200
+						oTray.ArchiveMaxSizeBytes = 734003200
 				End Select
 
 				ddArchiveMaxSizeBytes.Tag = ddArchiveMaxSizeBytes.Text
@@ -347,7 +347,7 @@ Partial Public Class OptionsForm
 
 			If (txtSIPRECUDPPort.Text <> txtSIPRECUDPPort.Tag) Then
 
-				objStartUp.SIPRECUDPPort = txtSIPRECUDPPort.Text.Trim()
+				oTray.SIPRECUDPPort = txtSIPRECUDPPort.Text.Trim()
 				txtSIPRECUDPPort.Tag = txtSIPRECUDPPort.Text
 				bRestartPQCapture = True
 
@@ -355,7 +355,7 @@ Partial Public Class OptionsForm
 
 			If (txtSIPRECTCPPort.Text <> txtSIPRECTCPPort.Tag) Then
 
-				objStartUp.SIPRECTCPPort = txtSIPRECTCPPort.Text.Trim()
+				oTray.SIPRECTCPPort = txtSIPRECTCPPort.Text.Trim()
 				txtSIPRECTCPPort.Tag = txtSIPRECTCPPort.Text
 				bRestartPQCapture = True
 
@@ -363,7 +363,7 @@ Partial Public Class OptionsForm
 
 			If (txtSIPRECTLSPort.Text <> txtSIPRECTLSPort.Tag) Then
 
-				objStartUp.SIPRECTLSPort = txtSIPRECTLSPort.Text.Trim()
+				oTray.SIPRECTLSPort = txtSIPRECTLSPort.Text.Trim()
 				txtSIPRECTLSPort.Tag = txtSIPRECTLSPort.Text
 				bRestartPQCapture = True
 
@@ -382,20 +382,20 @@ Partial Public Class OptionsForm
 			End If
 
 			If (sTemp <> txtSIPEndpointIPAddressManual.Tag) Then
-				objStartUp.SIPRECEndpointIPAddress = sTemp
+				oTray.SIPRECEndpointIPAddress = sTemp
 				bRestartPQCapture = True
 
 				txtSIPEndpointIPAddressManual.Tag = sTemp
 			End If
 
 			If (txtSIPRECTLSCertificatePfxFilename.Text <> txtSIPRECTLSCertificatePfxFilename.Tag) Then
-				objStartUp.SIPRECTLSCertificatePfxFilename = txtSIPRECTLSCertificatePfxFilename.Text.Trim()
+				oTray.SIPRECTLSCertificatePfxFilename = txtSIPRECTLSCertificatePfxFilename.Text.Trim()
 				txtSIPRECTLSCertificatePfxFilename.Tag = txtSIPRECTLSCertificatePfxFilename.Text.Trim()
 				bRestartPQCapture = True
 			End If
 
 			If (txtSIPRECTLSCertificatePfxPassword.Text <> txtSIPRECTLSCertificatePfxPassword.Tag) Then
-				objStartUp.SIPRECTLSCertificatePfxPassword = txtSIPRECTLSCertificatePfxPassword.Text.Trim()
+				oTray.SIPRECTLSCertificatePfxPassword = txtSIPRECTLSCertificatePfxPassword.Text.Trim()
 				txtSIPRECTLSCertificatePfxPassword.Tag = txtSIPRECTLSCertificatePfxPassword.Text.Trim()
 				bRestartPQCapture = True
 			End If
@@ -403,13 +403,13 @@ Partial Public Class OptionsForm
 			' The remote capture list is sent on every save, changed or not, and does not by
 			' itself request a restart.
 			If lRemoteCaptureList IsNot Nothing AndAlso lRemoteCaptureList.Count > 0 Then
-				objStartUp.RemoteCaptureListJSON = Newtonsoft.Json.JsonConvert.SerializeObject(lRemoteCaptureList)
+				oTray.RemoteCaptureListJSON = Newtonsoft.Json.JsonConvert.SerializeObject(lRemoteCaptureList)
 			Else
-				objStartUp.RemoteCaptureListJSON = String.Empty
+				oTray.RemoteCaptureListJSON = String.Empty
 			End If
 
 			If (txtRemoteCapturePacketFilter.Text <> txtRemoteCapturePacketFilter.Tag) Then
-				objStartUp.RemoteCapturePacketFilter = txtRemoteCapturePacketFilter.Text.Trim()
+				oTray.RemoteCapturePacketFilter = txtRemoteCapturePacketFilter.Text.Trim()
 				txtRemoteCapturePacketFilter.Tag = txtRemoteCapturePacketFilter.Text
 				bRestartPQCapture = True
 			End If
@@ -422,19 +422,19 @@ Partial Public Class OptionsForm
 
 			' This compares against the value read back from the service rather than a Tag. That
 			' costs a remote call, and the field is then refilled from the service's value.
-			If (sTemp <> objStartUp.NetsapiensEndpointListenURL) Then
-				objStartUp.NetsapiensEndpointListenURL = sTemp
+			If (sTemp <> oTray.NetsapiensEndpointListenURL) Then
+				oTray.NetsapiensEndpointListenURL = sTemp
 				bRestartPQCapture = True
 			End If
 
-			If objStartUp.NetsapiensEndpointListenURL.Length = 0 Then
+			If oTray.NetsapiensEndpointListenURL.Length = 0 Then
 				rbNetsapiensDisabled.Checked = True
 				' When the service value is empty, the field shows this default URL with the
 				' disabled option selected. The service still holds an empty string.
 				txtNetsapiensEndpointListenURL.Text = "http://localhost:540"
 			Else
 				rbNetsapiensEnabled.Checked = True
-				txtNetsapiensEndpointListenURL.Text = objStartUp.NetsapiensEndpointListenURL
+				txtNetsapiensEndpointListenURL.Text = oTray.NetsapiensEndpointListenURL
 			End If
 
 			Dim aAdaptersSelected() As String = Nothing
@@ -456,108 +456,108 @@ Partial Public Class OptionsForm
 			End If
 
 			If Not AreArraysEqual(rbAdaptersAllRecord.Tag, aAdaptersSelected) Then
-				objStartUp.AdapterNamesSelected = aAdaptersSelected
+				oTray.AdapterNamesSelected = aAdaptersSelected
 				rbAdaptersAllRecord.Tag = aAdaptersSelected
 				bRestartPQCapture = True
 			End If
 
 			If (ICPAddress.Text <> ICPAddress.Tag) Then
-				objStartUp.ICPAddress = ICPAddress.Text.Trim()
+				oTray.ICPAddress = ICPAddress.Text.Trim()
 				ICPAddress.Tag = ICPAddress.Text
 				bRestartPQCapture = True
 			End If
 
 			If (OIGAddress.Text <> OIGAddress.Tag) Then
-				objStartUp.OIGAddress = OIGAddress.Text.Trim()
+				oTray.OIGAddress = OIGAddress.Text.Trim()
 				OIGAddress.Tag = OIGAddress.Text
 				bRestartPQCapture = True
 			End If
 
 			If (EventHandlerUrl.Text <> EventHandlerUrl.Tag) Then
-				objStartUp.EventHandlerUrl = EventHandlerUrl.Text.Trim()
+				oTray.EventHandlerUrl = EventHandlerUrl.Text.Trim()
 				EventHandlerUrl.Tag = EventHandlerUrl.Text
 				bRestartPQCapture = True
 			End If
 
 			If (rbIsAdvancedHandler.Checked.ToString <> rbIsAdvancedHandler.Tag) Then
-				objStartUp.IsAdvancedHandler = rbIsAdvancedHandler.Checked
+				oTray.IsAdvancedHandler = rbIsAdvancedHandler.Checked
 				rbIsAdvancedHandler.Tag = rbIsAdvancedHandler.Checked.ToString
 				bRestartPQCapture = True
 			End If
 
 			If (ApplicationName.Text <> ApplicationName.Tag) Then
-				objStartUp.ApplicationName = ApplicationName.Text.Trim()
+				oTray.ApplicationName = ApplicationName.Text.Trim()
 				ApplicationName.Tag = ApplicationName.Text
 				bRestartPQCapture = True
 			End If
 
 			If (ApplicationPassword.Text <> ApplicationPassword.Tag) Then
-				objStartUp.ApplicationPassword = ApplicationPassword.Text.Trim()
+				oTray.ApplicationPassword = ApplicationPassword.Text.Trim()
 				ApplicationPassword.Tag = ApplicationPassword.Text
 				bRestartPQCapture = True
 			End If
 
 			If (CompanyName.Text <> CompanyName.Tag) Then
-				objStartUp.CompanyName = CompanyName.Text.Trim()
+				oTray.CompanyName = CompanyName.Text.Trim()
 				CompanyName.Tag = CompanyName.Text
 				bRestartPQCapture = True
 			End If
 
 			If (LocalPassword.Text <> LocalPassword.Tag) Then
-				objStartUp.LocalPassword = LocalPassword.Text.Trim()
+				oTray.LocalPassword = LocalPassword.Text.Trim()
 				LocalPassword.Tag = LocalPassword.Text
 				bRestartPQCapture = True
 			End If
 
 			If (Version.Text <> Version.Tag) Then
-				objStartUp.Version = Version.Text.Trim()
+				oTray.Version = Version.Text.Trim()
 				Version.Tag = Version.Text
 				bRestartPQCapture = True
 			End If
-			' Changing any Mitel tunnel or SRC setting also asks Reconfigure to clear the DB
-			' queue.
+			' Changing any Mitel tunnel or SRC setting also asks Reconfigure to remove the
+			' MiSSL tunnel's ini file.
 			If (MitelTunnelIPAddress.Text <> MitelTunnelIPAddress.Tag) Then
 
-				objStartUp.MitelTunnelIPAddress = MitelTunnelIPAddress.Text.Trim()
+				oTray.MitelTunnelIPAddress = MitelTunnelIPAddress.Text.Trim()
 				MitelTunnelIPAddress.Tag = MitelTunnelIPAddress.Text
 				bRestartPQCapture = True
-				bClearDBQueue = True
+				bRemoveMitelIni = True
 			End If
 
 			If (MitelTunnelPort.Text <> MitelTunnelPort.Tag) Then
-				objStartUp.MitelTunnelPort = MitelTunnelPort.Text.Trim()
+				oTray.MitelTunnelPort = MitelTunnelPort.Text.Trim()
 				MitelTunnelPort.Tag = MitelTunnelPort.Text
 				bRestartPQCapture = True
-				bClearDBQueue = True
+				bRemoveMitelIni = True
 			End If
 			If (MitelSRCIPAddress.Text <> MitelSRCIPAddress.Tag) Then
 
-				objStartUp.MitelSRCIPAddress = MitelSRCIPAddress.Text.Trim()
+				oTray.MitelSRCIPAddress = MitelSRCIPAddress.Text.Trim()
 				MitelSRCIPAddress.Tag = MitelSRCIPAddress.Text
 				bRestartPQCapture = True
-				bClearDBQueue = True
+				bRemoveMitelIni = True
 			End If
 
 			If (MitelSRCPort.Text <> MitelSRCPort.Tag) Then
-				objStartUp.MitelSRCPort = MitelSRCPort.Text.Trim()
+				oTray.MitelSRCPort = MitelSRCPort.Text.Trim()
 				MitelSRCPort.Tag = MitelSRCPort.Text
 				bRestartPQCapture = True
-				bClearDBQueue = True
+				bRemoveMitelIni = True
 			End If
 
 
 			' IsAdvancedHandler is sent on every save, even when it did not change above.
 			If rbIsAdvancedHandler.Checked Then
-				objStartUp.IsAdvancedHandler = True
+				oTray.IsAdvancedHandler = True
 			Else
-				objStartUp.IsAdvancedHandler = False
+				oTray.IsAdvancedHandler = False
 			End If
 			' Reconfigure is called once, after every property has been set, so capture restarts
 			' with the whole new configuration. Settings that leave the flag False, such as upload
 			' credentials, proxy, pcap and archive, are sent without a restart.
 			If bRestartPQCapture Then
 
-				objStartUp.Reconfigure(bClearDBQueue)
+				oTray.Reconfigure(bRemoveMitelIni)
 
 			End If
 

@@ -673,11 +673,7 @@ Partial Public Class OptionsForm
         btnApply.Enabled = True
     End Sub
 
-    ''' <summary>
-    ''' The Handles clause ties this handler to the Archive page. The method name does not decide
-    ''' which page it draws on.
-    ''' </summary>
-    Private Sub TabPage7_Paint(sender As Object, e As PaintEventArgs) Handles TabPageArchive.Paint
+    Private Sub TabPageArchive_Paint(sender As Object, e As PaintEventArgs) Handles TabPageArchive.Paint
         Dim objGraphics As Graphics = TabPageArchive.CreateGraphics   'Create graphic object 
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer
@@ -685,10 +681,7 @@ Partial Public Class OptionsForm
 
     End Sub
 
-    ''' <summary>
-    ''' The Handles clause ties this handler to the Numbers page, despite the method name.
-    ''' </summary>
-    Private Sub TabPage9_Paint(sender As Object, e As PaintEventArgs) Handles TabPageNumbers.Paint
+    Private Sub TabPageNumbers_Paint(sender As Object, e As PaintEventArgs) Handles TabPageNumbers.Paint
         Dim objGraphics As Graphics = TabPageNumbers.CreateGraphics   'Create graphic object 
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer

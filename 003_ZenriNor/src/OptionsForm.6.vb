@@ -11,7 +11,7 @@ Partial Public Class OptionsForm
 #Region "functions"
 
 
-    Private Sub gridRemoteConnections_CellEnter(sender As Object, e As DataGridViewCellEventArgs) Handles gridRemoteConnections.CellContentClick
+    Private Sub gridRemoteConnections_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles gridRemoteConnections.CellContentClick
         ' Column 0 opens the edit dialog for the selected row; column 1 deletes it.
         If e.ColumnIndex = 0 Then
             If gridRemoteConnections.SelectedRows.Count > 0 Then
