@@ -246,28 +246,28 @@ Public Class ArchiveMonitorClass
             ' A size of 0 returns the archive that is still open this month. Every other archive
             ' is treated as closed and gets its index and log folded in. A full current archive
             ' also counts as closed, because a size of 0 then yields the next, nonexistent name.
-            Dim CurrentRecording As String = GetAvailableArchiveFilename(0)
+            Dim CurrentArchive As String = GetAvailableArchiveFilename(0)
 
-            Dim ReadyWavList() As String = Nothing
-            ReadyWavList = GetOldestFilenames(GetArchiveLocalPath, "*" & ARCHIVE_FILE_EXTENSION, 1024)
-            If ReadyWavList Is Nothing OrElse ReadyWavList.Length = 0 Then Exit Sub
+            Dim ArchiveFileList() As String = Nothing
+            ArchiveFileList = GetOldestFilenames(GetArchiveLocalPath, "*" & ARCHIVE_FILE_EXTENSION, 1024)
+            If ArchiveFileList Is Nothing OrElse ArchiveFileList.Length = 0 Then Exit Sub
 
-            For Each file In ReadyWavList
+            For Each file In ArchiveFileList
                 'Move xml and wal to archive
-                If Path.GetFileName(CurrentRecording) <> Path.GetFileName(file) Then
+                If Path.GetFileName(CurrentArchive) <> Path.GetFileName(file) Then
                     ' The index and log files share the archive's base name and differ only in
                     ' extension.
-                    Dim XmlFile As String = Path.GetDirectoryName(file) & "\" & System.IO.Path.GetFileNameWithoutExtension(file) & ARCHIVE_METADATA_FILE_EXTENSION
+                    Dim MetadataFile As String = Path.GetDirectoryName(file) & "\" & System.IO.Path.GetFileNameWithoutExtension(file) & ARCHIVE_METADATA_FILE_EXTENSION
                     Dim LogFile As String = Path.GetDirectoryName(file) & "\" & System.IO.Path.GetFileNameWithoutExtension(file) & ARCHIVE_LOG_FILE_EXTENSION
 
-                    If IO.File.Exists(XmlFile) Then
+                    If IO.File.Exists(MetadataFile) Then
                         Try
 
                             ' The loose index and log files are deleted only after they have been
                             ' appended as entries to the archive. If the append fails, they remain
                             ' for the next cycle unless the rename or delete below runs.
-                            AppendCallRecord(file, StringTable.CachedString102(), XmlFile)
-                            System.IO.File.Delete(XmlFile)
+                            AppendCallRecord(file, StringTable.CachedString102(), MetadataFile)
+                            System.IO.File.Delete(MetadataFile)
                         Catch ex As Exception
                             If ex.Message.Contains(" currently in use by another") Then
                                 'PostProcess filename currently in use. Try to rename
@@ -277,10 +277,10 @@ Public Class ArchiveMonitorClass
                                     newFile = newFile.Replace(ARCHIVE_TEMPORARY_FILE_EXTENSION, "\")
 
 
-                                    System.IO.File.Move(XmlFile, newFile)
+                                    System.IO.File.Move(MetadataFile, newFile)
                                 Catch renameEx As Exception
                                     hArchiveLog.LogNormal(StringTable.CachedString106() & ex.Message & vbNewLine)
-                                    System.IO.File.Delete(XmlFile)
+                                    System.IO.File.Delete(MetadataFile)
                                 End Try
                             End If
                         End Try

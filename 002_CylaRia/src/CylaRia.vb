@@ -268,7 +268,7 @@ End Class
 ''' </summary>
 Public Class WMIMonitorClass
 
-    Private _SynchronizationObject As New List(Of NetworkAdapter)
+    Private _Adapters As New List(Of NetworkAdapter)
 
     Public Class NetworkAdapter
         Public Property guid As Guid = New Guid
@@ -466,19 +466,19 @@ Public Class WMIMonitorClass
             Next
 
             'this is the only routine allowed to write to the list
-            SyncLock _SynchronizationObject
+            SyncLock _Adapters
                 ' The new list is built outside the lock and only copied in here. Readers never
                 ' see a half-filled list, and the lock is held only briefly.
-                _SynchronizationObject.Clear()
-                _SynchronizationObject.AddRange(newCollection.ToArray)
+                _Adapters.Clear()
+                _Adapters.AddRange(newCollection.ToArray)
 
                 Dim lastRefreshElapsed As Int64 = CLng((DateTime.UtcNow - startTime).TotalMilliseconds)
                 Dim sLogText As String = String.Empty
                 sLogText = "AUTO:  WMI adapter refresh took "
-                If _SynchronizationObject.Count = 1 Then
-                    sLogText &= " milliseconds and " & _SynchronizationObject.Count.ToString & " Network Adapter was detected"
+                If _Adapters.Count = 1 Then
+                    sLogText &= " milliseconds and " & _Adapters.Count.ToString & " Network Adapter was detected"
                 Else
-                    sLogText &= " milliseconds and " & _SynchronizationObject.Count.ToString & " Network Adapters were detected"
+                    sLogText &= " milliseconds and " & _Adapters.Count.ToString & " Network Adapters were detected"
                 End If
 
                 If lastRefreshElapsed = 1 Then
@@ -502,8 +502,8 @@ Public Class WMIMonitorClass
     ''' </summary>
     Public Function GetFriendlyDescription(oguid As Guid) As String
 
-        SyncLock _SynchronizationObject
-            For Each oItem As NetworkAdapter In _SynchronizationObject
+        SyncLock _Adapters
+            For Each oItem As NetworkAdapter In _Adapters
                 If oItem.guid.ToString = oguid.ToString Then Return oItem.name & " - " & oItem.hardware
             Next
         End SyncLock
@@ -513,8 +513,8 @@ Public Class WMIMonitorClass
 
     Public Function GetStatus(oguid As Guid) As String
 
-        SyncLock _SynchronizationObject
-            For Each oItem As NetworkAdapter In _SynchronizationObject
+        SyncLock _Adapters
+            For Each oItem As NetworkAdapter In _Adapters
                 If oItem.guid.ToString = oguid.ToString Then Return oItem.linkstatus
             Next
         End SyncLock
@@ -524,8 +524,8 @@ Public Class WMIMonitorClass
 
     Public Function GetMACAddress(oguid As Guid) As String
 
-        SyncLock _SynchronizationObject
-            For Each oItem As NetworkAdapter In _SynchronizationObject
+        SyncLock _Adapters
+            For Each oItem As NetworkAdapter In _Adapters
                 If oItem.guid.ToString = oguid.ToString Then Return oItem.macaddress
             Next
         End SyncLock
@@ -535,8 +535,8 @@ Public Class WMIMonitorClass
 
     Public Function GetCaption(oguid As Guid) As String
 
-        SyncLock _SynchronizationObject
-            For Each oItem As NetworkAdapter In _SynchronizationObject
+        SyncLock _Adapters
+            For Each oItem As NetworkAdapter In _Adapters
                 If oItem.guid.ToString = oguid.ToString Then Return oItem.caption
             Next
         End SyncLock
@@ -547,10 +547,10 @@ Public Class WMIMonitorClass
     Public Function FirstPhysicalEthernetAdapterMAC() As String
 
         'If not found, return string.empty
-        SyncLock _SynchronizationObject
+        SyncLock _Adapters
             ' The lock is held while the extension scans the list, so the refresh cannot swap it
             ' mid-scan.
-            Dim oAdapter As NetworkAdapter = _SynchronizationObject.FirstPhysicalEthernet
+            Dim oAdapter As NetworkAdapter = _Adapters.FirstPhysicalEthernet
 
             If oAdapter Is Nothing Then
                 Return String.Empty
