@@ -546,8 +546,8 @@ Public Class LogFile
 
             Dim scanIdx As Integer          ' // For scanning the filename
             Dim digits As Char() = "0123456789".ToCharArray()
-            Dim isDateBuilder As New StringBuilder
-            Dim isDate As String = String.Empty
+            Dim dateDigitsBuilder As New StringBuilder
+            Dim dateDigits As String = String.Empty
             Dim oldYear As Integer = 0          ' // Year the filename refers to
             Dim oldMonth As Integer = 0         ' // Month the filename refers to
             Dim oldDay As Integer = 0           ' // Day the filename refers to
@@ -569,7 +569,7 @@ Public Class LogFile
                     While stillReading
 
                         ' // Drop out the reading buffer
-                        isDateBuilder.Length = 0
+                        dateDigitsBuilder.Length = 0
 
                         ' // Find the first numeral
                         scanIdx = activeFile.IndexOfAny(digits, scanIdx)
@@ -589,7 +589,7 @@ Public Class LogFile
                         ' // Read the year
                         For idxCheck = scanIdx To scanIdx + 3
                             If Char.IsDigit(activeFile.Chars(idxCheck)) Then
-                                isDateBuilder.Append(activeFile.Chars(idxCheck))
+                                dateDigitsBuilder.Append(activeFile.Chars(idxCheck))
                             Else
                                 successRead = False
                                 Exit For
@@ -600,7 +600,7 @@ Public Class LogFile
                         If successRead Then
                             For idxCheck = scanIdx + 5 To scanIdx + 6
                                 If Char.IsDigit(activeFile.Chars(idxCheck)) Then
-                                    isDateBuilder.Append(activeFile.Chars(idxCheck))
+                                    dateDigitsBuilder.Append(activeFile.Chars(idxCheck))
                                 Else
                                     successRead = False
                                     Exit For
@@ -612,7 +612,7 @@ Public Class LogFile
                         If successRead Then
                             For idxCheck = scanIdx + 8 To scanIdx + 9
                                 If Char.IsDigit(activeFile.Chars(idxCheck)) Then
-                                    isDateBuilder.Append(activeFile.Chars(idxCheck))
+                                    dateDigitsBuilder.Append(activeFile.Chars(idxCheck))
                                 Else
                                     successRead = False
                                     Exit For
@@ -632,12 +632,12 @@ Public Class LogFile
                     ' // Do we have a date ?
                     If successRead Then
                         ' // Get the datepart
-                        isDate = isDateBuilder.ToString()
+                        dateDigits = dateDigitsBuilder.ToString()
 
                         ' // Translate
-                        oldYear = isDate.Substring(0, 4)
-                        oldMonth = isDate.Substring(4, 2)
-                        oldDay = isDate.Substring(6, 2)
+                        oldYear = dateDigits.Substring(0, 4)
+                        oldMonth = dateDigits.Substring(4, 2)
+                        oldDay = dateDigits.Substring(6, 2)
 
                         ' // See if we need to purge
                         parsedFileDate = New Date(oldYear, oldMonth, oldDay)
