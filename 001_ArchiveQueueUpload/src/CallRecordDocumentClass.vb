@@ -240,6 +240,7 @@ Public NotInheritable Class CallRecordDocumentClass
             If Me.Caller.Name.Length > 0 OrElse
                Me.Caller.PhoneNumber.Length > 0 OrElse
                Me.Caller.MACAddress.Length > 0 OrElse
+               Me.Caller.MediaEndpoint.Length > 0 OrElse
                Me.Caller.Codec.Length > 0 OrElse
                Me.Caller.Keypresses.Count > 0 OrElse
                Me.Caller.AudioFilenames.Count > 0 Then
@@ -294,6 +295,7 @@ Public NotInheritable Class CallRecordDocumentClass
             If Me.Destination.Name.Length > 0 OrElse
                Me.Destination.PhoneNumber.Length > 0 OrElse
                Me.Destination.MACAddress.Length > 0 OrElse
+               Me.Destination.MediaEndpoint.Length > 0 OrElse
                Me.Destination.Codec.Length > 0 OrElse
                Me.Destination.Keypresses.Count > 0 OrElse
                Me.Destination.AudioFilenames.Count > Nothing Then
