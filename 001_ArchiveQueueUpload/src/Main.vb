@@ -55,6 +55,7 @@ Public Module Main
             Else
                 hLog.LogNormal("Main::Main(). Exception, " & ex.Message & ".")
             End If
+            Environment.ExitCode = 1
         End Try
 
     End Sub

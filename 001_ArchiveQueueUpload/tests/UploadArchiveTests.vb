@@ -104,6 +104,10 @@ Public Class UploadArchiveTests
         Assert.Equal("archive must be a zip format", Assert.Throws(Of Exception)(Sub() TaskArchiveModule.UploadArchive(notZip, outputFolder)).Message)
         Assert.Equal("output path doesn't exist", Assert.Throws(Of Exception)(Sub() TaskArchiveModule.UploadArchive(zipFilename, Path.Combine(workFolder, "nowhere"))).Message)
         Assert.Empty(Directory.GetFiles(outputFolder))
+        ' The tool tells its caller that the upload failed.
+        Main.Main({zipFilename & ".missing", outputFolder})
+        Assert.Equal(1, Environment.ExitCode)
+        Environment.ExitCode = 0
     End Sub
 
     <Fact>
