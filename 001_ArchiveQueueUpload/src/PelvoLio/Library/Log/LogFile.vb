@@ -252,6 +252,7 @@ Public Class LogFile
 
                 ' // Add the ACE to the ACL, then create the new Mutex.
                 mSec.AddAccessRule(usersAR)
+                If Not mMutex Is Nothing Then mMutex.Close()
                 mMutex = New Mutex(False, MutexName, createdNew, mSec)
 
                 ' // Check for an error
@@ -315,10 +316,11 @@ Public Class LogFile
                 Throw New ArgumentNullException()
             End If
 
+            LogText = Message & vbNewLine & " Error : " & Exception.Message & vbNewLine
+            LogText &= " Error : " & Mid(Exception.StackTrace, Math.Max(1, InStr(Exception.StackTrace, " in ", CompareMethod.Text)), 300)
+
             ' // Only log if we declared normal logging level
             If (mLoggingLevels And LOGFILE_LEVEL_TYPE.LOG_NORMAL) = LOGFILE_LEVEL_TYPE.LOG_NORMAL Then
-                LogText = Message & vbNewLine & " Error : " & Exception.Message & vbNewLine
-                LogText &= " Error : " & Mid(Exception.StackTrace, Math.Max(1, InStr(Exception.StackTrace, " in ", CompareMethod.Text)), 300)
                 WriteLogLine(LogText)
             End If
 
