@@ -37,7 +37,11 @@ Public Module TaskArchiveModule
                 End If
 
                 '// Extract the index XML document.
-                Dim sXMLIndex As String = hArchive.GetEntryByName("index.xml").UnzipToString(False, "utf-8")
+                Dim hIndexEntry As ZipEntry = hArchive.GetEntryByName("index.xml")
+                If hIndexEntry Is Nothing Then
+                    Throw New Exception("unable to find index.xml in zip file")
+                End If
+                Dim sXMLIndex As String = hIndexEntry.UnzipToString(False, "utf-8")
 
                 '// Now load calls from archive
                 Dim hIndex As New XmlDocument()
