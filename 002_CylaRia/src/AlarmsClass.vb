@@ -151,10 +151,10 @@ Public Class AlarmsClass
     Public Sub AcknowledgeAlarm(sName As String)
         Try
             SyncLock gAlarms
-                ' This picks the same alarm GetHighestPriorityActive would return. With a
+                ' This picks the named alarm when it is active. With a
                 ' three-day duration, it stays hidden for three days from the moment of
                 ' acknowledgement.
-                Dim A = (From Alarm In gAlarms Where (Not Alarm.DateTimeSuspendedUntilUTC.HasValue OrElse Alarm.DateTimeSuspendedUntilUTC.Value < Date.UtcNow) Order By Alarm.Priority Ascending, Alarm.Name Ascending Take 1).SingleOrDefault
+                Dim A = (From Alarm In gAlarms Where Alarm.Name.ToLower = sName.ToLower AndAlso (Not Alarm.DateTimeSuspendedUntilUTC.HasValue OrElse Alarm.DateTimeSuspendedUntilUTC.Value < Date.UtcNow) Order By Alarm.Priority Ascending, Alarm.Name Ascending Take 1).SingleOrDefault
                 If A IsNot Nothing Then
                     ' Alarms without an acknowledge duration stay active, and acknowledging leaves
                     ' them unchanged.

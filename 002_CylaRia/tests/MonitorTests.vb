@@ -22,15 +22,15 @@ Public Class AlarmTests
     End Sub
 
     <Fact>
-    Public Sub AcknowledgeSnoozesTheTopAlarmOnlyWhenItHasADuration()
+    Public Sub AcknowledgeSnoozesTheNamedAlarmOnlyWhenItHasADuration()
         gAlarms.Set("plain", "no duration", 1)
         gAlarms.Set("snooze", "three days", 2, TimeSpan.FromDays(3))
         gAlarms.AcknowledgeAlarm("snooze")
         Assert.Equal("plain", gAlarms.GetHighestPriorityActive().Name)
+        gAlarms.AcknowledgeAlarm("plain")
+        Assert.Equal("plain", gAlarms.GetHighestPriorityActive().Name)
 
         gAlarms.Clear("plain")
-        Assert.Equal("snooze", gAlarms.GetHighestPriorityActive().Name)
-        gAlarms.AcknowledgeAlarm("anything")
         Assert.Null(gAlarms.GetHighestPriorityActive())
         gAlarms.Set("snooze", "raised again", 1, TimeSpan.FromDays(3))
         Assert.Null(gAlarms.GetHighestPriorityActive())
