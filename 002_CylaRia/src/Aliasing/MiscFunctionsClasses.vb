@@ -122,7 +122,7 @@ Module Decoder
                 Lines.Add(New String(" ", 80))
             Next lineIndex
 
-            Lines(Row) = Lines(Row).Remove(Column, text.Length).Insert(Column, text)
+            Lines(Row) = Lines(Row).PadRight(Column + text.Length).Remove(Column, text.Length).Insert(Column, text)
             Column += text.Length
         End Sub
 
@@ -146,7 +146,7 @@ Module Decoder
 
         Friend Sub ReplaceBetween(ByVal startColumn As Integer, ByVal endColumn As Integer, ByVal fillChar As Char)
             If Row = -1 OrElse
-               endColumn < startColumn Then
+               endColumn <= startColumn Then
                 Exit Sub
             End If
 
@@ -176,7 +176,7 @@ Module Decoder
             Try
 
                 If data Is Nothing OrElse _
-                   data.Length < 6 Then
+                   data.Length < 8 Then
                     Return False
                 End If
 
@@ -314,8 +314,11 @@ Module Decoder
                     Next
                     If (Not (infoSource) Is Nothing) Then
                         Dim infoMessage As New InfoResult
-                        Dim infoNode As TreeNode = infoSource.GetSingle((infoSource.Path & StringTable.GetString3463))
-                        Main.hLog.LogDebug((StringTable.GetString3464 & infoNode.GetValue((infoNode.Path & StringTable.GetString3465)) & StringTable.GetString3466 & infoNode.GetValue((infoNode.Path & StringTable.GetString3467))))
+                        ' The other terminations' children share these paths, so only this node's own children are searched.
+                        Dim infoNode As TreeNode = infoSource.Children.Find(Function(c) c.Path = infoSource.Path & StringTable.GetString3463)
+                        If infoNode IsNot Nothing Then
+                            Main.hLog.LogDebug((StringTable.GetString3464 & infoNode.Children.Find(Function(c) c.Path = infoNode.Path & StringTable.GetString3465)?.Value & StringTable.GetString3466 & infoNode.Children.Find(Function(c) c.Path = infoNode.Path & StringTable.GetString3467)?.Value))
+                        End If
                         Me.Result = infoMessage
                     End If
                 End If
