@@ -42,6 +42,9 @@ Partial Public Class DecoderTests
         Assert.Equal("AB", CType(oElements(2), Aliasing.Q931Codec.TextElement).Text)
         Assert.Single(oStream.GetH323Facilities())
         Assert.Equal("10.0.0.2", oStream.DestinationAddress)
+        ' An element after the user-user one is read, also when it ends the packet.
+        oPacket = Tcp("10.0.0.1", 1720, "10.0.0.2", 1720, Q931Frame(5, UserUser(Bytes(&H26, 0)), Bytes(&H28, 2, 65, 66)))
+        Assert.Equal("AB", Aliasing.SignallingDecoder.ParseTcpPayload(oPacket, oPacket.PayloadData.Length).Messages(0).Q931.Elements.OfType(Of Aliasing.Q931Codec.TextElement).Single.Text)
 
         ' Non-standard data inside a facility's user-user element reaches the Avaya decoder.
         oPacket = Tcp("10.0.0.1", 1720, "10.0.0.2", 1720, Q931Frame(&H62, UserUser(H225NonStandard(Bytes(5, 1, 0, &H7F, 5)))))

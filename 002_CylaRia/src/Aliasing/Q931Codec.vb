@@ -332,7 +332,7 @@ Namespace Global.Aliasing
                                     Return False
                                 End If
 
-                                If position + elementLength >= packet.Length OrElse elementLength > 1048576 Then
+                                If position + elementLength > packet.Length OrElse elementLength > 1048576 Then
                                     Return False
                                 End If
 
@@ -352,7 +352,7 @@ Namespace Global.Aliasing
                                     Return False
                                 End If
 
-                                If position + elementLength >= packet.Length OrElse elementLength > 1048576 Then
+                                If position + elementLength > packet.Length OrElse elementLength > 1048576 Then
                                     Return False
                                 End If
 
@@ -414,7 +414,7 @@ Namespace Global.Aliasing
                                     End If
                                 End If
 
-                                position = position + elementLength
+                                position = position + elementLength - 1
                             Case &H6C
                                 elementLength = packet(position)
                                 position = position + 1
@@ -423,7 +423,7 @@ Namespace Global.Aliasing
                                     Return False
                                 End If
 
-                                If position + elementLength >= packet.Length OrElse elementLength < 1 OrElse elementLength > 1048576 Then
+                                If position + elementLength > packet.Length OrElse elementLength < 1 OrElse elementLength > 1048576 Then
                                     Return False
                                 End If
 
@@ -460,7 +460,7 @@ Namespace Global.Aliasing
                                     Return False
                                 End If
 
-                                If position + elementLength >= packet.Length OrElse elementLength < 1 OrElse elementLength > 1048576 Then
+                                If position + elementLength > packet.Length OrElse elementLength < 1 OrElse elementLength > 1048576 Then
                                     Return False
                                 End If
 
@@ -495,7 +495,7 @@ Namespace Global.Aliasing
                                     Return False
                                 End If
 
-                                If position + elementLength >= packet.Length OrElse elementLength > 1048576 Then
+                                If position + elementLength > packet.Length OrElse elementLength > 1048576 Then
                                     Return False
                                 End If
 
@@ -513,7 +513,7 @@ Namespace Global.Aliasing
                                     Return False
                                 End If
 
-                                If position + elementLength >= packet.Length OrElse elementLength > 1048576 Then
+                                If position + elementLength > packet.Length OrElse elementLength > 1048576 Then
                                     Return False
                                 End If
 
@@ -529,7 +529,7 @@ Namespace Global.Aliasing
                                     Return False
                                 End If
 
-                                If position + elementLength >= packet.Length OrElse elementLength > 1048576 Then
+                                If position + elementLength > packet.Length OrElse elementLength > 1048576 Then
                                     Return False
                                 End If
 
