@@ -122,6 +122,7 @@ Public Class ArchiveMonitorClass
             Dim outputFilename As String = GetAvailableArchiveFilename(ReadyWavSize)
             Dim MetadataFile As String = System.IO.Path.GetDirectoryName(outputFilename) & "\" & System.IO.Path.GetFileNameWithoutExtension(outputFilename) & ARCHIVE_METADATA_FILE_EXTENSION
             Dim LogFile As String = System.IO.Path.GetDirectoryName(outputFilename) & "\" & System.IO.Path.GetFileNameWithoutExtension(outputFilename) & ARCHIVE_LOG_FILE_EXTENSION
+            Dim NewArchive As Boolean = (IO.File.Exists(outputFilename) = False)
 
             ' A new archive gets an empty index (header and footer only) and a log with a header
             ' line. The appends below depend on both files existing.
@@ -172,7 +173,8 @@ Public Class ArchiveMonitorClass
                     Dim ReadyWavSize1 As Long = (New System.IO.FileInfo(System.IO.Path.GetDirectoryName(s) & "\" & CallRecord1.ProcessedAudioFilename)).Length
 
                     'Add @200k to check if we are close to max and archive should be closed.
-                    If ArchiveSize + ReadyWavSize1 >= GetArchiveMaxSizeBytes() - (20 * 1024 * 10) Then Exit For
+                    ' The first record always goes into a newly created archive, even when it alone exceeds the limit.
+                    If ArchiveSize + ReadyWavSize1 >= GetArchiveMaxSizeBytes() - (20 * 1024 * 10) AndAlso Not (NewArchive AndAlso s Is CallRecordList(0)) Then Exit For
 
                     ' The audio is appended before the index row and log line. The record is
                     ' deleted only after all three are written.

@@ -273,6 +273,21 @@ Public Class ArchiveTests
     End Sub
 
     <Fact>
+    Public Sub ACallLargerThanTheArchiveLimitStillGoesIntoAnArchive()
+        Chilkat.Zip.AcceptUnlockForTests(True)
+        Dim lDefaultMaxSize As Long = Settings.ArchiveMaxSizeBytes
+        Settings.ArchiveMaxSizeBytes = 1000
+        WaitFor(Function() GetArchiveMaxSizeBytes() = 1000, 6)
+        QueueUploadedCall()
+
+        Assert.True(WaitFor(Function() Directory.GetFiles(AppFolder & "Archives").Length = 0, 15), "the archive monitor takes the record")
+        Assert.Single(Directory.GetFiles(ArchiveFolder, "*.zip"))
+        ' The service reads the limit through a 5 s cache, which the next test must not meet.
+        Settings.ArchiveMaxSizeBytes = lDefaultMaxSize
+        WaitFor(Function() GetArchiveMaxSizeBytes() = lDefaultMaxSize, 6)
+    End Sub
+
+    <Fact>
     Public Sub WithoutUnlockTheArchiveMonitorLogsTheRefusalAndKeepsTheRecord()
         QueueUploadedCall()
         Assert.True(WaitFor(Function() LogText("*Archive.txt").Contains("Invalid zip component serial number"), 15))
