@@ -441,7 +441,9 @@ Imports App.Text
                 Exit Sub
             Else
                 ' The socket is kept open in mUdpClients. Nothing in this class closes it.
-                mUdpClients.Add(client)
+                SyncLock mUdpClients
+                    mUdpClients.Add(client)
+                End SyncLock
                 ' Parent must be set by this point. If it is not, the exception is caught and
                 ' logged below after the client has already been stored.
                 If Object.ReferenceEquals(Parent.Caller, Me) Then
