@@ -37,6 +37,8 @@ Public NotInheritable Class FragmentedPacketTrackerClass
     Private Class FragmentReassembler
 
         Public Sub AddFragment(ByVal oPacket As Packet, ByVal oBytesOffset As UInt16, ByVal oBytesLength As UInt16, ByVal oMoreFragments As Boolean)
+            'A fragment at the same offset replaces the earlier copy
+            FragmentPackets.RemoveAll(Function(a) a.BytesOffset = oBytesOffset)
             FragmentPackets.Add(New Fragment(oPacket, oBytesOffset, oBytesLength, oMoreFragments))
         End Sub
 
@@ -54,14 +56,12 @@ Public NotInheritable Class FragmentedPacketTrackerClass
                 If oHighestOffsetFragment Is Nothing Then Return Nothing
                 Dim iExpectedBytesLength As Integer = oHighestOffsetFragment.BytesOffset + oHighestOffsetFragment.BytesLength
                 Dim iBytesLength As Integer = FragmentPackets.Sum(Function(a) a.BytesLength)
-                ' If the lengths don't add up to the expected size, a fragment is missing or a
-                ' copy arrived twice. The reassembler is then left in place, so a later call
-                ' can retry.
+                ' If the lengths don't add up to the expected size, a fragment is missing. The
+                ' reassembler is then left in place, so a later call can retry.
                 If iExpectedBytesLength <> iBytesLength Then Return Nothing
                 'For the moment only do UDP packets which start with the first fragment which has a bytesoffset of 0
                 Dim oOffsetZeroPacket As Packet = FragmentPackets.Where(Function(a) a.BytesOffset = 0).Select(Function(b) b.Packet).SingleOrDefault
-                ' Only the offset-zero fragment holds the transport header. Two fragments at
-                ' offset zero make SingleOrDefault throw, which is logged and rethrown below.
+                ' Only the offset-zero fragment holds the transport header.
                 If oOffsetZeroPacket Is Nothing Then Return Nothing
                 ' Needs the Ethernet, IPv4 and transport layers all parsed on the offset-zero
                 ' fragment. Otherwise nothing is built.

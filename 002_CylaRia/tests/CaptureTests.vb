@@ -119,9 +119,10 @@ Public Class CaptureTests
         Dim oCall As CallClass = NewCall("call-2", "10.0.0.1", 40000, "10.0.0.2", 40002)
         Dim bPayload(1999) As Byte
         For i = 0 To bPayload.Length - 1 : bPayload(i) = CByte(i Mod 251) : Next
-        ' Two IP fragments (1480 and 548 bytes of the UDP datagram), the last one first.
+        ' Two IP fragments (1480 and 548 bytes of the UDP datagram), the last one first and twice.
         Dim oFrames As List(Of KeyValuePair(Of Date, Byte())) = CapturePackets.RtpFragments(T0, "10.0.0.1", 40000, 8, 1, &H1111, bPayload, 1480)
         oFrames.Reverse()
+        oFrames.Insert(1, oFrames(0))   ' the last fragment twice, as a mirrored port can deliver it
         Dim oRecord As XmlDocument = EndCall(Capture(oCall, oFrames), oCall)
         Assert.Equal(bPayload, Audio(oRecord, "caller"))
     End Sub
