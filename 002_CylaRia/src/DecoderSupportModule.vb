@@ -159,7 +159,9 @@ Public Module WebHelper
                     ' ContentLength must be set before GetRequestStream. CInt limits the
                     ' compressed body to the Integer range.
                     vHttpWebRequest1.ContentLength = CInt(msGzip.Length)
-                    msGzip.WriteTo(vHttpWebRequest1.GetRequestStream)
+                    Using rs As Stream = vHttpWebRequest1.GetRequestStream
+                        msGzip.WriteTo(rs)
+                    End Using
                 End Using
             End If
 
@@ -181,24 +183,35 @@ Public Module WebHelper
 
             ' Polls every 10 ms instead of blocking, so the shutdown and clock checks keep
             ' running while the request is pending.
-            Do Until hAsyncWaitHandle.WaitOne(10)
-                ' Only callers passing True are abandoned when the upload monitor is absent or
-                ' stopping. Other callers keep waiting for up to three minutes.
-                If bDontWaitOnShutdown Then
-                    If Main.oRequestUploadMonitor Is Nothing OrElse Main.oRequestUploadMonitor.RequestStop Then
-                        'HTTP upload timer is not running, or will stop when queue is empty. Due to shutdown in progress, or future service job stop.
-                        Throw New Exception(EXCEPTION_UPLOAD_IN_PROGRESS_ABORT)
+            Try
+                Do Until hAsyncWaitHandle.WaitOne(10)
+                    ' Only callers passing True are abandoned when the upload monitor is absent or
+                    ' stopping. Other callers keep waiting for up to three minutes.
+                    If bDontWaitOnShutdown Then
+                        If Main.oRequestUploadMonitor Is Nothing OrElse Main.oRequestUploadMonitor.RequestStop Then
+                            'HTTP upload timer is not running, or will stop when queue is empty. Due to shutdown in progress, or future service job stop.
+                            Throw New Exception(EXCEPTION_UPLOAD_IN_PROGRESS_ABORT)
+                        End If
                     End If
+                    If dtCreated < Date.UtcNow.AddMinutes(-3) Then
+                        Throw New Exception("Http response polling aborted, dtCreated is 3 minutes ago.")
+                    End If
+                    ' Catches the system clock moving backwards, which would otherwise stop the
+                    ' three-minute check from ever firing.
+                    If dtCreated > Date.UtcNow Then
+                        Throw New Exception("Http response polling aborted, dtCreated is in the future.")
+                    End If
+                Loop
+            Catch
+                vHttpWebRequest1.Abort()
+                hAsyncWaitHandle.WaitOne()
+                If vHttpWebResponse1 IsNot Nothing Then
+                    vHttpWebResponse1.Close()
                 End If
-                If dtCreated < Date.UtcNow.AddMinutes(-3) Then
-                    Throw New Exception("Http response polling aborted, dtCreated is 3 minutes ago.")
-                End If
-                ' Catches the system clock moving backwards, which would otherwise stop the
-                ' three-minute check from ever firing.
-                If dtCreated > Date.UtcNow Then
-                    Throw New Exception("Http response polling aborted, dtCreated is in the future.")
-                End If
-            Loop
+                Throw
+            Finally
+                hAsyncWaitHandle.Dispose()
+            End Try
 
             ' Rethrows the callback's exception on this thread, so the WebException handler
             ' below sees error responses.
@@ -354,7 +367,7 @@ Public Class FirewallMonitorClass
                     Main.gAlarms.Set("WindowsFirewall", "Security product " & iAlarmText & " on local server is not configured correctly for PelvoLio.", 4, TimeSpan.FromDays(3))
                     iAlarmTextLast = iAlarmText
                 ElseIf iAlarmTextLast IsNot Nothing AndAlso iAlarmText Is Nothing Then
-                    Main.hLog.LogNormal("FirewallMonitor detected [" & iAlarmText & "] disabled, setting gAlarms to CLEAR.")
+                    Main.hLog.LogNormal("FirewallMonitor detected [" & iAlarmTextLast & "] disabled, setting gAlarms to CLEAR.")
                     Main.gAlarms.Clear("WindowsFirewall")
                     iAlarmTextLast = iAlarmText
                 End If
@@ -395,8 +408,8 @@ Public Class FirewallMonitorClass
             End Try
 
             Dim objectQuery As New ObjectQuery("SELECT displayName, productState FROM FirewallProduct")
-            Dim objectSearcher As New ManagementObjectSearcher(managementScope, objectQuery)
-            Dim objectCollection As ManagementObjectCollection = objectSearcher.Get()
+            Using objectSearcher As New ManagementObjectSearcher(managementScope, objectQuery)
+            Using objectCollection As ManagementObjectCollection = objectSearcher.Get()
 
             For Each managementObject As ManagementObject In objectCollection
                 Dim displayName As String = CType(managementObject("displayName"), String)
@@ -415,6 +428,8 @@ Public Class FirewallMonitorClass
                 End If
 
             Next
+            End Using
+            End Using
 
             Return Nothing
         Catch ex As System.Management.ManagementException
@@ -432,12 +447,12 @@ Public Class FirewallMonitorClass
 
     ''' <summary>
     ''' Returns a fixed product name when an entry named WinDefend from
-    ''' ServiceController.GetDevices is running. It returns Nothing otherwise or on error.
+    ''' ServiceController.GetServices is running. It returns Nothing otherwise or on error.
     ''' </summary>
     Private Shared Function CheckWindowsSecurityCenter() As String
         Try
 
-            Dim lServices() As ServiceProcess.ServiceController = ServiceProcess.ServiceController.GetDevices
+            Dim lServices() As ServiceProcess.ServiceController = ServiceProcess.ServiceController.GetServices
             For Each service As ServiceProcess.ServiceController In lServices
                 If service.ServiceName = "WinDefend" AndAlso service.Status = ServiceProcess.ServiceControllerStatus.Running Then
                     Return "Microsoft Windows Defender"
