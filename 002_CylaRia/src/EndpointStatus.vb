@@ -98,6 +98,10 @@ Public NotInheritable Class HandsetStatusList
             End If
             Dim oStatus As HandsetStatus = Nothing
             If lHandsetsByPhoneNumber.TryGetValue(PhoneNumber, oStatus) Then
+                Dim oOldByIP As HandsetStatus = Nothing
+                If Not String.IsNullOrEmpty(oStatus.IPAddress) AndAlso lHandsetsByIPAddress.TryGetValue(oStatus.IPAddress, oOldByIP) AndAlso oOldByIP Is oStatus Then
+                    lHandsetsByIPAddress.Remove(oStatus.IPAddress)
+                End If
                 oStatus.MACAddress = MACAddress
                 oStatus.IPAddress = IPAddress
                 oStatus.PhoneNumber = PhoneNumber
