@@ -74,15 +74,16 @@ Public Class HandsetMonitorClass
 
                         ' A new bag replaces the old one rather than being cleared. An empty array
                         ' from the service empties the list and then the file.
-                        gEnabledHandset = New Concurrent.ConcurrentBag(Of String)
+                        Dim _newEnabledHandset As New Concurrent.ConcurrentBag(Of String)
                         hLog.LogNormal($"HandsetMonitor: loading enabled handsets from pelvolio.com")
                         For Each idic As Dictionary(Of String, Object) In _handsets
                             If idic("m_enabledhandset") IsNot Nothing Then
                                 For Each _value In (CType(idic("m_enabledhandset"), IEnumerable))
-                                    If Not gEnabledHandset.Contains(CStr(_value)) AndAlso Not String.IsNullOrEmpty(CStr(_value)) Then gEnabledHandset.Add(CStr(_value))
+                                    If Not _newEnabledHandset.Contains(CStr(_value)) AndAlso Not String.IsNullOrEmpty(CStr(_value)) Then _newEnabledHandset.Add(CStr(_value))
                                 Next
                             End If
                         Next
+                        gEnabledHandset = _newEnabledHandset
                     Else
                         hLog.LogNormal("HandsetMonitor: GET Reply: " + gResult.StatusDescription)
                     End If
@@ -93,8 +94,12 @@ Public Class HandsetMonitorClass
                 'Only write the handsets file if the enabled handsets changed
                 If (_CurrentEnabledHandsets.Except(gEnabledHandset).Any OrElse gEnabledHandset.Except(_CurrentEnabledHandsets).Any) Then
                     ' Comma-joined to match the split used when loading the file.
-                    File.WriteAllText(enabledHandsetFile, String.Join(",", gEnabledHandset), Encoding.UTF8)
-                    hLog.LogNormal("HandsetMonitor: write handsets to disk " + String.Join(",", gEnabledHandset))
+                    Try
+                        File.WriteAllText(enabledHandsetFile, String.Join(",", gEnabledHandset), Encoding.UTF8)
+                        hLog.LogNormal("HandsetMonitor: write handsets to disk " + String.Join(",", gEnabledHandset))
+                    Catch ex As Exception
+                        hLog.LogNormal("HandsetMonitor: write handsets Error " + ex.Message + vbCrLf + ex.StackTrace)
+                    End Try
                 End If
 
                 ' 1200 steps of 100 ms give the 120 s interval. RequestStop is checked every step,
