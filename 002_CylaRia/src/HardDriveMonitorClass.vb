@@ -55,7 +55,7 @@ Public Class HardDriveMonitorClass
                             Dim sRoot As String = System.IO.Path.GetPathRoot(sDrive)
                             If Not NotFoundDrives.Contains(sRoot) Then
                                 If Not System.IO.Directory.Exists(sRoot) Then
-                                    NotFoundDrives.Add(sDrive)
+                                    NotFoundDrives.Add(sRoot)
                                 End If
                             End If
                         Catch ex As Exception

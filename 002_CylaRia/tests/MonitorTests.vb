@@ -75,7 +75,7 @@ Public Class HardDriveMonitorTests
         Dim oAlarm = gAlarms.GetHighestPriorityActive()
         Assert.Equal(App.Text.StringTable.CachedString142(), oAlarm.Name)
         Assert.Equal(2, oAlarm.Priority)
-        Assert.Contains("Q:\Archive", oAlarm.Description)
+        Assert.Equal(App.Text.StringTable.CachedString143() & IO.Path.GetPathRoot("Q:\Archive") & App.Text.StringTable.CachedString144(), oAlarm.Description)
     End Sub
 End Class
 
