@@ -27,6 +27,7 @@ Public Class LGiPECSMessageClass
                     sMsg &= item.ToString
                 Next
             End If
+            sMsg &= "}"
             Return sMsg
         Catch ex As Exception
             Main.hLog.LogNormal("Exception on LGiPECSMessageClass.ToString - " & ex.Message)
