@@ -92,7 +92,7 @@ Module MegacoModule
                 DisplayLines.Add(New String(" "c, 80))
             Next
 
-            DisplayLines(CursorRow) = DisplayLines(CursorRow).Remove(CursorColumn, sText.Length). _
+            DisplayLines(CursorRow) = DisplayLines(CursorRow).PadRight(CursorColumn + sText.Length).Remove(CursorColumn, sText.Length). _
                 Insert(CursorColumn, sText)
             CursorColumn += sText.Length
         End Sub
@@ -114,7 +114,7 @@ Module MegacoModule
         End Sub
 
         Friend Sub InsertCharAndMoveLeft(iStartPos As Integer, iEndPos As Integer, cNewChar As Char)
-            If CursorRow = -1 OrElse iEndPos < iStartPos Then Return
+            If CursorRow = -1 OrElse iEndPos <= iStartPos Then Return
 
             For i = DisplayLines.Count To CursorRow
                 DisplayLines.Add(New String(" "c, 80))
@@ -316,7 +316,7 @@ Module MegacoModule
             Dim i = 0
 
             Try
-                If Body Is Nothing OrElse Body.Length < 6 Then Return False
+                If Body Is Nothing OrElse Body.Length < 8 Then Return False
 
                 If Not RecordingUtilitiesModule.ArrayBeginsWith(Body, "MEGACO") Then Return False
 
@@ -433,9 +433,13 @@ Module MegacoModule
                     If oMaybeRtp IsNot Nothing Then
                         Dim oDeleteConnection As New MegacoDeleteConnection
 
-                        Dim oStatistics = oMaybeRtp.FindSingleElement(oMaybeRtp.Path & "|Statistics")
-                        hLog.LogDebug("Call Statistics rtp/ps=" & oStatistics.FindSingleElementValue(oStatistics.Path & "|rtp/ps") & _
-                                      " rtp/pr=" & oStatistics.FindSingleElementValue(oStatistics.Path & "|rtp/pr"))
+                        Dim oStatistics = oMaybeRtp.Children.Find(Function(c) c.Name = "Statistics")
+                        If oStatistics IsNot Nothing Then
+                            Dim oPs = oStatistics.Children.Find(Function(c) c.Name = "rtp/ps")
+                            Dim oPr = oStatistics.Children.Find(Function(c) c.Name = "rtp/pr")
+                            hLog.LogDebug("Call Statistics rtp/ps=" & If(oPs IsNot Nothing, oPs.Value, "") & _
+                                          " rtp/pr=" & If(oPr IsNot Nothing, oPr.Value, ""))
+                        End If
                         message = oDeleteConnection
                     End If
                 End If
