@@ -83,6 +83,7 @@ End Sub
            ' Each pass acts on the current state only. A failed step is logged and tried again on
            ' the next pass, and if the tunnels fall back to an earlier state, they are rebuilt
            ' from that state.
+           Try
            While True
                eStatus = oMiSslTunnel.QueryStatus()
                Select Case eStatus
@@ -149,8 +150,10 @@ End Sub
                End If
                Thread.Sleep(1000)
            End While ' While True - wait here for an exit request.
-           ' The tunnel is closed only on a requested exit. An exception skips this line.
+           Finally
+           ' The tunnel is closed on a requested exit and also when an exception leaves the loop.
            oMiSslTunnel.Close()
+           End Try
        Catch ex As Exception
            hLog.LogNormal("MiSslTunnelWorkerClass.ThreadFunc Caught exception: " + ex.Message + vbCrLf + ex.StackTrace + vbCrLf)
        End Try
