@@ -132,8 +132,8 @@ Public Class MitaiDllWrapper
     End Function
 
     ''' <summary>
-    ''' Needs the pointer from the library to be non-zero and to have at least 30 readable bytes,
-    ''' because exactly 30 are read whatever the actual length.
+    ''' Needs the pointer from the library to be non-zero and to have readable bytes up to the
+    ''' first NUL, because up to 30 are read and reading stops at that terminator.
     ''' </summary>
     Public Function _GetDeviceNumber(pEvent As IntPtr) As String
         Dim ptr As IntPtr = _SX_GetDeviceNumber(pEvent)
@@ -142,43 +142,49 @@ Public Class MitaiDllWrapper
         ' Each byte becomes the character with the same code point, so bytes above 127 are not
         ' decoded as UTF-8 or any code page.
         For i As Integer = 0 To 29 ''max length of a buffer (phone number) is 30 BCDs (Binary-Coded Decimals)
-            resultString.Append(ChrW(Marshal.ReadByte(ptr, i)))
+            Dim b As Byte = Marshal.ReadByte(ptr, i)
+            If b = 0 Then Exit For
+            resultString.Append(ChrW(b))
         Next
-        ' Every NUL is removed, not only a terminator, so bytes after the first NUL are still
-        ' kept. For example "2","0","1",0,0,... gives "201".
+        ' Reading stops at the first NUL, so bytes after the terminator are not kept. For
+        ' example "2","0","1",0,0,... gives "201".
         Return resultString.ToString().Replace(vbNullChar, String.Empty)
     End Function
 
     ''' <summary>
-    ''' Reads the same fixed 30-byte window as the number getters, so any name longer than 30 bytes
-    ''' comes back cut to 30.
+    ''' Reads the same 30-byte window as the number getters, up to the first NUL, so any name longer
+    ''' than 30 bytes comes back cut to 30.
     ''' </summary>
     Public Function _GetDeviceName(pEvent As IntPtr) As String
         Dim ptr As IntPtr = _SX_GetDeviceName(pEvent)
         Dim resultString As New StringBuilder()
 
         For i As Integer = 0 To 29 ''max length of a buffer (phone number) is 30 BCDs (Binary-Coded Decimals)
-            resultString.Append(ChrW(Marshal.ReadByte(ptr, i)))
+            Dim b As Byte = Marshal.ReadByte(ptr, i)
+            If b = 0 Then Exit For
+            resultString.Append(ChrW(b))
         Next
         Return resultString.ToString().Replace(vbNullChar, String.Empty)
     End Function
 
     ''' <summary>
-    ''' Same 30-byte read and NUL stripping as _GetDeviceNumber, applied to the other party in the
-    ''' event.
+    ''' Same 30-byte read, up to the first NUL, as _GetDeviceNumber, applied to the other party in
+    ''' the event.
     ''' </summary>
     Public Function _GetOtherDeviceNumber(pEvent As IntPtr) As String
         Dim ptr As IntPtr = _SX_GetOtherDeviceNumber(pEvent)
         Dim resultString As New StringBuilder()
 
         For i As Integer = 0 To 29 ''max length of a buffer (phone number) is 30 BCDs (Binary-Coded Decimals)
-            resultString.Append(ChrW(Marshal.ReadByte(ptr, i)))
+            Dim b As Byte = Marshal.ReadByte(ptr, i)
+            If b = 0 Then Exit For
+            resultString.Append(ChrW(b))
         Next
         Return resultString.ToString().Replace(vbNullChar, String.Empty)
     End Function
 
     ''' <summary>
-    ''' Same 30-byte read and NUL stripping as _GetDeviceName, applied to the other party in the
+    ''' Same 30-byte read, up to the first NUL, as _GetDeviceName, applied to the other party in the
     ''' event.
     ''' </summary>
     Public Function _GetOtherDeviceName(pEvent As IntPtr) As String
@@ -186,7 +192,9 @@ Public Class MitaiDllWrapper
         Dim resultString As New StringBuilder()
 
         For i As Integer = 0 To 29 ''max length of a buffer (phone number) is 30 BCDs (Binary-Coded Decimals)
-            resultString.Append(ChrW(Marshal.ReadByte(ptr, i)))
+            Dim b As Byte = Marshal.ReadByte(ptr, i)
+            If b = 0 Then Exit For
+            resultString.Append(ChrW(b))
         Next
         Return resultString.ToString().Replace(vbNullChar, String.Empty)
     End Function
