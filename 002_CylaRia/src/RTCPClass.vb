@@ -26,7 +26,7 @@ Public Class RTCPSourceDescription
                     If Me.Text.Length = 0 Then
                         Return Me.Type.ToString & "="
                     Else
-                        Return Me.Type.ToString & "=" & Chr(34) & Me.Text
+                        Return Me.Type.ToString & "=" & Chr(34) & Me.Text & Chr(34)
                     End If
 
                 Catch ex As Exception
@@ -118,7 +118,11 @@ Public Class RTCPSourceDescription
                 iCommonLength += 4
                 While iCommonLength < oBody.Length
                     Dim iItemType As Integer = oBody(iCommonLength + 0)
-                    If iItemType = 0 Then Exit While '  End of SDES items, as CertifiedSTUN can provide trash in the cell.
+                    If iItemType = 0 Then '  End of SDES items, as CertifiedSTUN can provide trash in the cell.
+                        ' Skip the null item and pad to the next 32-bit boundary.
+                        iCommonLength = ((iCommonLength + 4) \ 4) * 4
+                        Exit While
+                    End If
                     ' Both throws in this loop land in the Catch below, so one corrupted item
                     ' rejects the whole source description.
                     If iCommonLength + 1 >= oBody.Length Then Throw New ArgumentException("CORRUPTED PACKET")

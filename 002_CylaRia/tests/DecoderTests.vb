@@ -126,6 +126,11 @@ Partial Public Class DecoderTests
         Assert.Equal(3, oMessage.Elements.Length)
         Assert.Equal(50UI, CType(oMessage.Elements(0), RTCPSenderReport).PacketCount)
         Assert.Equal("GO", CType(oMessage.Elements(2), RTCPGoodbyeClass).Text)
+        ' Two chunks, each ended by a null item and padding to the next 32-bit word.
+        Dim bTwoChunks = Bytes(&H82, 202, 0, 5, 0, 0, 0, 9, 1, 2, 65, 66, 0, 0, 0, 0, 0, 0, 0, 7, 1, 1, 67, 0)
+        Dim oSecondChunk = CType(CType(RTCPModule.RTCPDecode(Udp("10.0.4.1", 5005, "10.0.4.2", 5005, bTwoChunks)), RTCPMessageClass).Elements(0), RTCPSourceDescription).Chunks(1)
+        Assert.Equal(7UI, oSecondChunk.SSRC)
+        Assert.Equal("CNAME=""C""", oSecondChunk.ToString)
         Assert.Null(RTCPModule.RTCPDecode(Udp("10.0.4.1", 5005, "10.0.4.2", 5005, Bytes(&H40, 203, 0, 2, 0, 0, 0, 9, 2, 71, 79, 0))))
         Assert.Null(RTCPModule.RTCPDecode(Udp("10.0.4.1", 5005, "10.0.4.2", 5005, Bytes(&H81, 203, 0, 9, 0, 0, 0, 9))))
     End Sub
