@@ -68,7 +68,7 @@ Public Module RecordingUtilitiesModule
 
             'get position of end of value
             If sEnd.Length = 0 Then
-                intEndPosition = sInput.Length - 1
+                intEndPosition = sInput.Length
             Else
                 intEndPosition = sInput.IndexOf(sEnd, intBeginPosition)
             End If
@@ -276,8 +276,10 @@ Public Module RecordingUtilitiesModule
             Next
 
             'We didn't find the end of the string, so just return
-            'to the end of the byte array
-            Return BinaryData
+            'the maximum length of bytes
+            Dim bReturnAll(MaxLength - 1) As Byte
+            Array.ConstrainedCopy(BinaryData, StartPos, bReturnAll, 0, MaxLength)
+            Return bReturnAll
 
         Catch ex As Exception
             Main.hLog.LogNormal("GetNullTerminatedBytes: returning empty byte array. Error getting null terminated bytes. " & ex.Message & ". " & ex.StackTrace & ".")
