@@ -703,7 +703,7 @@ Public Class SIPRECListner
                     Else
                         sReplySDP = sReplySDP & "m" & "=" & "audio" & " " & nNextAvailableLocalRTPPortA.ToString & StringTable.CachedString286()
                     End If
-                ElseIf oSipINVITEMessage.SipSessionDescription.Attributes.FirstItem(StringTable.CachedString284()) Is Nothing Then
+                ElseIf oSipINVITEMessage.SipSessionDescription Is Nothing OrElse oSipINVITEMessage.SipSessionDescription.Attributes.FirstItem(StringTable.CachedString284()) Is Nothing Then
                     sReplySDP = sReplySDP & "m" & "=" & "audio" & " " & nNextAvailableLocalRTPPortA.ToString & StringTable.CachedString287()
                 Else
                     sReplySDP = sReplySDP & "m" & "=" & "audio" & " " & nNextAvailableLocalRTPPortA.ToString & StringTable.CachedString288()
@@ -804,7 +804,7 @@ Public Class SIPRECListner
                 Else
                     sReplySDP2 = sReplySDP2 & "m" & "=" & "audio" & " " & nNextAvailableLocalRTPPortC.ToString & StringTable.CachedString286()
                 End If
-            ElseIf oSipINVITEMessage.SipSessionDescription.Attributes.FirstItem(StringTable.CachedString284()) Is Nothing Then
+            ElseIf oSipINVITEMessage.SipSessionDescription Is Nothing OrElse oSipINVITEMessage.SipSessionDescription.Attributes.FirstItem(StringTable.CachedString284()) Is Nothing Then
                 sReplySDP2 = sReplySDP2 & "m" & "=" & "audio" & " " & nNextAvailableLocalRTPPortC.ToString & StringTable.CachedString287()
             Else
                 sReplySDP2 = sReplySDP2 & "m" & "=" & "audio" & " " & nNextAvailableLocalRTPPortC.ToString & StringTable.CachedString288()

@@ -237,6 +237,10 @@ Public Class SIPRECTests
             Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("BYE", "udp-1", 2, "", "")))
             Dim oRecord As XmlDocument = Record(oCall)
             Assert.Equal(25 * 160, CaptureTests.Audio(oRecord, "destination").Length)
+            ' An INVITE and a re-INVITE without a session description are answered as well.
+            Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("INVITE", "udp-2", 1, "", "")))
+            Assert.NotNull(CallAfterAnswer("udp-2", True))
+            Assert.StartsWith("SIP/2.0 200 OK" & vbCrLf, Exchange(oClient, Request("INVITE", "udp-2", 2, "", "")))
         End Using
     End Sub
 
