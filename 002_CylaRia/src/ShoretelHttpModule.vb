@@ -39,12 +39,12 @@ Module ShoretelHttpModule
                 Dim ExistingInfo As CachedFragment = m_PartialMessageTracker.[Get](ConnectionID)
 
                 For i As Integer = 0 To iPayloadDataLength - 1
-                    If Packet.PayloadData(i) <= 31 AndAlso Packet.PayloadData(i) = &H7F AndAlso Packet.PayloadData(i) <> &HD AndAlso Packet.PayloadData(i) <> &HA Then
+                    If (Packet.PayloadData(i) <= 31 OrElse Packet.PayloadData(i) = &H7F) AndAlso Packet.PayloadData(i) <> &HD AndAlso Packet.PayloadData(i) <> &HA Then
                         Return Nothing
                     End If
-                    ExistingInfo.Content &= Chr(Packet.PayloadData(i))
+                    ExistingInfo.Content &= ChrW(Packet.PayloadData(i))
                 Next
-                ' Each byte adds one character through Chr, so this length test counts bytes. The
+                ' Each byte adds one character through ChrW, so this length test counts bytes. The
                 ' body is complete once the stored text reaches the expected length.
                 If ExistingInfo.ExpectedLength > ExistingInfo.Content.Length Then
                     Return Nothing
@@ -61,10 +61,10 @@ Module ShoretelHttpModule
                 ' The first line is read one byte at a time until the text ends with the
                 ' terminator. Exit For leaves i on the byte that ended it.
                 For i = 0 To iPayloadDataLength - 1
-                    If Packet.PayloadData(i) <= 31 AndAlso Packet.PayloadData(i) = &H7F AndAlso Packet.PayloadData(i) <> &HD AndAlso Packet.PayloadData(i) <> &HA Then
+                    If (Packet.PayloadData(i) <= 31 OrElse Packet.PayloadData(i) = &H7F) AndAlso Packet.PayloadData(i) <> &HD AndAlso Packet.PayloadData(i) <> &HA Then
                         Return Nothing
                     End If
-                    ProtocolString &= Chr(Packet.PayloadData(i))
+                    ProtocolString &= ChrW(Packet.PayloadData(i))
                     If ProtocolString.EndsWith(StringTable.CachedString96()) Then
                         bValid = True
                         Exit For
@@ -78,13 +78,14 @@ Module ShoretelHttpModule
                             ' This loop starts at i, so DataString begins with the byte that ended
                             ' the first line and then holds the rest of the payload.
                             For i = i To iPayloadDataLength - 1
-                                If Packet.PayloadData(i) <= 31 AndAlso Packet.PayloadData(i) = &H7F AndAlso Packet.PayloadData(i) <> &HD AndAlso Packet.PayloadData(i) <> &HA Then
+                                If (Packet.PayloadData(i) <= 31 OrElse Packet.PayloadData(i) = &H7F) AndAlso Packet.PayloadData(i) <> &HD AndAlso Packet.PayloadData(i) <> &HA Then
                                     Return Nothing
                                 End If
-                                DataString &= Chr(Packet.PayloadData(i))
+                                DataString &= ChrW(Packet.PayloadData(i))
                             Next
                             Dim ContentLengthIndex As Integer = DataString.IndexOf(StringTable.CachedString228())
-                            Dim DataIndex As Integer = DataString.IndexOf(StringTable.LazyString1566()) + 4
+                            Dim DataIndex As Integer = DataString.IndexOf(StringTable.LazyString1566())
+                            If DataIndex >= 0 Then DataIndex += 4
                             If ContentLengthIndex > 0 Then
                                 Dim EndOfStringIndex As Integer = DataString.IndexOf(StringTable.CachedString96(), ContentLengthIndex)
                                 If EndOfStringIndex > 0 Then
@@ -100,7 +101,7 @@ Module ShoretelHttpModule
                                         ' For example, with DataIndex 120, a length of 500 and a
                                         ' DataString of 400, the 280 stored characters wait for
                                         ' 220 more.
-                                        If DataIndex + PayloadDataLength > DataString.Length Then
+                                        If DataIndex > 0 AndAlso DataIndex + PayloadDataLength > DataString.Length Then
                                             m_PartialMessageTracker.Store(ConnectionID, DataString.Substring(DataIndex), PayloadDataLength)
                                             Return Nothing
                                         End If
@@ -116,7 +117,8 @@ Module ShoretelHttpModule
             End If
 
             If Message.Length > 0 Then
-                Dim Messages As List(Of EventMessage) = Nothing
+                Message = Global.System.Text.Encoding.UTF8.GetString(Global.System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Message))
+                Dim Messages As List(Of EventMessage) = New List(Of EventMessage)
                 ' The first character decides between a JSON array of events and a single event
                 ' object.
                 If Message.StartsWith(StringTable.CachedString182()) Then
@@ -189,7 +191,7 @@ Module ShoretelHttpModule
 
         Private Sub CheckForPartialMessageTimeout()
             ' ToList copies the values, so entries can be removed while looping. Expiry runs only
-            ' inside Store and Get.
+            ' inside Store, Contains and Get.
             For Each msgInfo As CachedFragment In PartialMessages.Values.ToList()
                 ' An entry that has not completed within one minute is discarded, which stops a
                 ' lost packet from holding a connection's slot forever.
@@ -209,6 +211,7 @@ Module ShoretelHttpModule
         End Sub
 
         Public Function Contains(ByVal IPAddressPort As String) As Boolean
+            CheckForPartialMessageTimeout()
             Return PartialMessages.ContainsKey(IPAddressPort)
         End Function
 
