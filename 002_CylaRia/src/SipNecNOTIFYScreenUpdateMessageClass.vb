@@ -82,7 +82,7 @@ Public Class SipNecNOTIFYScreenUpdateMessageClass
                 Return "No DisplayItems present."
             End If
 
-            sStringToReturn = vbCr + "DisplayItems:"
+            sStringToReturn += vbCr + "DisplayItems:"
             Dim i As Integer = 0
 
             For Each ItemToCheck As SipNecNOTIFYScreenUpdateItem In Me.DisplayItems
