@@ -109,11 +109,17 @@ Public Class TAPIListnerClass
             Catch ex As Exception
                 CylaRia.Main.hLog.LogNormal(StringTable.GetString1306())
             End Try
+            RemoveHandler TapiApp.TapiError, AddressOf Here_TapiApp_TapiError
+            RemoveHandler TapiApp.CallConnected, AddressOf Application_CallConnected
             AddHandler TapiApp.TapiError, AddressOf Here_TapiApp_TapiError
             AddHandler TapiApp.CallConnected, AddressOf Application_CallConnected
 
             If TapiApp.Lines Is Nothing OrElse TapiApp.Lines.Count = 0 Then
                 CylaRia.Main.hLog.LogNormal(StringTable.GetString1307())
+                Try
+                    TapiApp.[Shutdown]()
+                Catch
+                End Try
                 ' Leaving here keeps IsRunning False, so a later Stop returns at once without
                 ' calling Shutdown.
                 Return
