@@ -434,8 +434,8 @@ Public Class UploadMonitorClass
                         ' plain ping is sent with Nothing, including when no registrations object
                         ' exists.
                         If allReg IsNot Nothing AndAlso nrh <> PreviousRegistrationsHash Then
-                            PreviousRegistrationsHash = nrh
                             PelvoLioConnection.RecordingNodeUpdate(allReg)
+                            PreviousRegistrationsHash = nrh
                         Else
                             PelvoLioConnection.RecordingNodeUpdate(Nothing)
                         End If
