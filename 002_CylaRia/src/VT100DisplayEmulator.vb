@@ -595,7 +595,7 @@ Public Class VT100DisplayEmulator
                             ' Parameter bytes are stored raw, and each action decides whether to
                             ' read them as values or as ASCII digits. A byte outside these cases
                             ' ends the sequence in state 0 and is itself dropped.
-                            Case 0 To 48
+                            Case 0 To 57
                                 qPm.Enqueue(bCurrent)
                             ' The byte after ';' is read in state 3. Its parameters go to qPs,
                             ' which only H reads, as the column.
@@ -609,7 +609,7 @@ Public Class VT100DisplayEmulator
                         End Select
                     Case 3 'Got [#... looking for Pm...
                         Select Case bCurrent
-                            Case 0 To 48
+                            Case 0 To 57
                                 qPs.Enqueue(bCurrent)
                             Case &H40 To &H7E
                                 bPn = bCurrent

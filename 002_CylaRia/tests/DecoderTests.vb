@@ -142,6 +142,9 @@ Partial Public Class DecoderTests
         Assert.Equal("  Hi?!    ", oDisplay.ReadLine(1))
         oDisplay.WriteData(Bytes(&H1B, &H5B, 2, &H4A))
         Assert.Equal(New String(" "c, 10), oDisplay.ReadLine(1))
+        ' Row and column given as ASCII digits: ESC [ 0 1 ; 0 3 H.
+        oDisplay.WriteData(Bytes(&H1B, &H5B, &H30, &H31, &H3B, &H30, &H33, &H48, 89, 111))
+        Assert.Equal("   Yo     ", oDisplay.ReadLine(1))
     End Sub
 
 End Class
