@@ -118,7 +118,7 @@ Public Class XMLSocketReader
                     ' The receive timeout is the remainder of the overall wait, so one call
                     ' takes about tWaitTimeout in total. For example, with 5 s allowed and 1.2
                     ' s used, this receive gets 3800 ms.
-                    oClient.ReceiveTimeout = (tWaitTimeout - oStopWatch.Elapsed).TotalMilliseconds
+                    oClient.ReceiveTimeout = Math.Max(1, CInt(Math.Ceiling((tWaitTimeout - oStopWatch.Elapsed).TotalMilliseconds)))
                     Dim oBuff(4095) As Byte
                     Dim iBytesRead As Integer = 0
                     Try
