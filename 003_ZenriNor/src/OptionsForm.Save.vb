@@ -388,12 +388,14 @@ Partial Public Class OptionsForm
 				txtSIPEndpointIPAddressManual.Tag = sTemp
 			End If
 
+			txtSIPRECTLSCertificatePfxFilename.Text = txtSIPRECTLSCertificatePfxFilename.Text.Trim()
 			If (txtSIPRECTLSCertificatePfxFilename.Text <> txtSIPRECTLSCertificatePfxFilename.Tag) Then
 				oTray.SIPRECTLSCertificatePfxFilename = txtSIPRECTLSCertificatePfxFilename.Text.Trim()
 				txtSIPRECTLSCertificatePfxFilename.Tag = txtSIPRECTLSCertificatePfxFilename.Text.Trim()
 				bRestartPQCapture = True
 			End If
 
+			txtSIPRECTLSCertificatePfxPassword.Text = txtSIPRECTLSCertificatePfxPassword.Text.Trim()
 			If (txtSIPRECTLSCertificatePfxPassword.Text <> txtSIPRECTLSCertificatePfxPassword.Tag) Then
 				oTray.SIPRECTLSCertificatePfxPassword = txtSIPRECTLSCertificatePfxPassword.Text.Trim()
 				txtSIPRECTLSCertificatePfxPassword.Tag = txtSIPRECTLSCertificatePfxPassword.Text.Trim()
