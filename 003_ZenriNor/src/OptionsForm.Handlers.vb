@@ -212,14 +212,18 @@ Partial Public Class OptionsForm
         If Me.TabControl1.SelectedIndex = e.Index Then
             br = New SolidBrush(tp.BackColor)
             g.FillRectangle(br, e.Bounds)
+            br.Dispose()
             br = New SolidBrush(tp.ForeColor)
             g.DrawString(strTitle, Me.TabControl1.Font, br, rect, sf)
         Else
             br = New SolidBrush(Color.WhiteSmoke)
             g.FillRectangle(br, e.Bounds)
+            br.Dispose()
             br = New SolidBrush(Color.Black)
             g.DrawString(strTitle, Me.TabControl1.Font, br, rect, sf)
         End If
+        br.Dispose()
+        sf.Dispose()
 
     End Sub
 
@@ -239,6 +243,8 @@ Partial Public Class OptionsForm
         objGraphics.DrawLine(myPen, 54, 209, 424 - 1, 209)
 
         objGraphics.DrawLine(myPen, 80, 289, 424 - 1, 289)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -247,6 +253,8 @@ Partial Public Class OptionsForm
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer
         objGraphics.DrawLine(myPen, 69, 22, 424 - 1, 22)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -255,6 +263,8 @@ Partial Public Class OptionsForm
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer
         objGraphics.DrawLine(myPen, 59, 21, 424 - 1, 21)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -263,6 +273,8 @@ Partial Public Class OptionsForm
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer
         objGraphics.DrawLine(myPen, 69, 21, 424 - 1, 21)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
     Private Sub TabPageNetsapiens_Paint(sender As Object, e As PaintEventArgs) Handles TabPageNetsapiens.Paint
@@ -270,6 +282,8 @@ Partial Public Class OptionsForm
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer
         objGraphics.DrawLine(myPen, 69, 21, 424 - 1, 21)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -282,6 +296,8 @@ Partial Public Class OptionsForm
         objGraphics.DrawLine(myPen, 68, 168, 424 - 1, 168)
 
         objGraphics.DrawLine(myPen, 69, 275, 424 - 1, 275)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -292,6 +308,8 @@ Partial Public Class OptionsForm
         objGraphics.DrawLine(myPen, 74, 69, 424 - 1, 69)
 
         objGraphics.DrawLine(myPen, 83, 235, 424 - 1, 235)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -300,6 +318,8 @@ Partial Public Class OptionsForm
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer
         objGraphics.DrawLine(myPen, 104, 13, 424 - 1, 13)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -314,6 +334,8 @@ Partial Public Class OptionsForm
         objGraphics.DrawLine(myPen, 65, 243, 424 - 1, 243)
 
         objGraphics.DrawLine(myPen, 88, 319, 424 - 1, 319)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -678,6 +700,8 @@ Partial Public Class OptionsForm
         Dim myPen As Pen = New Pen(Color.DarkGray) 'Set up color of the line to draw
         myPen.Width = 1 'make it a silar size as the one provided on the designer
         objGraphics.DrawLine(myPen, 90, 13, 424 - 1, 13)
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
@@ -687,7 +711,8 @@ Partial Public Class OptionsForm
         myPen.Width = 1 'make it a silar size as the one provided on the designer
 
         objGraphics.DrawLine(myPen, 120, 13, 424 - 1, 13)
-
+        myPen.Dispose()
+        objGraphics.Dispose()
 
     End Sub
 
