@@ -28,7 +28,7 @@ Partial Public Class OptionsForm
                 End If
             End If
         ElseIf e.ColumnIndex = 1 Then  'delete
-            If lRemoteCaptureList.Count > 0 Then
+            If lRemoteCaptureList.Count > 0 AndAlso gridRemoteConnections.SelectedRows.Count > 0 Then
                 Dim r = lRemoteCaptureList(gridRemoteConnections.SelectedRows(0).Index)
                 lRemoteCaptureList.Remove(r)
                 gridRemoteConnections.ClearSelection()
