@@ -180,16 +180,17 @@ Public Class StartupForm
       End If
 
       ' Update the NotifyIcon text.
+      Dim mTrayText As String = String.Empty
       If mRemoteObject.RecordingDisabled = True Then
         EnableToolStripMenuItem.Visible = True
         DisableToolStripMenuItem.Visible = False
         ' IconFlashTimer_Tick looks for "recording disabled" in this text to pick the restricted
         ' icon, so rewording it breaks the icon.
-        NotifyIcon1.Text = "Recording Disabled" & vbCrLf
+        mTrayText = "Recording Disabled" & vbCrLf
       Else
         EnableToolStripMenuItem.Visible = False
         DisableToolStripMenuItem.Visible = True
-        NotifyIcon1.Text = String.Empty
+        mTrayText = String.Empty
       End If
       Dim mCallsCurrentlyRecording As Integer = 0
       mCallsCurrentlyRecording = mRemoteObject.CallsCurrentlyRecording
@@ -197,30 +198,33 @@ Public Class StartupForm
       ' even at 0.
       If mCallsCurrentlyRecording <> 0 Then
         If mCallsCurrentlyRecording = 1 Then
-          NotifyIcon1.Text &= mCallsCurrentlyRecording.ToString() & " call in progress" & vbCrLf
+          mTrayText &= mCallsCurrentlyRecording.ToString() & " call in progress" & vbCrLf
         Else
           ' Numbers are grouped with a comma (1234 shows as "1,234"), and 0 shows as "0".
-          NotifyIcon1.Text &= mCallsCurrentlyRecording.ToString("###,##0") & " calls in progress" & vbCrLf
+          mTrayText &= mCallsCurrentlyRecording.ToString("###,##0") & " calls in progress" & vbCrLf
         End If
       End If
       Dim mCallsToday As Integer = 0
       mCallsToday = mRemoteObject.CallsToday
       If mCallsToday = 1 Then
-        NotifyIcon1.Text &= mCallsToday.ToString() & " call today"
+        mTrayText &= mCallsToday.ToString() & " call today"
       Else
-        NotifyIcon1.Text &= mCallsToday.ToString("###,###,###,##0") & " calls today"
+        mTrayText &= mCallsToday.ToString("###,###,###,##0") & " calls today"
       End If
       Dim mUploadsPending As Integer = 0
       mUploadsPending = mRemoteObject.UploadsPending
       If mUploadsPending <> 0 Then
         If mUploadsPending = 1 Then
-          NotifyIcon1.Text &= vbCrLf & mUploadsPending.ToString() & " upload pending"
-          If mRemoteObject.UploadsIsPaused Then NotifyIcon1.Text &= " (paused)"
+          mTrayText &= vbCrLf & mUploadsPending.ToString() & " upload pending"
+          If mRemoteObject.UploadsIsPaused Then mTrayText &= " (paused)"
         Else
-          NotifyIcon1.Text &= vbCrLf & mUploadsPending.ToString("###,###,###,##0") & " uploads pending"
-          If mRemoteObject.UploadsIsPaused Then NotifyIcon1.Text &= " (paused)"
+          mTrayText &= vbCrLf & mUploadsPending.ToString("###,###,###,##0") & " uploads pending"
+          If mRemoteObject.UploadsIsPaused Then mTrayText &= " (paused)"
         End If
       End If
+      ' The tray text holds at most 63 characters.
+      If mTrayText.Length > 63 Then mTrayText = mTrayText.Substring(0, 63)
+      NotifyIcon1.Text = mTrayText
 
     Catch ex As System.Runtime.Remoting.RemotingException
       ' No connection to the service - no active connection.
