@@ -212,8 +212,8 @@ namespace MitelOIGEngine
 
                 try
                 {
-                    // The result of this lookup is replaced by the constructor call below; here it
-                    // only turns an access-denied mutex into an early false return.
+                    // The handle from this lookup is closed and replaced by the constructor call below;
+                    // here it only turns an access-denied mutex into an early false return.
                     mMutex = System.Threading.Mutex.OpenExisting(sMutex);
                 }
                 catch (WaitHandleCannotBeOpenedException)
@@ -247,6 +247,7 @@ namespace MitelOIGEngine
                     mutexSecurity.AddAccessRule(rule);
 
                     // With ACLs - This will CREATE a named global mutex and return it if it doesn't already exist //
+                    if (mMutex != null) mMutex.Close();
                     mMutex = new System.Threading.Mutex(false, sMutex, out IsNewMutex, mutexSecurity);
 
                     if (mMutex == null)
@@ -311,19 +312,19 @@ namespace MitelOIGEngine
                 {
                     throw new ArgumentNullException();
                 }
-                // LogException writes only under LOG_NORMAL; when that bit is clear ExceptionMsg
-                // stays empty, and an empty text goes to the event log.
+                ExceptionMsg = Message + Environment.NewLine + " Error : " + Exception.Message + Environment.NewLine;
+                string stackTrace = Exception.StackTrace ?? string.Empty;
+                // Starts the trace at the first " in " (the source location); with none found
+                // IndexOf gives -1, clamped to 0.
+                int inIndex = Math.Max(stackTrace.IndexOf(" in "), 0);
+                // Caps the trace at 300 characters; the length minus the start is never
+                // negative, so Substring stays in range.
+                ExceptionMsg = ExceptionMsg + " Error : " + stackTrace.Substring(inIndex, Math.Min(300, stackTrace.Length - inIndex));
+
+                // LogException writes to the file only under LOG_NORMAL; the event log gets the
+                // text whatever the level.
                 if ((mLoggingLevels & LOGFILE_LEVEL_TYPE.LOG_NORMAL) == LOGFILE_LEVEL_TYPE.LOG_NORMAL)
                 {
-                    ExceptionMsg = Message + Environment.NewLine + " Error : " + Exception.Message + Environment.NewLine;
-                    string stackTrace = Exception.StackTrace ?? string.Empty;
-                    // Starts the trace at the first " in " (the source location); with none found
-                    // IndexOf gives -1, clamped to 0.
-                    int inIndex = Math.Max(stackTrace.IndexOf(" in "), 0);
-                    // Caps the trace at 300 characters; the length minus the start is never
-                    // negative, so Substring stays in range.
-                    ExceptionMsg = ExceptionMsg + " Error : " + stackTrace.Substring(inIndex, Math.Min(300, stackTrace.Length - inIndex));
-
                     WriteLogLine(ExceptionMsg);
                 }
 
