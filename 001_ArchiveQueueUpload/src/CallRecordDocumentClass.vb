@@ -264,7 +264,7 @@ Public NotInheritable Class CallRecordDocumentClass
                 sData &= ">" & vbCrLf
 
                 '      <keypresses>
-                If Me.Caller.Keypresses.Count > Nothing Then
+                If Me.Caller.Keypresses.Count > 0 Then
 
                     sData &= "      <keypresses>" & vbCrLf
 
@@ -298,7 +298,7 @@ Public NotInheritable Class CallRecordDocumentClass
                Me.Destination.MediaEndpoint.Length > 0 OrElse
                Me.Destination.Codec.Length > 0 OrElse
                Me.Destination.Keypresses.Count > 0 OrElse
-               Me.Destination.AudioFilenames.Count > Nothing Then
+               Me.Destination.AudioFilenames.Count > 0 Then
 
                 sData &= "   <destination"
                 If Me.Destination.Name.Length > 0 Then
