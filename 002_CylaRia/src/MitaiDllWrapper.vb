@@ -148,7 +148,7 @@ Public Class MitaiDllWrapper
         Next
         ' Reading stops at the first NUL, so bytes after the terminator are not kept. For
         ' example "2","0","1",0,0,... gives "201".
-        Return resultString.ToString().Replace(vbNullChar, String.Empty)
+        Return resultString.ToString()
     End Function
 
     ''' <summary>
@@ -164,7 +164,7 @@ Public Class MitaiDllWrapper
             If b = 0 Then Exit For
             resultString.Append(ChrW(b))
         Next
-        Return resultString.ToString().Replace(vbNullChar, String.Empty)
+        Return resultString.ToString()
     End Function
 
     ''' <summary>
@@ -180,7 +180,7 @@ Public Class MitaiDllWrapper
             If b = 0 Then Exit For
             resultString.Append(ChrW(b))
         Next
-        Return resultString.ToString().Replace(vbNullChar, String.Empty)
+        Return resultString.ToString()
     End Function
 
     ''' <summary>
@@ -196,7 +196,7 @@ Public Class MitaiDllWrapper
             If b = 0 Then Exit For
             resultString.Append(ChrW(b))
         Next
-        Return resultString.ToString().Replace(vbNullChar, String.Empty)
+        Return resultString.ToString()
     End Function
 
     ''' <summary>
