@@ -180,7 +180,7 @@ Public Class StartupForm
       End If
 
       ' Update the NotifyIcon text.
-      Dim mTrayText As String = String.Empty
+      Dim mTrayText As String
       If mRemoteObject.RecordingDisabled = True Then
         EnableToolStripMenuItem.Visible = True
         DisableToolStripMenuItem.Visible = False
