@@ -37,11 +37,12 @@ Public Module Main
 
     ''' <summary>
     ''' TLS policy of every HTTPS request of the process: SendHttpWebRequest sets it process-wide, so it
-    ''' also answers for the Mitel OIG's requests and, like OIGController's own callback that it replaces,
-    ''' accepts every certificate (an OIG commonly has its own, untrusted one).
+    ''' also answers for the Mitel OIG's requests, and hands on to OIGController's own callback that it
+    ''' replaces: the usual check, except that an OIG's own (commonly untrusted) certificate is taken for
+    ''' that OIG's address.
     ''' </summary>
     Public Function ValidateCertificate(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
-        Return True
+        Return MitelOIGEngine.OIGController.ValidateRemoteCertificate(sender, certificate, chain, sslPolicyErrors)
     End Function
 
     ''' <summary>

@@ -76,7 +76,8 @@ Public Class MiSRCWorkerTests
 
     ''' <summary>
     ''' A request of the service (SendHttpWebRequest) sets the process's certificate check again; the
-    ''' OIG's untrusted certificate must still pass it, so a later OIG call event still reaches the worker.
+    ''' OIG's untrusted certificate must still pass it, so a later OIG call event still reaches the worker,
+    ''' while another server's untrusted certificate is refused.
     ''' </summary>
     <Fact>
     Public Sub OigEventsStillArriveAfterARequestOfTheService()
@@ -85,7 +86,10 @@ Public Class MiSRCWorkerTests
         Using oOig As New OigServer()
             UseOig(oOig)
             RunWorker({}, Sub(oWorker, oPeer)
-                              Assert.Throws(Of Net.WebException)(Function() SendHttpWebRequestText("GET", "http://127.0.0.1:" & TestSupport.FreePort() & "/"))
+                              Using oOther As New OigServer()
+                                  Dim oRefused = Assert.Throws(Of Net.WebException)(Function() SendHttpWebRequestText("GET", "https://127.0.0.1:" & oOther.Port & "/"))
+                                  Assert.Equal(Net.WebExceptionStatus.TrustFailure, oRefused.Status)
+                              End Using
                               oOig.Call("2001", "2002")
                               Assert.True(TestSupport.WaitFor(Function() oCalls.GetCallByID("OIG:2001") IsNot Nothing, 8))
                           End Sub)

@@ -27,9 +27,13 @@ namespace MitelOIGEngine
         private string icpAddress;
         private string oigAddress;
         private string eventAddress;
-        private static bool ValidateRemoteCertificate(object sender, X509Certificate certificate, X509Chain chain, SslPolicyErrors policyErrors)
+        // The addresses of the OIGs and event handlers of the controllers built in this process.
+        private static readonly ConcurrentDictionary<string, bool> ownAuthorities = new ConcurrentDictionary<string, bool>();
+        // An OIG and our own event handler commonly have their own, untrusted certificates, so those are
+        // taken for their own addresses alone; every other HTTPS connection of the process is checked as usual.
+        public static bool ValidateRemoteCertificate(object sender, X509Certificate certificate, X509Chain chain, SslPolicyErrors policyErrors)
         {
-            return true;
+            return policyErrors == SslPolicyErrors.None || (sender is HttpWebRequest request && ownAuthorities.ContainsKey(request.RequestUri.Authority));
         }
         public ConcurrentBag<string> deviceList;
         private string ApplicationName;
@@ -68,6 +72,8 @@ namespace MitelOIGEngine
                 LocalPassword = _localPassword;
                 Version = _version;
                 IsAdvancedHandler = isAdvancedHandler;
+                ownAuthorities[new Uri("https://" + oigAddress).Authority] = true;
+                if (!string.IsNullOrEmpty(eventAddress)) ownAuthorities[new Uri(eventAddress).Authority] = true;
                 ServicePointManager.ServerCertificateValidationCallback = (RemoteCertificateValidationCallback)Delegate.Combine(ServicePointManager.ServerCertificateValidationCallback, new RemoteCertificateValidationCallback(OIGController.ValidateRemoteCertificate));
                 ProcessEventMethod = processEventMethod;
                 sessionServer = new SessionService.SessionService();

@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Net;
 using MitelOIG;
 using Xunit;
 
@@ -26,6 +27,14 @@ namespace MitelOIGEngine.Tests
             oig.Call("4003", "4004");
             Assert.Equal(3, Oig.From("4003", 3).Length);
             Assert.Equal(3, Oig.From("4001", 3).Length);
+
+            // The OIG's untrusted certificate is taken for its own address only: another HTTPS server
+            // of the process with such a certificate is refused.
+            using (var other = new OigServer())
+            {
+                var refused = Assert.Throws<WebException>(() => WebRequest.Create("https://127.0.0.1:" + other.Port + "/").GetResponse());
+                Assert.Equal(WebExceptionStatus.TrustFailure, refused.Status);
+            }
         }
 
         [Fact]
