@@ -89,18 +89,16 @@ Module ExternalAudioUtils
                     ' ffmpeg will convert 11k Alaw files to 11K 16 bit wav files.  It does not seem to be possible to store the correct
                     ' values using ffmpeg, so the values end up being without the correct dynamic range.  Solution seems to be to use
                     ' SoX to convert to 8k.
+                    ' The tool writes the intermediate file, which SoX then converts to the
+                    ' requested output.
                     sIntermediateFilename = Path.GetDirectoryName(OutputAudioFilename) & "\" & Path.GetFileNameWithoutExtension(OutputAudioFilename) & ".11k16bitlinearpcm.wav"
-
-                    ' From here on, OutputAudioFilename names the intermediate file. The existence
-                    ' check after the tool runs and the success log both refer to it.
-                    OutputAudioFilename = sIntermediateFilename
                     sOutputDirectory = Path.GetDirectoryName(OutputAudioFilename) & "\"
 
                     sFFMpegFileName = gApplicationPath & "\Audio Processors\ffmpeg\bin\ffmpeg.exe"
                     ' Placed before -i, -t limits how much of the input ffmpeg reads, here 30000
                     ' seconds. -f wav forces the WAV container, and -y lets ffmpeg overwrite an
                     ' existing file.
-                    sCommand = " -t 30000 -i " & InputAudioFilename & " -f wav -y " & OutputAudioFilename & ""
+                    sCommand = " -t 30000 -i """ & InputAudioFilename & """ -f wav -y """ & sIntermediateFilename & """"
 
                     Try
                         ' Refreshes the ffmpeg executable's timestamps. Any failure, such as no
@@ -116,14 +114,12 @@ Module ExternalAudioUtils
 
                 Case ".gsm" ' *****************************  gsm
                     ' GSM files are 8k mu-law files
+                    ' As for wav, the tool writes the intermediate file, which SoX converts.
                     sIntermediateFilename = Path.GetDirectoryName(OutputAudioFilename) & "\" & Path.GetFileNameWithoutExtension(OutputAudioFilename) & ".8k8bitmulawpcm.wav"
-
-                    ' As for wav, the intermediate name replaces the output name from here on.
-                    OutputAudioFilename = sIntermediateFilename
                     sOutputDirectory = Path.GetDirectoryName(OutputAudioFilename) & "\"
 
                     sFFMpegFileName = gApplicationPath & "\Audio Processors\gsm\bin\gsm.exe"
-                    sCommand = " -d -5000 -r8000 " & InputAudioFilename & " " & OutputAudioFilename & " -t -8 "
+                    sCommand = " -d -5000 -r8000 """ & InputAudioFilename & """ """ & sIntermediateFilename & """ -t -8 "
 
                 Case ".g722" ' *****************************  g722
                     sFFMpegFileName = gApplicationPath & "\Audio Processors\g722\g722dec.exe"
@@ -142,13 +138,13 @@ Module ExternalAudioUtils
                     sFFMpegFileName = gApplicationPath & "\Audio Processors\TranscodeMSGSMANDMARGSM\gsm0610\TranscodeGSM0610.exe"
                     sCommand = """" & InputAudioFilename & """ """ & OutputAudioFilename & """ "
 
-                Case ".slin8K" ' *****************************  slin8K
+                Case ".slin8k" ' *****************************  slin8K
                     sFFMpegFileName = gApplicationPath & "\Audio Processors\ffmpeg\bin\ffmpeg.exe"
                     sCommand = " -f s16le -ar 8000 -ac 1  -i """ & InputAudioFilename & """ """ & OutputAudioFilename & """ "
 
-                Case ".slin12K" ' *****************************  slin12K
+                Case ".slin12k" ' *****************************  slin12K
                     sFFMpegFileName = gApplicationPath & "\Audio Processors\ffmpeg\bin\ffmpeg.exe"
-                    sCommand = " -f s16le -ar 8000 -ac 1  -i """ & InputAudioFilename & """ """ & OutputAudioFilename & """ "
+                    sCommand = " -f s16le -ar 12000 -ac 1  -i """ & InputAudioFilename & """ -ar 8000 """ & OutputAudioFilename & """ "
 
                 Case ".mulaw", ".ulaw" ' *****************************  mulaw
                     ConvertMulawAudioFileTo8K16BitLinearPCMWavOptimized(InputAudioFilename, OutputAudioFilename)
@@ -166,6 +162,9 @@ Module ExternalAudioUtils
             ' ********************************************************************************************************************************************************************
 
             ExecuteCommand(sFFMpegFileName, sCommand)
+            If (sIntermediateFilename.Length > 0) Then
+                ExecuteCommand(gApplicationPath & "\Audio Processors\SoX\sox.exe", """" & sIntermediateFilename & """ -r 8000 -c 1 -b 16 -e signed-integer """ & OutputAudioFilename & """ ")
+            End If
 
             ' If we didn't find the output file, Throw an exception
             If (File.Exists(OutputAudioFilename) = False) Then
@@ -497,7 +496,7 @@ Module ExternalAudioUtils
 
             Dim sCommand As String = String.Empty
             ' -G is SoX's guard option, which reduces level to avoid clipping.
-            sCommand = "-E """ & OutputFilename & """ """ & InputFilename & """ -G "
+            sCommand = """" & InputFilename & """ """ & OutputFilename & """ -G "
 
             ExecuteCommand(gApplicationPath & "\Audio Processors\SoX\sox.exe", sCommand)
 
@@ -667,7 +666,7 @@ Module ExternalAudioUtils
                 For Each sInputFile As String In InputFilenames
                     sCommand = sCommand & " -i """ & sInputFile & """ "
                 Next
-                sCommand = sCommand & " -i """ & OutputFilename & """ "
+                sCommand = sCommand & " -filter_complex concat=n=" & InputFilenames.Length & ":v=0:a=1 """ & OutputFilename & """ "
                 ExecuteCommand(gApplicationPath & "\Audio Processors\ffmpeg\bin\ffmpeg.exe", sCommand)
 
                 ' If we didn't find the output file, Throw an exception

@@ -102,7 +102,7 @@ Public MustInherit Class ApiTestBase
         Return oSamples
     End Function
 
-    Private Shared Function Wav(oSamples As Short()) As Byte()
+    Protected Shared Function Wav(oSamples As Short()) As Byte()
         Using oStream As New MemoryStream, oWriter As New BinaryWriter(oStream)
             oWriter.Write(Text.Encoding.ASCII.GetBytes("RIFF")) : oWriter.Write(36 + oSamples.Length * 2)
             oWriter.Write(Text.Encoding.ASCII.GetBytes("WAVEfmt ")) : oWriter.Write(16) : oWriter.Write(1S) : oWriter.Write(1S)
@@ -345,4 +345,33 @@ Public Class PostProcessTests
         Dim oSamples = Enumerable.Range(0, 4).Select(Function(i) BitConverter.ToInt16(bWav, bWav.Length - 8 + 2 * i))
         Assert.Equal(New Short() {8, -8, 32256, -32256}, oSamples.ToArray())
     End Sub
+
+    ''' <summary>
+    ''' The external tools' steps write the file they are asked for: a WAV input (ffmpeg, then SoX to
+    ''' 8 kHz), raw signed-linear input at 8 and 12 kHz, the join of several WAVs and the normalised copy.
+    ''' </summary>
+    <Fact>
+    Public Sub AudioStepsWriteTheRequestedFile()
+        Service.StartService()
+        Dim sIn As String = Path.Combine(LogFolder, "in")
+        File.WriteAllBytes(sIn & ".wav", Wav(New Short(15999) {}))
+        File.WriteAllBytes(sIn & ".slin8k", New Byte(15999) {})
+        File.WriteAllBytes(sIn & ".slin12k", New Byte(23999) {})
+        Dim lPieces As New List(Of String)
+        For Each sExtension In {".wav", ".slin8k", ".slin12k"}
+            lPieces.Add(Path.Combine(LogFolder, "out" & sExtension & ".wav"))
+            ConvertAudioFileTo8K16BitLinearPCMWav(sIn & sExtension, lPieces.Last())
+        Next
+        AppendWav(lPieces.ToArray(), Path.Combine(LogFolder, "joined.wav"))
+        NormaliseWav(Path.Combine(LogFolder, "joined.wav"), Path.Combine(LogFolder, "normalised.wav"))
+
+        Assert.Equal({2.0, 1.0, 1.0, 4.0, 4.0}, lPieces.Concat({"joined.wav", "normalised.wav"}).Select(Function(sFile) Seconds(Path.Combine(LogFolder, sFile))))
+    End Sub
+
+    ''' <summary>The length of an 8 kHz 16-bit mono WAV file.</summary>
+    Private Shared Function Seconds(sFile As String) As Double
+        Dim bWav As Byte() = File.ReadAllBytes(sFile)
+        Assert.Equal(16000, BitConverter.ToInt32(bWav, 28))
+        Return (bWav.Length - Text.Encoding.ASCII.GetString(bWav).IndexOf("data") - 8) / 16000
+    End Function
 End Class
