@@ -20,11 +20,10 @@ Public Class SIPRECManager
                     Main.hLog.LogNormal("SIPREC UDP Port was invalid [" & sPort & "]")
                     Continue For
                 End If
-                ' The listener is built outside the inner Try. A value outside 0-65535 makes
-                ' CUShort throw to the outer handler, which ends Start, so the remaining
-                ' ports, including the TLS and TCP lists, are not started.
-                Dim hListener As SIPRECListenerUDP = New SIPRECListenerUDP(CUShort(iPort))
+                ' A value outside 0-65535, or a port that cannot be opened, is logged and
+                ' skipped; the remaining ports are still started.
                 Try
+                    Dim hListener As SIPRECListenerUDP = New SIPRECListenerUDP(CUShort(iPort))
                     lListeners.Add(hListener)
                 Catch ex As Exception
                     Main.hLog.LogNormal("Could not start SIPREC UDP Listener on Port [" & iPort.ToString & "] - " & ex.Message)
@@ -38,8 +37,8 @@ Public Class SIPRECManager
                     Main.hLog.LogNormal("SIPREC TLS Port was invalid [" & sPort & "]")
                     Continue For
                 End If
-                Dim hListener As SIPRECListenerTCPViaTLS = New SIPRECListenerTCPViaTLS(CUShort(iPort))
                 Try
+                    Dim hListener As SIPRECListenerTCPViaTLS = New SIPRECListenerTCPViaTLS(CUShort(iPort))
                     lListeners.Add(hListener)
                 Catch ex As Exception
                     Main.hLog.LogNormal("Could not start SIPREC TLS Listener on Port [" & iPort.ToString & "] - " & ex.Message)
@@ -53,8 +52,8 @@ Public Class SIPRECManager
                     Main.hLog.LogNormal("SIPREC TCP Port was invalid [" & sPort & "]")
                     Continue For
                 End If
-                Dim hListener As SIPRECListenerTCP = New SIPRECListenerTCP(CUShort(iPort))
                 Try
+                    Dim hListener As SIPRECListenerTCP = New SIPRECListenerTCP(CUShort(iPort))
                     lListeners.Add(hListener)
                 Catch ex As Exception
                     Main.hLog.LogNormal("Could not start SIPREC TCP Listener on Port [" & iPort.ToString & "] - " & ex.Message)

@@ -97,7 +97,8 @@ Public Class SIPRECTests
 
     <Fact>
     Public Sub UdpOptionsAnsweredAndMalformedDropped()
-        Settings.SIPRECUDPPort = iPort.ToString
+        ' A port out of range is skipped, and the ports after it are still opened.
+        Settings.SIPRECUDPPort = "70000," & iPort.ToString
         Service.StartService()
         Using oClient As New UdpClient("127.0.0.1", iPort)
             oClient.Client.ReceiveTimeout = 5000
