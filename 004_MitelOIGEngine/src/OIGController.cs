@@ -229,12 +229,14 @@ namespace MitelOIGEngine
                         else
                         {
                             this.log.LogDebug("Authenticate returned failure error: " + resp.@return.errorDescription);
+                            throw new Exception("Authenticate returned failure error: " + resp.@return.errorDescription);
                         }
                     }
                 }
                 else
                 {
                     this.log.LogDebug("Login failed error: " + responselogin.@return.errorDesc);
+                    throw new Exception("Login failed error: " + responselogin.@return.errorDesc);
                 }
             }catch (Exception e)
             {
