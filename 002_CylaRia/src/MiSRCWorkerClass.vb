@@ -123,10 +123,13 @@ Public Class MiSRCWorkerClass
                 Exit Sub
             End If
 
-            ' An event that names neither device cannot be matched to a party and is ignored.
+            ' An event that names neither device cannot be matched to a party and is ignored. A
+            ' side that is missing gets an empty device, as the controller gives for an absent one.
             If anEvent.ThisDevice Is Nothing AndAlso anEvent.OtherDevice Is Nothing Then
                 Exit Sub
             End If
+            If anEvent.ThisDevice Is Nothing Then anEvent.ThisDevice = New DeviceDetail
+            If anEvent.OtherDevice Is Nothing Then anEvent.OtherDevice = New DeviceDetail
 
             Dim oEthMonAdapter As EthernetMonitorAdapter = Nothing
             Dim aCallState As String = anEvent.CallState

@@ -96,6 +96,14 @@ Public Class MiSRCWorkerTests
         End Using
     End Sub
 
+    ''' <summary>An OIG call event that names only the handset's own device still makes its call.</summary>
+    <Fact>
+    Public Sub OigEventNamingOneDeviceStillMakesTheCall()
+        Dim oCalls = NewAdapter().oPacketProcessor.oCalls
+        MiSRCWorkerClass.MitelDelegateMethod(New MitelOIGEngine.CallEvent With {.CallState = "IDLE", .ActionFromNumber = "2001", .ThisDevice = New MitelOIGEngine.DeviceDetail With {.Number = "2001"}})
+        Assert.Equal("2001", oCalls.GetCallByID("OIG:2001").Caller.Phonenumber)
+    End Sub
+
     ''' <summary>The worker waits for an entitled handset after the SRC session; Stop still returns.</summary>
     <Fact>
     Public Sub StopReturnsWhileNoHandsetIsEntitled()
