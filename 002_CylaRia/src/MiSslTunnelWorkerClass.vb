@@ -89,6 +89,10 @@ End Sub
                Select Case eStatus
                    Case MiSslTunnelDllWrapper.MiSslTunnelStatus_t.UNINITIALIZED
                        hLog.LogNormal("[MiSslTunnelWorkerClass.ThreadFunc ] MiSSL InstStatusReturn state is UNINITIALIZED!? How'd that happen?" + vbCrLf)
+                   Case MiSslTunnelDllWrapper.MiSslTunnelStatus_t.CA_NOT_CREATED
+                       ' No call of the wrapper creates the CA, so this state is logged and
+                       ' queried again on the next pass.
+                       hLog.LogNormal("[MiSslTunnelWorkerClass.ThreadFunc ] MiSSL InstStatusReturn state is CA_NOT_CREATED" + vbCrLf)
                    Case MiSslTunnelDllWrapper.MiSslTunnelStatus_t.CERT_REQUEST_NOT_CREATED
                        hLog.LogNormal("[MiSslTunnelWorkerClass.ThreadFunc ] MiSSL InstStatusReturn state is CERT_REQUEST_NOT_CREATED" + vbCrLf)
                        Try
