@@ -421,7 +421,9 @@ Public Class FirewallMonitorClass
                         Return displayName
                     End If
                 Else
-                    Dim isEnabled As Boolean = CType(managementObject("enabled"), Boolean)
+                    ' SecurityCenter2 gives the state in productState, whose bit 12 (&H1000) is set
+                    ' while the product is on.
+                    Dim isEnabled As Boolean = (CInt(managementObject("productState")) And &H1000) <> 0
                     If isEnabled Then
                         Return displayName
                     End If
