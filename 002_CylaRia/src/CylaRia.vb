@@ -383,8 +383,8 @@ Public Class WMIMonitorClass
     End Sub
 
     ''' <summary>
-    ''' Builds a ServiceName to GUID map from root\CIMV2, then joins it to the adapter details from
-    ''' root\StandardCimv2 by ServiceName. A repeated ServiceName makes Dictionary.Add throw, and
+    ''' Builds a ServiceName to GUID map from root\CIMV2, then joins it to the adapter details, also
+    ''' from root\CIMV2, by ServiceName. A repeated ServiceName makes Dictionary.Add throw, and
     ''' the shared list then keeps its previous contents.
     ''' </summary>
     Private Sub PopulateAllMonitoredProperties()
@@ -393,7 +393,7 @@ Public Class WMIMonitorClass
         Dim xManagementObject As System.Management.ManagementObject
 
         Dim newCollection As New List(Of NetworkAdapter)
-        Dim newGuidCollection As New Dictionary(Of Integer, Guid)
+        Dim newGuidCollection As New Dictionary(Of String, Guid)
         Dim startTime As DateTime = DateTime.UtcNow
 
         Try
@@ -402,26 +402,26 @@ Public Class WMIMonitorClass
 
             For Each xManagementObject In xManagementObjectSearcher.Get
 
-                newGuidCollection.Add(CInt(xManagementObject.Properties("ServiceName").Value), New Guid(CStr(xManagementObject.Properties("GUID").Value)))
+                newGuidCollection.Add(If(CStr(xManagementObject.Properties("ServiceName").Value), String.Empty), New Guid(CStr(xManagementObject.Properties("GUID").Value)))
 
             Next
 
-            xManagementObjectSearcher = New System.Management.ManagementObjectSearcher("Select * From Win32_NetworkAdapter", "root\StandardCimv2")
+            xManagementObjectSearcher = New System.Management.ManagementObjectSearcher("Select * From Win32_NetworkAdapter", "root\CIMV2")
 
             For Each xAdapterObject As System.Management.ManagementObject In xManagementObjectSearcher.Get
 
-                Dim iServiceName As Int32 = 0
+                Dim sServiceName As String = String.Empty
                 Dim newAdapter As New NetworkAdapter
 
                 newAdapter.name = CStr(xAdapterObject.Properties("Name").Value)
                 newAdapter.hardware = CStr(xAdapterObject.Properties("Caption").Value)
                 newAdapter.macaddress = CStr(xAdapterObject.Properties("MACAddress").Value)
-                iServiceName = CInt(xAdapterObject.Properties("ServiceName").Value)
+                sServiceName = If(CStr(xAdapterObject.Properties("ServiceName").Value), String.Empty)
                 newAdapter.caption = CStr(xAdapterObject.Properties("DeviceID").Value)
                 newAdapter.physicaladapter = CBool(xAdapterObject.Properties("PhysicalAdapter").Value)
 
-                ' AdapterType values above 13 are stored as Unknown (14).
-                Select Case CInt(xAdapterObject.Properties("AdapterType").Value)
+                ' AdapterTypeID values above 13 are stored as Unknown (14).
+                Select Case CInt(xAdapterObject.Properties("AdapterTypeID").Value)
                     Case 0 : newAdapter.adaptertype = eAdapterType.Ethernet
                     Case 1 : newAdapter.adaptertype = eAdapterType.TokenRing
                     Case 2 : newAdapter.adaptertype = eAdapterType.FiberDistributedData
@@ -440,7 +440,7 @@ Public Class WMIMonitorClass
                 End Select
 
                 ' Adapters with no matching ServiceName keep the default Guid from New Guid.
-                If newGuidCollection.ContainsKey(iServiceName) Then newAdapter.guid = newGuidCollection.Item(iServiceName)
+                If newGuidCollection.ContainsKey(sServiceName) Then newAdapter.guid = newGuidCollection.Item(sServiceName)
 
                 Dim linkstate As Int32 = CInt(xAdapterObject.Properties("NetConnectionStatus").Value)
                 Select Case linkstate
