@@ -592,9 +592,10 @@ Module ExternalAudioUtils
             End If
 
             Dim sCommand As String = String.Empty
-            sCommand = " """ & InputFilename & """ """ & OutputFilename & """ -c 1 silence 1 0.1 1% reverse silence 1 0.1 1% reverse "
+            ' SoX's silence effect, run forwards and then on the reversed audio, trims both ends.
+            sCommand = " """ & InputFilename & """ -c 1 """ & OutputFilename & """ silence 1 0.1 1% reverse silence 1 0.1 1% reverse "
 
-            ExecuteCommand(gApplicationPath & "\Audio Processors\ffmpeg\bin\ffmpeg.exe", sCommand)
+            ExecuteCommand(gApplicationPath & "\Audio Processors\SoX\sox.exe", sCommand)
 
             ' If we didn't find the output file, Throw an exception
             If (File.Exists(OutputFilename) = False) Then

@@ -348,13 +348,14 @@ Public Class PostProcessTests
 
     ''' <summary>
     ''' The external tools' steps write the file they are asked for: a WAV input (ffmpeg, then SoX to
-    ''' 8 kHz), raw signed-linear input at 8 and 12 kHz, the join of several WAVs and the normalised copy.
+    ''' 8 kHz), raw signed-linear input at 8 and 12 kHz, the join of several WAVs, the normalised copy
+    ''' and the copy without the silence at either end.
     ''' </summary>
     <Fact>
     Public Sub AudioStepsWriteTheRequestedFile()
         Service.StartService()
         Dim sIn As String = Path.Combine(LogFolder, "in")
-        File.WriteAllBytes(sIn & ".wav", Wav(New Short(15999) {}))
+        File.WriteAllBytes(sIn & ".wav", Wav(Enumerable.Range(0, 16000).Select(Function(i) If(i < 4000 OrElse i >= 12000, 0S, CShort(8000 * Math.Sin(i)))).ToArray()))
         File.WriteAllBytes(sIn & ".slin8k", New Byte(15999) {})
         File.WriteAllBytes(sIn & ".slin12k", New Byte(23999) {})
         Dim lPieces As New List(Of String)
@@ -364,8 +365,10 @@ Public Class PostProcessTests
         Next
         AppendWav(lPieces.ToArray(), Path.Combine(LogFolder, "joined.wav"))
         NormaliseWav(Path.Combine(LogFolder, "joined.wav"), Path.Combine(LogFolder, "normalised.wav"))
+        TrimWavFile(sIn & ".wav", Path.Combine(LogFolder, "trimmed.wav"))
 
         Assert.Equal({2.0, 1.0, 1.0, 4.0, 4.0}, lPieces.Concat({"joined.wav", "normalised.wav"}).Select(Function(sFile) Seconds(Path.Combine(LogFolder, sFile))))
+        Assert.InRange(Seconds(Path.Combine(LogFolder, "trimmed.wav")), 0.9, 1.1)
     End Sub
 
     ''' <summary>The length of an 8 kHz 16-bit mono WAV file.</summary>
